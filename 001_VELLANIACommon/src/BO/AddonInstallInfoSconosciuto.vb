@@ -1,0 +1,5 @@
+Namespace BO
+    Public Class AddonInstallInfoSconosciuto
+        Inherits AddonInstallInfo
+    End Class
+End Namespace

@@ -1,0 +1,36 @@
+Imports System.Net
+Imports FluentFTP
+
+Namespace AppFX.Utils
+Public Class FtpUtils
+
+    ''' <summary>
+    ''' An existing remote file is overwritten, and the remote folder is not created, so it must
+    ''' already exist.
+    ''' </summary>
+    Public Shared Sub UploadFile(ByVal host As String, ByVal userName As String, ByVal password As String, ByVal localPath As String, ByVal remotePath As String, ByVal retryAttempts As Integer)
+
+        Using client As FtpClient = New FtpClient(host)
+
+            client.Credentials = New NetworkCredential(userName, password)
+
+            client.Connect()
+
+            ' Only with attempts above zero is the upload verified and retried on failure;
+            ' otherwise it is not verified.
+            If retryAttempts > 0 Then
+                client.RetryAttempts = retryAttempts
+                client.UploadFile(localPath, remotePath, FtpExists.Overwrite, False, FtpVerify.Retry)
+            Else
+                client.UploadFile(localPath, remotePath, FtpExists.Overwrite, False)
+            End If
+
+
+            client.Disconnect()
+
+        End Using
+
+    End Sub
+
+End Class
+End Namespace

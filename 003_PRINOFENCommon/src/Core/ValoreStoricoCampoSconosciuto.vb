@@ -1,0 +1,9 @@
+Namespace Core
+    ''' <summary>
+    ''' Declares no members of its own beyond those of ValoreStoricoCampo.
+    ''' </summary>
+    Public Class ValoreStoricoCampoSconosciuto
+        Inherits ValoreStoricoCampo
+
+    End Class
+End Namespace

@@ -1,0 +1,2 @@
+Partial Class DsRptGiornaleBollato
+End Class
