@@ -3,7 +3,7 @@ Namespace Core
     ''' Declares no members of its own beyond those of ValoreStoricoCampo.
     ''' </summary>
     Public Class ValoreStoricoCampoSconosciuto
-        Inherits ValoreStoricoCampo
+        Inherits Data.Access.ValoreStoricoCampo
 
     End Class
 End Namespace

@@ -1,4 +1,5 @@
 Imports PRINOFEN.Common.Core
+Imports PRINOFEN.Common.Data.Access
 
 Namespace Servizi
 

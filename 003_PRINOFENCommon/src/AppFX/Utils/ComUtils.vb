@@ -3,7 +3,7 @@ Imports System.Runtime.InteropServices
 Namespace AppFX.Utils
 Public Class ComUtils
 	Public Shared Sub Release(ByVal obj As Object)
-		If (Not (obj) Is Nothing) Then Marshal.ReleaseComObject(obj)
+		If (Not (obj) Is Nothing) AndAlso Marshal.IsComObject(obj) Then Marshal.ReleaseComObject(obj)
 
 		' obj is passed ByVal, so the caller's reference is not cleared.
 		obj = Nothing

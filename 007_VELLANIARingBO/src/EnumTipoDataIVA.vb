@@ -1,0 +1,23 @@
+''' <summary>
+''' The date a VAT print or settlement selects its postings by: the posting date (stored as "P") or the
+''' VAT allocation date (stored as "V"). The callers name each of the two dates in several ways; every
+''' other member is an alias of one of them.
+''' </summary>
+Public Enum EnumTipoDataIVA
+    Sconosciuto = 0
+    DataRegistrazione = 1
+    DataAllocazioneIVA = 2
+
+    Registrazione = DataRegistrazione
+    PerFattura = DataRegistrazione
+    DataFattura = DataRegistrazione
+    DataCompetenzaIVA = DataRegistrazione
+
+    DataAllocazione = DataAllocazioneIVA
+    Allocazione = DataAllocazioneIVA
+    AllocazioneIVA = DataAllocazioneIVA
+    DATA_ALLOCAZIONE_IVA = DataAllocazioneIVA
+    DataIVA = DataAllocazioneIVA
+    DataRegistrazionePIVA = DataAllocazioneIVA
+    OrdineDiVendita = DataAllocazioneIVA
+End Enum
