@@ -19,7 +19,7 @@ Public Class CurrencyDM
     ''' No match returns a new CurrencySconosciuta. The recordset is released in Finally after the
     ''' return value is built, on both returns and on error.
     ''' </summary>
-    Public Shared Function GetByCodiceIso(codiceiso As String) As B1.Common.BO.Currency
+    Public Shared Function GetByCodiceIso(codiceiso As String) As BO.Currency
 
         Dim rec As SAPbobsCOM.Recordset
         rec = AddOn.Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)

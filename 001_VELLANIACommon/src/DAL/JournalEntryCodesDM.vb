@@ -7,9 +7,9 @@ Public Class JournalEntryCodesDM
     ''' Lists transaction codes sorted by description. Only the two columns that DataReaderToClass
     ''' reads are selected, so a new field must also be added to this SELECT.
     ''' </summary>
-    Public Shared Function GetAll() As IList(Of B1.Common.BO.JournalEntryCode)
+    Public Shared Function GetAll() As IList(Of BO.JournalEntryCode)
 
-        Dim result As New List(Of B1.Common.BO.JournalEntryCode)
+        Dim result As New List(Of BO.JournalEntryCode)
 
         Dim rec = B1Helper.ExecuteQuery("SELECT ""TrnsCode"", ""TrnsCodDsc"" FROM ""OTRC"" ORDER BY ""TrnsCodDsc""")
 
@@ -24,9 +24,9 @@ Public Class JournalEntryCodesDM
 
     End Function
 
-    Private Shared Function DataReaderToClass(r As SAPbobsCOM.Recordset) As B1.Common.BO.JournalEntryCode
+    Private Shared Function DataReaderToClass(r As SAPbobsCOM.Recordset) As BO.JournalEntryCode
 
-        Dim result As New B1.Common.BO.JournalEntryCode
+        Dim result As New BO.JournalEntryCode
 
         With r.Fields
 

@@ -10,9 +10,9 @@ Public Class PeriodsCategoryDM
     ''' All OACP rows, newest Year first, and an empty table gives an empty list. Query errors carry
     ''' the SQL text.
     ''' </summary>
-    Public Shared Function GetAll() As IList(Of B1.Common.BO.PeriodCategory)
+    Public Shared Function GetAll() As IList(Of BO.PeriodCategory)
 
-        Dim result As New List(Of B1.Common.BO.PeriodCategory)
+        Dim result As New List(Of BO.PeriodCategory)
         Dim rec As Recordset
 
         Dim sql = "SELECT * FROM ""OACP"" ORDER BY ""Year"" DESC"
@@ -24,7 +24,7 @@ Public Class PeriodsCategoryDM
 
         While Not rec.EoF
 
-            Dim ut As B1.Common.BO.PeriodCategory = DataReaderToClass(rec)
+            Dim ut As BO.PeriodCategory = DataReaderToClass(rec)
             result.Add(ut)
 
             rec.MoveNext()
@@ -39,7 +39,7 @@ Public Class PeriodsCategoryDM
     ''' <summary>
     ''' No matching AbsEntry returns a new PeriodCategorySconosciuto instead of Nothing.
     ''' </summary>
-    Public Shared Function GetByKey(absEntry As Integer) As B1.Common.BO.PeriodCategory
+    Public Shared Function GetByKey(absEntry As Integer) As BO.PeriodCategory
 
         Dim sql As String = "SELECT * FROM ""OACP"" WHERE ""AbsEntry"" = " & absEntry.ToString
         Dim rec As Recordset
@@ -60,7 +60,7 @@ Public Class PeriodsCategoryDM
     ''' <summary>
     ''' Follows the same not-found rule as GetByKey, keyed on PeriodCat.
     ''' </summary>
-    Public Shared Function GetByCategory(category As String) As B1.Common.BO.PeriodCategory
+    Public Shared Function GetByCategory(category As String) As BO.PeriodCategory
 
         Dim sql As String = "SELECT * FROM ""OACP"" WHERE ""PeriodCat"" = " & category
         Dim rec As Recordset
@@ -78,9 +78,9 @@ Public Class PeriodsCategoryDM
     End Function
 
 
-    Private Shared Function DataReaderToClass(rec As Recordset) As B1.Common.BO.PeriodCategory
+    Private Shared Function DataReaderToClass(rec As Recordset) As BO.PeriodCategory
 
-        Dim result As New B1.Common.BO.PeriodCategory
+        Dim result As New BO.PeriodCategory
 
         With rec.Fields
 

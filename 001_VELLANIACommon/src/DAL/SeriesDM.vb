@@ -46,7 +46,7 @@ Public Class SeriesDM
 
     Private Shared Function DataReaderToClass(row As XmlStructure.B1RecordsetStructure.RecordsetRow) As Series
         Dim serie As New Series
-        serie.Id = row.GetField("Series").GetIntValue
+        serie.Series = row.GetField("Series").GetIntValue
         serie.Name = row.GetField("SeriesName").Value
         serie.PeriodIndicator = row.GetField("Indicator").Value
         Return serie
