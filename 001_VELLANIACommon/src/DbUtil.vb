@@ -692,7 +692,7 @@ Public Class DbUtil
     Public Shared Sub RemoveUserQuery(ByVal catName As String, ByVal queryName As String)
         Dim categoryCode As Integer = DbUtil.GetQueryCategoryCode(catName)
 
-        If categoryCode = -1 Then
+        If categoryCode = -3 Then
             Throw New ApplicationException(String.Format("{0}: categoria query non trovata.", catName))
         End If
 

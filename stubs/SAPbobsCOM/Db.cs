@@ -77,7 +77,10 @@ namespace SAPbobsCOM
             using (var cmd = Command(sql, args)) return cmd.ExecuteScalar();
         }
 
-        public Table Query(string sql, params object[] args)
+        public Table Query(string sql, params object[] args) => Query(sql, true, args);
+
+        /// <summary>A result; with kinds false (reading the schema itself) computed columns keep the kind of their values.</summary>
+        Table Query(string sql, bool kinds, object[] args)
         {
             var t = new Table();
             using (var cmd = Command(sql, args))
@@ -86,19 +89,19 @@ namespace SAPbobsCOM
                 int n = r.FieldCount;
                 t.Names = new string[n];
                 t.Kinds = new char[n];
-                var items = Dialect.SelectItems(sql);
+                var items = kinds ? Dialect.SelectItems(sql) : null;
                 for (int k = 0; k < n; k++)
                 {
                     t.Names[k] = r.GetName(k);
                     t.Kinds[k] = KindOf(r.GetDataTypeName(k));
                     if (t.Kinds[k] == '?' && items != null && items.Count == n) t.Kinds[k] = Dialect.ExprKind(items[k], this);
-                    if (t.Kinds[k] == '?') t.Kinds[k] = NameKind(t.Names[k]);
+                    if (t.Kinds[k] == '?' && kinds) t.Kinds[k] = NameKind(t.Names[k]);
                 }
                 while (r.Read())
                 {
                     var row = new object[n];
                     for (int k = 0; k < n; k++)
-                        row[k] = r.IsDBNull(k) ? null : t.Kinds[k] == 'D' ? ParseDate(r.GetDataTypeName(k) == "" ? r.GetValue(k) : r.GetString(k)) : r.GetValue(k);
+                        row[k] = r.IsDBNull(k) ? null : t.Kinds[k] == 'D' ? ParseDate(Value(r, k)) : Value(r, k);
                     t.Rows.Add(row);
                 }
             }
@@ -129,6 +132,13 @@ namespace SAPbobsCOM
             return last;
         }
 
+        // Mono.Data.Sqlite converts by the declared type; a value it cannot convert comes back as its text.
+        static object Value(SqliteDataReader r, int k)
+        {
+            try { return r.GetValue(k); }
+            catch (Exception ex) when (ex is FormatException || ex is InvalidCastException) { return r.GetString(k); }
+        }
+
         public void Begin() { Exec("BEGIN"); InTransaction = true; }
         public void End(bool commit) { InTransaction = false; Exec(commit ? "COMMIT" : "ROLLBACK"); }
 
@@ -138,10 +148,10 @@ namespace SAPbobsCOM
         {
             if (columns != null) return columns;
             var res = new Dictionary<string, Dictionary<string, string>>(StringComparer.OrdinalIgnoreCase);
-            foreach (var row in Query("SELECT name FROM sqlite_master WHERE type IN ('table','view')").Rows)
+            foreach (var row in Query("SELECT name FROM sqlite_master WHERE type IN ('table','view')", false, new object[0]).Rows)
             {
                 var cols = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
-                foreach (var c in Query("PRAGMA table_info(\"" + row[0] + "\")").Rows) cols[(string)c[1]] = c[2] as string ?? "";
+                foreach (var c in Query("PRAGMA table_info(\"" + row[0] + "\")", false, new object[0]).Rows) cols[(string)c[1]] = c[2] as string ?? "";
                 res[(string)row[0]] = cols;
             }
             return columns = res;

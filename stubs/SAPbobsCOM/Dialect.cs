@@ -1,6 +1,7 @@
 // Stand-in for the ERP's data API (SAPbobsCOM): the one place that bridges the SQL Server and HANA forms the
 // add-on sends to what SQLite runs. SQLite already takes "quoted" and [bracketed] names. Bridged here:
 //   N'..'                          -> '..'
+//   "name"                         -> [name], so that an unknown name is an error and not a string
 //   SELECT TOP n / TOP (n)         -> LIMIT n at the end of that SELECT
 //   CONVERT(VARCHAR, x, 120)       -> SBO_CONVERT120(x), giving 'yyyy-mm-dd hh:mi:ss'
 //   [dbo].x                        -> x
@@ -84,6 +85,8 @@ namespace SAPbobsCOM
             {
                 var k = t[i];
                 if (k.Type == 'w' && k.Text.Equals("N", StringComparison.OrdinalIgnoreCase) && i + 1 < t.Count && t[i + 1].Type == 's') continue;
+                // "name" is always a name, as in SQL Server and HANA; SQLite would read an unknown one as a string.
+                if (k.Type == 'q' && k.Text[0] == '"') k.Text = "[" + Unquote(k.Text).Replace("\"\"", "\"") + "]";
                 if (Word(t, i, "msdb") && Dotted(t, i, 3, out int end1)) { o.Add(new Tok { Text = "SBO_MSDB_" + Unquote(t[end1].Text).ToUpperInvariant(), Type = 'w' }); i = end1; continue; }
                 if (Word(t, i, "sys") && i + 2 < t.Count && t[i + 1].Text == "." && Word(t, i + 2, "objects")) { o.Add(new Tok { Text = "SBO_OBJECTS", Type = 'w' }); i += 2; continue; }
                 if ((Word(t, i, "dbo") || Word(t, i, "[dbo]")) && i + 1 < t.Count && t[i + 1].Text == ".") { i += 1; continue; }

@@ -59,8 +59,9 @@ namespace SAPbobsCOM
                 sb.Append("<Row><Fields>");
                 for (int k = 0; k < table.Names.Length; k++)
                 {
+                    // NULL gives "" for text and dates, and 0 for numbers, as Field.Value does.
                     var v = Db.Typed(row[k], table.Kinds[k]);
-                    var s = row[k] == null ? "" : v is DateTime d ? d.ToString("yyyyMMdd", CultureInfo.InvariantCulture) : Convert.ToString(v, CultureInfo.InvariantCulture);
+                    var s = row[k] == null && table.Kinds[k] == 'D' ? "" : v is DateTime d ? d.ToString("yyyyMMdd", CultureInfo.InvariantCulture) : Convert.ToString(v, CultureInfo.InvariantCulture);
                     sb.Append("<Field><Alias>").Append(SecurityElement.Escape(table.Names[k])).Append("</Alias><Value>").Append(SecurityElement.Escape(s)).Append("</Value></Field>");
                 }
                 sb.Append("</Fields></Row>");

@@ -66,7 +66,7 @@ CREATE TABLE ITR1 (ReconNum int, LineSeq int, TransId int, TransRowId int, SrcOb
 -- Metadata of user tables, fields, keys, objects, queries, formatted searches and the permission tree.
 CREATE TABLE OUTB (TableName nvarchar PRIMARY KEY, Descr nvarchar, ObjectType int);
 CREATE TABLE CUFD (TableID nvarchar, FieldID int, AliasID nvarchar, Descr nvarchar, TypeID nvarchar, EditType nvarchar, EditSize int,
-  Dflt nvarchar, NotNull nvarchar, RTable nvarchar, PRIMARY KEY (TableID, FieldID));
+  Dflt nvarchar, "NotNull" nvarchar, RTable nvarchar, PRIMARY KEY (TableID, FieldID));
 CREATE TABLE UFD1 (TableID nvarchar, FieldID int, IndexID int, FldValue nvarchar, Descr nvarchar);
 CREATE TABLE OUKD (TableName nvarchar, KeyId int, KeyName nvarchar, UniqueKey nvarchar, PRIMARY KEY (TableName, KeyId));
 CREATE TABLE UKD1 (TableName nvarchar, KeyId int, ElementID int, ColAlias nvarchar);
