@@ -68,7 +68,8 @@ namespace SAPbobsCOM
         {
             if (sql.TrimStart().StartsWith("CREATE", StringComparison.OrdinalIgnoreCase) ||
                 sql.TrimStart().StartsWith("ALTER", StringComparison.OrdinalIgnoreCase) ||
-                sql.TrimStart().StartsWith("DROP", StringComparison.OrdinalIgnoreCase)) columns = null;
+                sql.TrimStart().StartsWith("DROP", StringComparison.OrdinalIgnoreCase) ||
+                sql.TrimStart().StartsWith("ROLLBACK", StringComparison.OrdinalIgnoreCase)) columns = null;
             using (var cmd = Command(sql, args)) return cmd.ExecuteNonQuery();
         }
 

@@ -97,7 +97,7 @@ namespace SAPbobsCOM
         public string AccountCode { get => S("AcctCode"); set => Put("AcctCode", value); }
         public BoDocLineType LineType { get => S("LineType") == "A" ? BoDocLineType.dlt_Alternative : BoDocLineType.dlt_Regular; set => Put("LineType", value == BoDocLineType.dlt_Alternative ? "A" : "R"); }
         public int BaseEntry { get => I("BaseEntry"); set => Put("BaseEntry", value); }
-        public int BaseType { get => I("BaseType"); set => Put("BaseType", value.ToString()); }
+        public int BaseType { get => I("BaseType"); set => Put("BaseType", value); }
         public int BaseLine { get => I("BaseLine"); set => Put("BaseLine", value); }
         public double LineTotal { get => N("LineTotal"); set => Put("LineTotal", value); }
         public double Quantity { get => N("Quantity"); set => Put("Quantity", value); }

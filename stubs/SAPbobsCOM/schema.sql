@@ -130,7 +130,7 @@ CREATE TABLE O{T} (DocEntry int PRIMARY KEY, DocNum int, ObjType nvarchar, DocTy
 CREATE TABLE {T}1 (DocEntry int, LineNum int, ObjType nvarchar, ItemCode nvarchar, Dscription nvarchar, AcctCode nvarchar,
   Quantity numeric, Price numeric, LineTotal numeric, TotalFrgn numeric, TotalSumSy numeric, VatGroup nvarchar, VatPrcnt numeric,
   VatSum numeric, VatSumFrgn numeric, VatSumSy numeric, DedVatSum numeric, GTotal numeric, GTotalFC numeric, Currency nvarchar,
-  BaseEntry int, BaseType nvarchar, BaseLine int, LineType nvarchar, Project nvarchar, OcrCode nvarchar, OcrCode2 nvarchar,
+  BaseEntry int, BaseType int, BaseLine int, LineType nvarchar, Project nvarchar, OcrCode nvarchar, OcrCode2 nvarchar,
   OcrCode3 nvarchar, OcrCode4 nvarchar, OcrCode5 nvarchar, DocDate datetime, PRIMARY KEY (DocEntry, LineNum));
 CREATE TABLE {T}5 (AbsEntry int, LineNum int, WTCode nvarchar, Category nvarchar, WTAmnt numeric);
 CREATE TABLE {T}6 (DocEntry int, InstlmntID int, ObjType nvarchar, DueDate datetime, InsTotal numeric, InstPrcnt numeric,
