@@ -12,7 +12,18 @@ CREATE TABLE OACT (AcctCode nvarchar PRIMARY KEY, AcctName nvarchar, FormatCode 
 CREATE TABLE OCRD (CardCode nvarchar PRIMARY KEY, CardName nvarchar, CardType nvarchar, CmpPrivate nvarchar, GroupCode int,
   Address nvarchar, ZipCode nvarchar, City nvarchar, Country nvarchar, State1 nvarchar, LicTradNum nvarchar, AddID nvarchar,
   BankCode nvarchar, DflAccount nvarchar, DflIBAN nvarchar, DflSwift nvarchar, GroupNum int, PymCode nvarchar, Currency nvarchar,
-  E_Mail nvarchar, Phone1 nvarchar, DebPayAcct nvarchar, frozenFor nvarchar, validFor nvarchar);
+  E_Mail nvarchar, Phone1 nvarchar, DebPayAcct nvarchar, frozenFor nvarchar, validFor nvarchar,
+  QryGroup1 nvarchar, QryGroup2 nvarchar, QryGroup3 nvarchar, QryGroup4 nvarchar, QryGroup5 nvarchar, QryGroup6 nvarchar,
+  QryGroup7 nvarchar, QryGroup8 nvarchar, QryGroup9 nvarchar, QryGroup10 nvarchar, QryGroup11 nvarchar, QryGroup12 nvarchar,
+  QryGroup13 nvarchar, QryGroup14 nvarchar, QryGroup15 nvarchar, QryGroup16 nvarchar, QryGroup17 nvarchar, QryGroup18 nvarchar,
+  QryGroup19 nvarchar, QryGroup20 nvarchar, QryGroup21 nvarchar, QryGroup22 nvarchar, QryGroup23 nvarchar, QryGroup24 nvarchar,
+  QryGroup25 nvarchar, QryGroup26 nvarchar, QryGroup27 nvarchar, QryGroup28 nvarchar, QryGroup29 nvarchar, QryGroup30 nvarchar,
+  QryGroup31 nvarchar, QryGroup32 nvarchar, QryGroup33 nvarchar, QryGroup34 nvarchar, QryGroup35 nvarchar, QryGroup36 nvarchar,
+  QryGroup37 nvarchar, QryGroup38 nvarchar, QryGroup39 nvarchar, QryGroup40 nvarchar, QryGroup41 nvarchar, QryGroup42 nvarchar,
+  QryGroup43 nvarchar, QryGroup44 nvarchar, QryGroup45 nvarchar, QryGroup46 nvarchar, QryGroup47 nvarchar, QryGroup48 nvarchar,
+  QryGroup49 nvarchar, QryGroup50 nvarchar, QryGroup51 nvarchar, QryGroup52 nvarchar, QryGroup53 nvarchar, QryGroup54 nvarchar,
+  QryGroup55 nvarchar, QryGroup56 nvarchar, QryGroup57 nvarchar, QryGroup58 nvarchar, QryGroup59 nvarchar, QryGroup60 nvarchar,
+  QryGroup61 nvarchar, QryGroup62 nvarchar, QryGroup63 nvarchar, QryGroup64 nvarchar);
 CREATE TABLE OCRB (CardCode nvarchar, LineNum int, BankCode nvarchar, Account nvarchar, IBAN nvarchar, SwiftNum nvarchar, Country nvarchar);
 CREATE TABLE OCQG (GroupCode int PRIMARY KEY, GroupName nvarchar);
 CREATE TABLE OCRG (GroupCode int PRIMARY KEY, GroupName nvarchar, GroupType nvarchar);
@@ -80,6 +91,27 @@ CREATE TABLE CSHS (IndexID int PRIMARY KEY, FormID nvarchar, ItemID nvarchar, Co
   Refresh nvarchar, FrceRfrsh nvarchar, FieldID nvarchar, ByField nvarchar);
 CREATE TABLE OUPT (AbsId nvarchar PRIMARY KEY, Name nvarchar, ParentID nvarchar, Options int);
 CREATE TABLE UPT1 (PermId nvarchar, LineNum int, FormType nvarchar);
+
+-- The host's views of all marketing documents and of all payments (made before their tables, which SQLite allows).
+CREATE VIEW B1_MarketingDocumentsView AS SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OINV
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORIN
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ODLN
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORDN
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORDR
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OQUT
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OPCH
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORPC
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OPDN
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORPD
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OPOR
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ODPI
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ODPO
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OCPI
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OCPV
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OCSI
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OCSV;
+CREATE VIEW B1_PaymentsView AS SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORCT
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OVPM;
 
 -- What the stand-in's SQL dialect bridge maps the catalogue, msdb and procedures to (see Dialect.cs).
 CREATE TABLE SBO_PROCEDURES (Name nvarchar PRIMARY KEY, Params nvarchar, Body nvarchar);
