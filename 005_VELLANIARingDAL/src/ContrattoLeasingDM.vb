@@ -61,6 +61,16 @@ Public Class ContrattoLeasingDM
 
   End Function
 
+  ''' <summary>
+  ''' The contract with this number, or a ContrattoLeasingSconosciuto when there is none.
+  ''' </summary>
+  Public Shared Function GetByKey(numeroContratto As String) As ContrattoLeasing
+    If String.IsNullOrWhiteSpace(numeroContratto) Then Return New ContrattoLeasingSconosciuto()
+    Dim contratti = EseguiQuery(New ContrattoLeasingQuery With {.NumeroContratto = numeroContratto})
+    If contratti.Any Then Return contratti(0)
+    Return New ContrattoLeasingSconosciuto()
+  End Function
+
 #Region "Funzioni private"
 
   ''' <summary>

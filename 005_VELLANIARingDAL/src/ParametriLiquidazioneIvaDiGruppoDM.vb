@@ -66,11 +66,11 @@ Public Class ParametriLiquidazioneIvaDiGruppoDM
 
         Select Case value
             Case "N"
-                Return EnTipoSocieta.NonAdottante
+                Return EnTipoSocieta.NonPartecipante
             Case "C"
-                Return EnTipoSocieta.Controllante
+                Return EnTipoSocieta.Controllata
             Case "T"
-                Return EnTipoSocieta.Tassativa
+                Return EnTipoSocieta.Controllante
             Case Else
                 Throw New ApplicationException($"Tipo società '{value}' non supportato.")
         End Select

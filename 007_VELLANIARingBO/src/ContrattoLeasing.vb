@@ -9,6 +9,8 @@ Public Class ContrattoLeasing
         Mensile = 1
         Trimestrale = 2
         Annuale = 3
+
+        Nessuna = None
     End Enum
 
     Public Property Id As String = ""
@@ -33,6 +35,10 @@ Public Class ContrattoLeasing
     ''' When Nothing, no non-deductible VAT is added to any fee.
     ''' </summary>
     Public Overridable Property Iva As SAPbobsCOM.VatGroups
+    ''' <summary>
+    ''' Set by a subclass that loads Iva on first read, once it has found the VAT code.
+    ''' </summary>
+    Protected Property IvaLoaded As Boolean
     Public Property CodiceFornitoreBene As String = ""
     Public Property MatricolaBene As String = ""
     Public Property ContoImmobilizzazione As String = ""

@@ -43,6 +43,12 @@ Public Class DistintaPagamentoMassivo
         None
         Uscita
         Entrata
+
+        ' Named after the stored codes: "U" outgoing, "E" incoming.
+        Sconosciuto = None
+        Immediato = Uscita
+        PagamentoMassivoUscita = Uscita
+        Posticipato = Entrata
     End Enum
 
 #End Region

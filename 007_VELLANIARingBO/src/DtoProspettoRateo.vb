@@ -77,6 +77,10 @@ Public Class DtoProspettoRateo
     Public Enum EnTipoRettifica
         Rateo = 0
         Risconto = 1
+
+        RateoAttivo = Rateo
+        RiscontoPassivo = Risconto
+        RisconotoAttivo = Risconto
     End Enum
 
     Public Enum EnTipoConto
@@ -84,6 +88,14 @@ Public Class DtoProspettoRateo
         Costo = 1
         Ricavo = 2
         Altro = 3
+
+        ' Named after OACT.ActType ("I", "E", "N"), or after the side the account is posted to.
+        NA = Sconosciuto
+        Expenses = Costo
+        Attivo = Costo
+        Income = Ricavo
+        Passivo = Ricavo
+        Other = Altro
     End Enum
 
 #End Region

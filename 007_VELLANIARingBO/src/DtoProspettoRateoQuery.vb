@@ -55,11 +55,21 @@ Public Class DtoProspettoRateoQuery
         VisualizzaTutti = 0
         SoloNonElaborati = 1
         SoloElaborati = 2
+
+        NonFiltrare = VisualizzaTutti
+        Tutti = VisualizzaTutti
+        EscludiDocumentiElaborati = SoloNonElaborati
+        NonElaborati = SoloNonElaborati
+        IncludiSoloDocumentiElaborati = SoloElaborati
+        Elaborati = SoloElaborati
     End Enum
 
     Public Enum EnTipoData
         DataRegistrazione = 0
         DataDocumento = 1
+
+        TipoData_DataRegistrazione = DataRegistrazione
+        TipoData_DataDocumento = DataDocumento
     End Enum
 
     ''' <summary>
@@ -73,6 +83,8 @@ Public Class DtoProspettoRateoQuery
         FatturaVendita = SAPbobsCOM.BoObjectTypes.oInvoices
         NotaCreditoVendita = SAPbobsCOM.BoObjectTypes.oCreditNotes
         PrimaNota = SAPbobsCOM.BoObjectTypes.oJournalEntries
+
+        [Nothing] = None
     End Enum
 
     ''' <summary>
@@ -81,6 +93,9 @@ Public Class DtoProspettoRateoQuery
     Public Enum EnTipoRettifica
         Rateo
         Risconto
+
+        TipoRettifica_RateoAttivo = Rateo
+        TipoRettifica_RiscontoPassivo = Risconto
     End Enum
 
 #End Region

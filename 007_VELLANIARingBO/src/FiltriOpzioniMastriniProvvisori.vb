@@ -46,6 +46,11 @@ Public Class FiltriOpzioniMastriniProvvisori
         None
         InizioAttivita
         InizioEsercizio
+
+        ' The partner's accounting balance counts every posting before the start date, as InizioAttivita.
+        SaldiContabiliBP = InizioAttivita
+        AllInizioEsercizio = InizioEsercizio
+        ProgressivoAdInizioEsercizio = InizioEsercizio
     End Enum
 #End Region
 

@@ -624,6 +624,15 @@ Public Class LiquidazioneIVA
         None = 0
         DataRegistrazione = 1
         DataDocumento = 2
+
+        ' Stored as "R" (posting date) and "D" (document date).
+        NessunValore = None
+        Sconosciuta = None
+        NonImpostata = None
+        Registrazione = DataRegistrazione
+        UltimoRispostoMesePrecedente = DataRegistrazione
+        Documento = DataDocumento
+        UltimoDichiarato = DataDocumento
     End Enum
 
 #End Region

@@ -187,6 +187,14 @@ Public Class Parametri
             SceltaUtente
             DataRegistrazione
             DataAllocazioneIVA
+
+            ' Stored as "U" (the user chooses), "P" (posting date) and "V" (VAT allocation date).
+            Utente = SceltaUtente
+            DataUltimaRegistrazione = SceltaUtente
+            Registrazione = DataRegistrazione
+            DataPrimaRegistrazione = DataRegistrazione
+            AllocazioneIVA = DataAllocazioneIVA
+            DataValuta = DataAllocazioneIVA
         End Enum
 
         Public Property Modalita As EnumModalitaIVA = EnumModalitaIVA.None
@@ -316,6 +324,14 @@ Public Class Parametri
             Nessuno
             Documento
             Fornitore
+
+            ' Stored as "N", "D" and "F": one payment per instalment, per document, per supplier and currency.
+            NoRaggruppamento = Nessuno
+            BPeDivisaeDoc = Nessuno
+            RaggruppamentoSoloPerData = Documento
+            BPeDivisa = Documento
+            RaggruppamentoFullDD = Fornitore
+            UnicoBPeDivisa = Fornitore
         End Enum
 
         Public Property CreaUnPagamentoPerOgniRata As Boolean
@@ -342,6 +358,38 @@ Public Class Parametri
     End Property
     Public Class ParametriMastriniContabili
         Public Property PercorsoCompletoFileReport As String = ""
+    End Class
+
+    Private _ServiceLayer As New ParametriServiceLayer
+    ''' <summary>
+    ''' Where the ERP's Service Layer answers; the group VAT settlement reads the subsidiaries' data
+    ''' through it.
+    ''' </summary>
+    Public ReadOnly Property ServiceLayer As ParametriServiceLayer
+        Get
+            Return _ServiceLayer
+        End Get
+    End Property
+    Public Class ParametriServiceLayer
+        Public Property BaseUrl As String = ""
+        Public Property IgnoraValidazioneCertificatoSSL As Boolean
+    End Class
+
+    Private _Scansione As New ParametriScansione
+    Public ReadOnly Property Scansione As ParametriScansione
+        Get
+            Return _Scansione
+        End Get
+    End Property
+    Public Class ParametriScansione
+        Public Property CaricatoreAutomaticoFogli As Boolean
+        Public Property RisoluzioneX As Decimal
+        Public Property RisoluzioneY As Decimal
+        ''' <summary>
+        ''' 0 black and white, 1 greyscale, 2 colour.
+        ''' </summary>
+        Public Property TipoDocumento As Integer
+        Public Property VisualizzaInterfaccia As Boolean
     End Class
 
 End Class

@@ -17,6 +17,18 @@ Public Class RegistroIvaDefinizione
         IntraCEE
         ReverseChargeAcquisti
         ReverseChargeVendite
+
+        ' Stored as "V", "A", "I", "Y" and "Z" (DB upgrades 1016 and 1040).
+        Nessuno = None
+        Vendita = Vendite
+        Acquisto = Acquisti
+        Incassi = IntraCEE
+        VenditaEAcquisto = IntraCEE
+        IND_STAMPA_COR_VEN_COMPLETI = IntraCEE
+        Autofattura = ReverseChargeAcquisti
+        IND_STAMPA_ACQ_DIFFERITI = ReverseChargeAcquisti
+        AutofatturaGestitaInRegistroInBase2 = ReverseChargeVendite
+        IND_STAMPA_VEN_COMPLETI = ReverseChargeVendite
     End Enum
 
     ''' <summary>
@@ -29,6 +41,15 @@ Public Class RegistroIvaDefinizione
         Autofatture
         Art74
         ReverseCharge
+
+        ' Stored as "N", "U", "A", "7" and "R" (DB upgrade 1040).
+        Nessuna = None
+        UE = TransazioniUE
+        Art17_6a_bis = Autofatture
+        Extra_UE = Autofatture
+        Art17_7 = Art74
+        MentoSettima = Art74
+        Refacture = ReverseCharge
     End Enum
 
     ''' <summary>

@@ -11,6 +11,11 @@ Public Class RegistroIvaSerie
     Public Enum EnumModoSelezioneReverseCharge
         None
         SoloReverseCharge
+
+        ' Stored as "S" (only the reverse-charge rows of the series) or anything else.
+        NessunaSelezione = None
+        MostraSelezione = SoloReverseCharge
+        Sollecita = SoloReverseCharge
     End Enum
 
     ''' <summary>

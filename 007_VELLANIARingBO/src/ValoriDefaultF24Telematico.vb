@@ -7,18 +7,40 @@ Public Class ValoriDefaultF24Telematico
         None = 0
         AltriCasi = 1
         Erede_Genitore_Tutore_CuratoreDelContribuente = 2
+
+        ' Contribuente_AC and Gestore_DC name the F24 codes: altri casi, erede ... del contribuente.
+        Nessuno = None
+        NonSpecificato = None
+        Contribuente_AC = AltriCasi
+        EredeGenitoreTutoreCuratore = Erede_Genitore_Tutore_CuratoreDelContribuente
+        Gestore_DC = Erede_Genitore_Tutore_CuratoreDelContribuente
     End Enum
 
     Public Enum EnTitolarePagamento
         None = 0
         Contribuente = 1
         Mittente = 2
+
+        ' The suffix is the code the F24 file gets: 0 the taxpayer, 1 the sender.
+        Nessuno = None
+        NonSpecificato = None
+        Contribuente_0 = Contribuente
+        AziendaMittente = Mittente
+        Contribuente_1 = Mittente
     End Enum
 
     Public Enum EnDestinatarioStampa
         None = 0
         TitolareContoCorrenteDiAddebito = 1
         IndicatoAlRecord_50_03 = 2
+
+        ' The suffix is the F24 code: 0 the account holder, 1 the recipient given in record 50_03.
+        Nessuno = None
+        NonSpecificato = None
+        TitolareContoAddebito = TitolareContoCorrenteDiAddebito
+        Contribuente_0 = TitolareContoCorrenteDiAddebito
+        IndicatoSeguito = IndicatoAlRecord_50_03
+        Proponente_1 = IndicatoAlRecord_50_03
     End Enum
 
     Public Property Progressivo As Integer

@@ -1125,6 +1125,25 @@ Namespace Servizi.ComunicazioniElettroniche
                 IVA_Trimestrale_4_Trimestre = 6034
                 IVA_Annuale = 6099
 
+
+                ' The same codes named after the number itself.
+                Iva_a6001 = IVA_Mensile_Gennaio
+                Iva_a6002 = IVA_Mensile_Febbraio
+                Iva_a6003 = IVA_Mensile_Marzo
+                Iva_a6004 = IVA_Mensile_Aprile
+                Iva_a6005 = IVA_Mensile_Maggio
+                Iva_a6006 = IVA_Mensile_Giugno
+                Iva_a6007 = IVA_Mensile_Luglio
+                Iva_a6008 = IVA_Mensile_Agosto
+                Iva_a6009 = IVA_Mensile_Settembre
+                Iva_a6010 = IVA_Mensile_Ottobre
+                Iva_a6011 = IVA_Mensile_Novembre
+                Iva_a6012 = IVA_Mensile_Dicembre
+                Iva_a6031 = IVA_Trimestrale_1_Trimestre
+                Iva_a6032 = IVA_Trimestrale_2_Trimestre
+                Iva_a6033 = IVA_Trimestrale_3_Trimestre
+                Iva_a6034 = IVA_Trimestrale_4_Trimestre
+                Iva_a6099 = IVA_Annuale
             End Enum
 
             ''' <summary>
@@ -1141,6 +1160,9 @@ Namespace Servizi.ComunicazioniElettroniche
                 ''' Erede, genitori, tutore o curatore del contribuente
                 ''' </summary>
                 Erede_Genitore_Tutore_CuratoreDelContribuente = 1
+
+                Contribuente_AC = AltriCasi
+                Gestore_DC = Erede_Genitore_Tutore_CuratoreDelContribuente
             End Enum
 
             ''' <summary>
@@ -1156,6 +1178,9 @@ Namespace Servizi.ComunicazioniElettroniche
                 '''Mittente
                 ''' </summary>
                 Mittente = 1
+
+                Contribuente_0 = Contribuente
+                Contribuente_1 = Mittente
             End Enum
 
             ''' <summary>
@@ -1171,6 +1196,9 @@ Namespace Servizi.ComunicazioniElettroniche
                 ''' Indicato al Record 50_03
                 ''' </summary>
                 IndicatoAlRecord_50_03 = 1
+
+                Contribuente_0 = TitolareContoCorrenteDiAddebito
+                Proponente_1 = IndicatoAlRecord_50_03
             End Enum
 
 
