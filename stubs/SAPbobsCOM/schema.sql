@@ -61,6 +61,7 @@ CREATE TABLE OUSR (USERID int PRIMARY KEY, USER_CODE nvarchar, U_NAME nvarchar, 
   Locked nvarchar, Branch int, Department int);
 CREATE TABLE USR3 (UserLink int, PermId nvarchar, Permission nvarchar, PRIMARY KEY (UserLink, PermId));
 CREATE TABLE OUDG (Code nvarchar PRIMARY KEY, Name nvarchar, PaymentBP nvarchar);
+CREATE TABLE OCLT (Code int PRIMARY KEY, Name nvarchar);
 CREATE TABLE OCLG (ClgCode int PRIMARY KEY, CardCode nvarchar, Action nvarchar, CntctType int, AttendUser int, Details nvarchar,
   Notes nvarchar, Recontact datetime, BeginTime datetime, Closed nvarchar);
 CREATE TABLE OALR (Code int PRIMARY KEY, Subject nvarchar, UserText nvarchar, UserSign int);
