@@ -1,5 +1,5 @@
 using System;
-using VELLANIA.Ring.BO.Parametri;
+using static VELLANIA.Ring.BO.Parametri;
 using VELLANIA.ServiceLayerClient.Connection;
 
 namespace VELLANIA.Ring.DAL.SL

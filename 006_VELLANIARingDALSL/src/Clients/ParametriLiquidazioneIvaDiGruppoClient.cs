@@ -2,7 +2,7 @@ using System;
 using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
-using VELLANIA.Ring.BO.ParametriLiquidazioneIvaDiGruppo;
+using static VELLANIA.Ring.BO.ParametriLiquidazioneIvaDiGruppo;
 using VELLANIA.Ring.DAL.SL.Models.ParametriLiquidazioneIvaDiGruppo;
 using VELLANIA.ServiceLayerClient.Connection;
 using VELLANIA.ServiceLayerClient.Utils;
