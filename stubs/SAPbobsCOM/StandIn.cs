@@ -9,6 +9,9 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 
+// The UI API stand-in reads the same company databases (its grids, data sources and choose-from-lists).
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Interop.SAPbouiCOM")]
+
 namespace SAPbobsCOM
 {
     public static class StandIn

@@ -21,6 +21,27 @@ Friend Module Azienda
         Return company
     End Function
 
+    ''' <summary>
+    ''' A fresh company opened by the client stand-in, and the add-on connected to it as its start does (AddOn.Connect with
+    ''' the client's connection string). What the client prints goes to Uscita.
+    ''' </summary>
+    Function Client() As SAPbouiCOM.Application
+        _numero += 1
+        SAPbobsCOM.StandIn.CompanyDB = "CLIENT" & _numero
+        SAPbobsCOM.StandIn.DropCompany(SAPbobsCOM.StandIn.CompanyDB)
+        Uscita = New IO.StringWriter()
+        SAPbouiCOM.StandIn.Output = Uscita
+        AddOn.Connect("Avvio in corso...", "", "0030002C0030")
+        Return AddOn.sboApp
+    End Function
+
+    Public Uscita As New IO.StringWriter()
+
+    ''' <summary>Plays session script lines on the client stand-in.</summary>
+    Sub Sessione(ParamArray righe As String())
+        SAPbouiCOM.StandIn.Run(righe)
+    End Sub
+
     Sub Esegui(sql As String)
         DAL.B1Helper.ExecuteQuery(sql)
     End Sub
