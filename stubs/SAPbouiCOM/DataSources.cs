@@ -154,6 +154,9 @@ namespace SAPbouiCOM
             rows.Insert(Math.Max(0, Math.Min(RecordNumber, rows.Count)), r);
         }
 
+        /// <summary>One record with every field empty (a form in find mode).</summary>
+        internal void Blank() { Clear(); rows.Add(names.Select(n => "").ToArray()); }
+
         public void RemoveRecord(int RecordNumber) => rows.RemoveAt(RecordNumber);
         public void Clear() { rows.Clear(); Offset = 0; }
 

@@ -10,6 +10,9 @@
 //       value= description=/>; matrices: <columns><action type="add"><column uid= type= title= editable= visible= width=>
 //       <databind/><ValidValues/></column>
 //     <DataBrowser BrowseBy=/> <Settings Enabled= MatrixUID=/>
+//   The stand-in also reads value= on an unbound specific or a matrix column: its value before anything is written.
+//   The client's own forms (forms/*.xml) also say where the key of their record sits in the ObjectKey of their
+//   FormDataEvents, and its field of their first DB data source: <form key="DocumentParams/DocEntry" keyfield="DocEntry">.
 //   <Application><Menus><action type="add"><Menu UniqueID= String= Type= FatherUID= Position= Image= Enabled=>
 //     <Menus><action type="add"><Menu .../>; <action type="remove"><Menu UniqueID=/>
 // Item and column types are the client's numbers (BoFormItemTypes: 16 EditText, 113 ComboBox, 128 Grid, ...).
@@ -70,6 +73,8 @@ namespace SAPbouiCOM
             f.Visible = B(el, "visible") ?? f.Visible;
             if (A(el, "ObjectType") is string ot && ot != "" && ot != "-1") f.ObjectType = ot;
             if (A(el, "default_button") is string db) f.DefButton = db;
+            f.KeyPath = A(el, "key") ?? f.KeyPath;
+            f.KeyField = A(el, "keyfield") ?? f.KeyPath.Split('/').Last();
             if (N(el, "mode") is int mode) f.Mode = (BoFormMode)mode;
 
             var ds = Child(el, "datasources");
@@ -141,6 +146,7 @@ namespace SAPbouiCOM
                         col.Description = A(c, "description") ?? ""; col.Visible = B(c, "visible") ?? true; col.Editable = B(c, "editable") ?? true;
                         col.Width = N(c, "width") ?? col.Width; col.ValOn = A(c, "val_on") ?? col.ValOn; col.ValOff = A(c, "val_off") ?? col.ValOff;
                         col.ChooseFromListUID = A(c, "ChooseFromListUID") ?? ""; col.ChooseFromListAlias = A(c, "ChooseFromListAlias") ?? "";
+                        col.Default = A(c, "value") ?? "";
                         Bind(col.DataBind, Child(c, "databind"));
                         foreach (var v in Actions(c, "ValidValues", "add")) col.ValidValues.Add(A(v, "value"), A(v, "description"));
                     }
@@ -148,7 +154,7 @@ namespace SAPbouiCOM
             }
             var vv = it.Specific is ComboBox cb ? cb.ValidValues : it.Specific is ButtonCombo bcb ? bcb.ValidValues : it.Specific is PaneComboBox pc ? pc.ValidValues : null;
             if (vv != null) foreach (var v in Actions(s, "ValidValues", "add")) vv.Add(A(v, "value"), A(v, "description"));
-            if (it.Specific is ValueControl vc) Bind(vc.DataBind, Child(s, "databind"));
+            if (it.Specific is ValueControl vc) { Bind(vc.DataBind, Child(s, "databind")); if (A(s, "value") is string v0) vc.Own = v0; }
         }
 
         static void Bind(DataBind b, XElement e)

@@ -88,6 +88,8 @@ namespace SAPbouiCOM
         public int Type => int.TryParse(TypeEx, out var t) ? t : -1;
         public int TypeCount => App.Forms.List.Where(f => f.TypeEx == TypeEx).ToList().IndexOf(this) + 1;
         public string ObjectType { get; internal set; } = "";
+        /// <summary>Where the key sits in the ObjectKey of its FormDataEvents (e.g. DocumentParams/DocEntry), and its field.</summary>
+        internal string KeyPath = "", KeyField = "";
         public string BusinessObject => ObjectType;
         public Items Items { get; }
         public DataSources DataSources { get; }

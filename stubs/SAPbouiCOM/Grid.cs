@@ -175,7 +175,7 @@ namespace SAPbouiCOM
         internal TitleObject(string caption) { Caption = caption; }
         public string Caption { get; set; }
         public bool Sortable { get; set; }
-        public void Click(BoCellClickType ClickType = BoCellClickType.ct_Regular) { }
+        public void Click(BoCellClickType ClickType = BoCellClickType.ct_Regular, int ModifiersFlag = 0) { }
         public void Sort(int SortType) { }
     }
 

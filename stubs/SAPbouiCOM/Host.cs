@@ -26,8 +26,19 @@ namespace SAPbouiCOM
             var xml = StandIn.Resource(formType + ".xml") ?? throw new InvalidOperationException("the stand-in defines no form " + formType + " (stubs/SAPbouiCOM/forms)");
             var el = XDocument.Parse(xml).Root.Descendants("form").First();
             var f = FormXml.Create(app, el, null, formType, null, false);
-            if (f.Mode == BoFormMode.fm_OK_MODE && f.ObjectType != "") f.Mode = BoFormMode.fm_ADD_MODE;
-            foreach (DBDataSource d in f.DataSources.DBDataSources) if (d.Size == 0) d.InsertRecord(0);
+            if (f.ObjectType == "")
+            {
+                // A list of the client's (series, reports): all the rows of its tables.
+                foreach (DBDataSource d in f.DataSources.DBDataSources) d.Query();
+                foreach (var m in Matrices(f)) m.LoadFromDataSource();
+            }
+            else
+            {
+                // A business object's form opens on a new record: an empty one, a first empty line.
+                if (f.Mode == BoFormMode.fm_OK_MODE) f.Mode = BoFormMode.fm_ADD_MODE;
+                foreach (DBDataSource d in f.DataSources.DBDataSources) if (d.Size == 0) d.InsertRecord(0);
+                foreach (var m in Matrices(f)) if (m.RowCount == 0) m.AddRow();
+            }
             StandIn.Print("  form " + f.UniqueID + " (" + formType + ") opened: " + f.Title);
             if (!app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_FORM_LOAD, BeforeAction = true }))
             {
@@ -52,30 +63,53 @@ namespace SAPbouiCOM
                 var c = new Conditions();
                 var k = c.Add(); k.Alias = alias; k.CondVal = key;
                 db.Query(c);
-                if (db.Size == 0) db.InsertRecord(0);
-                f.Mode = BoFormMode.fm_OK_MODE;
-                app.RaiseFormData(f, BoEventTypes.et_FORM_DATA_LOAD, true, ObjectKey(f));
-                app.RaiseFormData(f, BoEventTypes.et_FORM_DATA_LOAD, false, ObjectKey(f));
+                if (db.Size == 0) { db.InsertRecord(0); app.StatusBar.SetText("No matching records found"); }
+                else Loaded(f);
             }
             return f;
         }
 
-        /// <summary>The DB data source and field of a form's key: its DataBrowser item's binding, else the first field of its first DB data source.</summary>
+        static IEnumerable<Matrix> Matrices(Form f) => f.Items.List.Select(i => i.Specific).OfType<Matrix>();
+
+        /// <summary>A record was found: its lines (the other DB data sources with the key field) and matrices follow, the form
+        /// goes to OK mode, FORM_DATA_LOAD is raised.</summary>
+        static void Loaded(Form f)
+        {
+            var head = KeySource(f, out var alias);
+            var key = head.GetValue(alias, 0);
+            foreach (DBDataSource d in f.DataSources.DBDataSources)
+                if (d != head && StandIn.Db.ColumnExists(d.TableName, alias))
+                {
+                    var c = new Conditions();
+                    var k = c.Add(); k.Alias = alias; k.CondVal = key;
+                    d.Query(c);
+                }
+            foreach (var m in Matrices(f)) m.LoadFromDataSource();
+            f.Mode = BoFormMode.fm_OK_MODE;
+            f.App.RaiseFormData(f, BoEventTypes.et_FORM_DATA_LOAD, true, ObjectKey(f));
+            f.App.RaiseFormData(f, BoEventTypes.et_FORM_DATA_LOAD, false, ObjectKey(f));
+        }
+
+        /// <summary>The DB data source and field of a form's record key: its first DB data source and its key field (else its
+        /// DataBrowser item's binding, else the data source's first field).</summary>
         static DBDataSource KeySource(Form f, out string alias)
         {
-            var item = f.Items.List.FirstOrDefault(i => i.UniqueID == f.DataBrowser.BrowseBy)?.Specific as ValueControl;
-            if (item != null && item.DataBind.DataBound && item.DataBind.TableName != "") { alias = item.DataBind.Alias; return f.DataSources.DBDataSources.Item(item.DataBind.TableName); }
             var db = f.DataSources.DBDataSources.Item(0);
-            alias = StandIn.Db.Query("SELECT * FROM \"" + db.TableName + "\" WHERE 1 = 0").Names[0];
+            var item = f.Items.List.FirstOrDefault(i => i.UniqueID == f.DataBrowser.BrowseBy)?.Specific as ValueControl;
+            alias = f.KeyField != "" ? f.KeyField : item != null && item.DataBind.DataBound && item.DataBind.TableName != "" ? item.DataBind.Alias
+                : StandIn.Db.Query("SELECT * FROM \"" + db.TableName + "\" WHERE 1 = 0").Names[0];
             return db;
         }
 
+        /// <summary>The key as the client hands it: &lt;DocumentParams&gt;&lt;DocEntry&gt;15&lt;/DocEntry&gt;&lt;/DocumentParams&gt; (its path from the form).</summary>
         static string ObjectKey(Form f)
         {
             if (f.DataSources.DBDataSources.Count == 0) return "";
             var db = KeySource(f, out var alias);
             var v = db.Size == 0 ? "" : db.GetValue(alias, db.Offset);
-            return "<?xml version=\"1.0\" encoding=\"UTF-16\" ?><Params><" + alias + ">" + SecurityElement.Escape(v) + "</" + alias + "></Params>";
+            var path = (f.KeyPath != "" ? f.KeyPath : "Params/" + alias).Split('/');
+            return "<?xml version=\"1.0\" encoding=\"UTF-16\" ?>" + string.Concat(path.Select(p => "<" + p + ">")) + SecurityElement.Escape(v)
+                + string.Concat(path.Reverse().Select(p => "</" + p + ">"));
         }
 
         // ---- closing ----
@@ -168,9 +202,7 @@ namespace SAPbouiCOM
                 }
             db.Query(c);
             if (db.Size == 0) { db.InsertRecord(0); f.App.StatusBar.SetText("No matching records found"); return; }
-            f.Mode = BoFormMode.fm_OK_MODE;
-            f.App.RaiseFormData(f, BoEventTypes.et_FORM_DATA_LOAD, true, ObjectKey(f));
-            f.App.RaiseFormData(f, BoEventTypes.et_FORM_DATA_LOAD, false, ObjectKey(f));
+            Loaded(f);
         }
 
         static void FollowLink(Form f, Item it, LinkedButton l)
@@ -234,12 +266,14 @@ namespace SAPbouiCOM
             if (!f.Closed) f.App.RaiseItemPair(f, BoEventTypes.et_ITEM_PRESSED, it.UniqueID, null, col, row);
         }
 
+        /// <summary>A right click on an item or cell, or (no target) on the form itself.</summary>
         internal static void RightClick(Form f, string target)
         {
-            var (it, col, row) = Target(f, target);
+            var (it, col, row) = target == "" ? (null, "", -1) : Target(f, target);
+            var uid = it?.UniqueID ?? "";
             f.Select();
-            if (f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = it.UniqueID, ColUID = col, Row = row, BeforeAction = true }))
-                f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = it.UniqueID, ColUID = col, Row = row, ActionSuccess = true });
+            if (f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, BeforeAction = true }))
+                f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
         }
 
         /// <summary>An item, or a cell of a grid or matrix written item/column/row.</summary>
@@ -307,7 +341,12 @@ namespace SAPbouiCOM
             if (!m.Enabled || active != null && active.DisabledMenus.Contains(uid)) { StandIn.Print("  menu " + uid + " is disabled"); return; }
             if (!app.RaiseMenu(uid, true)) return;
             if (m.OpensForm != "") OpenHostForm(app, m.OpensForm);
-            else if (active != null && uid == "1281") active.Mode = BoFormMode.fm_FIND_MODE;
+            else if (active != null && uid == "1281")
+            {
+                foreach (DBDataSource d in active.DataSources.DBDataSources) d.Blank();
+                foreach (var mx in Matrices(active)) mx.Clear();
+                active.Mode = BoFormMode.fm_FIND_MODE;
+            }
             else if (active != null && uid == "1282") active.Mode = BoFormMode.fm_ADD_MODE;
             app.RaiseMenu(uid, false);
         }

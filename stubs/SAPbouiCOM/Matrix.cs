@@ -38,7 +38,7 @@ namespace SAPbouiCOM
         {
             int at = Position < 0 || Position > Data.Count ? Data.Count : Position;
             for (int i = 0; i < RowCount; i++)
-                Data.Insert(at + i, Cols.ToDictionary(c => c.UniqueID, c => c.DataBind.DataBound ? c.DataBind.Get() : ""));
+                Data.Insert(at + i, Cols.ToDictionary(c => c.UniqueID, c => c.DataBind.DataBound ? c.DataBind.Get() : c.Default));
         }
 
         public void DeleteRow(int RowIndex) { CheckRow(RowIndex); Data.RemoveAt(RowIndex - 1); Selected.Remove(RowIndex); }
@@ -76,7 +76,7 @@ namespace SAPbouiCOM
             for (int r = 0; r < n; r++)
                 Data.Add(Cols.ToDictionary(c => c.UniqueID, c =>
                 {
-                    if (!c.DataBind.DataBound || c.DataBind.TableName == "") return "";
+                    if (!c.DataBind.DataBound || c.DataBind.TableName == "") return c.Default;
                     var db = form.DataSources.DBDataSources.Item(c.DataBind.TableName);
                     return r < db.Size ? db.GetValue(c.DataBind.Alias, r) : "";
                 }));
@@ -201,6 +201,7 @@ namespace SAPbouiCOM
             if (UniqueID == "0" || UniqueID == "#") M.SelectRow(RowIndex, true, false);
         }
 
+        internal string Default = "";
         internal BoDataType ValueType => DataBind.DataBound ? DataBind.DataType : BoDataType.dt_SHORT_TEXT;
     }
 

@@ -14,7 +14,7 @@
 //   press <form> <item>       click an item (a button, folder, option button, check box, linked button)
 //   select <form> <item> <row>  select a row of a grid (0 the first) or matrix (1 the first)
 //   choose <form> <item>      open the item's choose-from-list (then select @last 7 <row>, press @last 1)
-//   rclick <form> <item>      right-click an item (or cell)
+//   rclick <form> [<item>]    right-click an item (or cell), or the form itself
 //   answer <button>           the button (1, 2, 3) the next message box is answered with
 //   dump <form>               print every item's value and the rows of grids and matrices
 //   close <form>              close a form as the user does
@@ -112,7 +112,7 @@ namespace SAPbouiCOM
                     case "press": var f = app.Forms.Find(Arg(1)); Host.Press(f, f.Items.Item(Arg(2)), false); break;
                     case "select": Host.SelectRow(app.Forms.Find(Arg(1)), Arg(2), int.Parse(Arg(3), CultureInfo.InvariantCulture)); break;
                     case "choose": Host.Choose(app.Forms.Find(Arg(1)), Arg(2)); break;
-                    case "rclick": Host.RightClick(app.Forms.Find(Arg(1)), Arg(2)); break;
+                    case "rclick": Host.RightClick(app.Forms.Find(Arg(1)), p.Length > 2 ? p[2] : ""); break;
                     case "answer": answer = int.Parse(Arg(1), CultureInfo.InvariantCulture); break;
                     case "dump": Host.Dump(app.Forms.Find(Arg(1))); break;
                     case "close": Host.CloseForm(app, app.Forms.Find(Arg(1)), true); break;
