@@ -31,6 +31,28 @@ Namespace Servizi
             Next Tbl
         End Sub
 
+        ''' <summary>
+        ''' Loads a report file chosen by the user. connessioneDb holds the add-on's database connection settings
+        ''' (Utente, Password, StringaConnessione, IntegratedSecurity): once credentials or a connection string are
+        ''' set, the report's connections are pointed at the connection string, or else at the given server and
+        ''' database; otherwise the report keeps the connection it was saved with.
+        ''' </summary>
+        Public Shared Function LoadReportFromFile(ByVal percorso As String, ByVal connessioneDb As Object, ByVal server As String, ByVal database As String) As ReportDocument
+            If Not IO.File.Exists(percorso) Then
+                Throw New ApplicationException(String.Format("File '{0}' inesistente.", percorso))
+            End If
+            Dim rpt As New ReportDocument
+            rpt.Load(percorso)
+            If connessioneDb.CredenzialiOStringaConnessioneImpostati Then
+                If String.IsNullOrWhiteSpace(connessioneDb.StringaConnessione) Then
+                    SetConnection(rpt, server, database, connessioneDb.IntegratedSecurity, connessioneDb.Utente, connessioneDb.Password)
+                Else
+                    SetConnection(rpt, connessioneDb.StringaConnessione, connessioneDb.IntegratedSecurity, connessioneDb.Utente, connessioneDb.Password)
+                End If
+            End If
+            Return rpt
+        End Function
+
         Public Shared Function GetLastPageNumber(ByVal rpt As ReportDocument) As Integer
             Dim rgc As ReportPageRequestContext = New PageRequestContext()
             Return rpt.FormatEngine.GetLastPageNumber(rgc)
