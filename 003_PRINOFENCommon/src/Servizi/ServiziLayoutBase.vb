@@ -45,8 +45,8 @@ Namespace Servizi
                 Return False
             End If
 
-            ' Tutti is rejected, so the saved layout must be set to a specific visibility.
-            If e.Visibilita = Core.Layout.enVisibilita.Tutti Then
+            ' None is rejected, so the saved layout must be set to a specific visibility.
+            If e.Visibilita = Core.Layout.enVisibilita.None Then
                 _MessaggioValidazione = "Nessuna visibilità impostata."
                 Return False
             End If

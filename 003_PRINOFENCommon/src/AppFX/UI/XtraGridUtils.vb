@@ -60,11 +60,11 @@ Public Class XtraGridUtils
   ''' be called from an STA thread.
   ''' </summary>
   Private Shared Function GetClipboardData() As String
-    Dim o As System.Windows.IDataObject
-    o = System.Windows.Clipboard.GetDataObject()
+    Dim o As System.Windows.Forms.IDataObject
+    o = System.Windows.Forms.Clipboard.GetDataObject()
     If o Is Nothing Then Return ""
-    If o.GetDataPresent(Windows.DataFormats.Text) Then
-      Return CStr(o.GetData(Windows.DataFormats.Text))
+    If o.GetDataPresent(Windows.Forms.DataFormats.Text) Then
+      Return CStr(o.GetData(Windows.Forms.DataFormats.Text))
     Else
       Return ""
     End If

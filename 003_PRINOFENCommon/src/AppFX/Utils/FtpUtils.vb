@@ -20,9 +20,9 @@ Public Class FtpUtils
             ' otherwise it is not verified.
             If retryAttempts > 0 Then
                 client.RetryAttempts = retryAttempts
-                client.UploadFile(localPath, remotePath, FtpExists.Overwrite, False, FtpVerify.Retry)
+                client.UploadFile(localPath, remotePath, FtpRemoteExists.Overwrite, False, FtpVerify.Retry)
             Else
-                client.UploadFile(localPath, remotePath, FtpExists.Overwrite, False)
+                client.UploadFile(localPath, remotePath, FtpRemoteExists.Overwrite, False)
             End If
 
 

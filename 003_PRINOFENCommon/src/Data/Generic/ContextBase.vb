@@ -21,7 +21,7 @@ Public Class ContextBase
         ' An unsupported type throws after the type and connection string fields have already been
         ' assigned.
         Select Case _DbType
-            Case EnDbType.PvPsql11
+            Case EnDbType.PervasiveSql
                 ' 1024 * 512 = 524288.
                 _MaxSqlCommandLength = 1024 * 512
             Case Else

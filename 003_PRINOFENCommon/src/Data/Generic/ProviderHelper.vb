@@ -332,7 +332,7 @@ Public Class ProviderHelper
 
     Public Shared Function BuildConnectionString(dbType As EnDbType, providerType As EnProviderType, versioneDb As String, server As String, nomeDb As String, nomeUtente As String, password As String) As String
         Select Case dbType
-            Case EnDbType.PvPsql11
+            Case EnDbType.PervasiveSql
                 Select Case providerType
                     Case EnProviderType.Odbc
                         Return Pervasive.Odbc.ProviderHelper.BuildConnectionString(versioneDb, server, nomeDb, nomeUtente, password)

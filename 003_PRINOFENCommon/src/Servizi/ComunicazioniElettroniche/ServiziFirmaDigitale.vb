@@ -8,7 +8,6 @@ Imports Org.BouncyCastle.Asn1.Ess
 Imports Org.BouncyCastle.Asn1
 Imports Org.BouncyCastle.Asn1.Cms
 Imports Org.BouncyCastle.Asn1.Pkcs
-Imports Org.BouncyCastle.Crypto
 Imports Org.BouncyCastle.Utilities.IO
 
 Namespace Servizi.ComunicazioniElettroniche
@@ -174,13 +173,13 @@ Namespace Servizi.ComunicazioniElettroniche
                 Dim hashValue() As Byte = sha256.ComputeHash(cert.RawData)
                 ' The same identifier is passed as the digest algorithm to MyAddSigner below, so
                 ' the attribute hash and the signature digest use one algorithm.
-                Dim ecid As Ess.EssCertIDv2 = New Ess.EssCertIDv2(New AlgorithmIdentifier("2.16.840.1.101.3.4.2.1"), hashValue)
+                Dim ecid As Ess.EssCertIDv2 = New Ess.EssCertIDv2(New Org.BouncyCastle.Asn1.X509.AlgorithmIdentifier("2.16.840.1.101.3.4.2.1"), hashValue)
                 Dim sc As Ess.SigningCertificateV2 = New Ess.SigningCertificateV2(New Ess.EssCertIDv2() {ecid})
 
                 Dim signingCertificateV2 As Attribute = New Attribute(PkcsObjectIdentifiers.IdAASigningCertificateV2, New DerSet(sc))
                 Dim v As Asn1EncodableVector = New Asn1EncodableVector()
                 v.Add(New Asn1Encodable() {signingCertificateV2})
-                Dim signedAttributes As AttributeTable = New AttributeTable(v)
+                Dim signedAttributes As Org.BouncyCastle.Asn1.Cms.AttributeTable = New Org.BouncyCastle.Asn1.Cms.AttributeTable(v)
 
                 Dim generator As CryptoUpgNet.NonExportablePK.CmsSignedDataGenWithRsaCsp = New CryptoUpgNet.NonExportablePK.CmsSignedDataGenWithRsaCsp()
 

@@ -464,5 +464,20 @@ Partial Public Class FormLocalizationHelper
     End Sub
 #End Region
 
+#Region "BarItemLink"
+    ''' <summary>
+    ''' Translates the linked item's caption and tooltip; a sub-menu's own links are translated in turn.
+    ''' </summary>
+    Private Shared Sub LocalizzaBarItemLink(link As BarItemLink, dizionario As IDizionario, culture As String)
+        link.Item.Caption = dizionario.GetTraduzione(link.Item.Caption, culture)
+        LocalizzaSuperToolTip(link.Item.SuperTip, dizionario, culture)
+        If TypeOf link.Item Is BarSubItem Then
+            For Each subLink As BarItemLink In CType(link.Item, BarSubItem).ItemLinks
+                LocalizzaBarItemLink(subLink, dizionario, culture)
+            Next
+        End If
+    End Sub
+#End Region
+
 End Class
 End Namespace
