@@ -166,224 +166,224 @@ Namespace Servizi.ComunicazioniElettroniche
 
         <XmlRoot("FatturaElettronica", [Namespace]:=NAMESPACE_FATTURA)>
         Public Class FatturaElettronicaType
-            Public Property FatturaElettronicaHeader As FatturaElettronicaHeaderType
-            <XmlElement("FatturaElettronicaBody")> Public Property FatturaElettronicaBody As FatturaElettronicaBodyType()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property FatturaElettronicaHeader As FatturaElettronicaHeaderType
+            <XmlElement("FatturaElettronicaBody", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property FatturaElettronicaBody As FatturaElettronicaBodyType()
             <XmlAttribute> Public Property versione As String
         End Class
 
         Public Class FatturaElettronicaHeaderType
-            Public Property DatiTrasmissione As DatiTrasmissioneType
-            Public Property CedentePrestatore As CedentePrestatoreType
-            Public Property RappresentanteFiscale As RappresentanteFiscaleType
-            Public Property CessionarioCommittente As CessionarioCommittenteType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiTrasmissione As DatiTrasmissioneType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CedentePrestatore As CedentePrestatoreType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property RappresentanteFiscale As RappresentanteFiscaleType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CessionarioCommittente As CessionarioCommittenteType
         End Class
 
         Public Class DatiTrasmissioneType
-            Public Property FormatoTrasmissione As String
-            Public Property CodiceDestinatario As String
-            Public Property PECDestinatario As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property FormatoTrasmissione As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CodiceDestinatario As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property PECDestinatario As String
         End Class
 
         Public Class IdFiscaleType
-            Public Property IdPaese As String
-            Public Property IdCodice As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property IdPaese As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property IdCodice As String
         End Class
 
         Public Class AnagraficaType
-            <XmlElement("Cognome", GetType(String)), XmlElement("Denominazione", GetType(String)), XmlElement("Nome", GetType(String)), XmlChoiceIdentifier("ItemsElementName")>
+            <XmlElement("Cognome", GetType(String), Form:=Xml.Schema.XmlSchemaForm.Unqualified), XmlElement("Denominazione", GetType(String), Form:=Xml.Schema.XmlSchemaForm.Unqualified), XmlElement("Nome", GetType(String), Form:=Xml.Schema.XmlSchemaForm.Unqualified), XmlChoiceIdentifier("ItemsElementName")>
             Public Property Items As String()
             <XmlElement("ItemsElementName"), XmlIgnore> Public Property ItemsElementName As ItemsChoiceType()
-            Public Property Titolo As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Titolo As String
         End Class
 
         Public Class DatiAnagraficiType
-            Public Property IdFiscaleIVA As IdFiscaleType
-            Public Property CodiceFiscale As String
-            Public Property Anagrafica As AnagraficaType
-            Public Property RegimeFiscale As RegimeFiscaleType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property IdFiscaleIVA As IdFiscaleType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CodiceFiscale As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Anagrafica As AnagraficaType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property RegimeFiscale As RegimeFiscaleType
         End Class
 
         Public Class IndirizzoType
-            Public Property Indirizzo As String
-            Public Property NumeroCivico As String
-            Public Property CAP As String
-            Public Property Comune As String
-            Public Property Provincia As String
-            Public Property Nazione As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Indirizzo As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property NumeroCivico As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CAP As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Comune As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Provincia As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Nazione As String
         End Class
 
         Public Class ContattiType
-            Public Property Telefono As String
-            Public Property Fax As String
-            Public Property Email As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Telefono As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Fax As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Email As String
         End Class
 
         Public Class CedentePrestatoreType
-            Public Property DatiAnagrafici As DatiAnagraficiType
-            Public Property Sede As IndirizzoType
-            Public Property StabileOrganizzazione As IndirizzoType
-            Public Property Contatti As ContattiType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiAnagrafici As DatiAnagraficiType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Sede As IndirizzoType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property StabileOrganizzazione As IndirizzoType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Contatti As ContattiType
         End Class
 
         Public Class RappresentanteFiscaleType
-            Public Property DatiAnagrafici As DatiAnagraficiType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiAnagrafici As DatiAnagraficiType
         End Class
 
         Public Class RappresentanteFiscaleCessionarioType
-            Public Property IdFiscaleIVA As IdFiscaleType
-            <XmlElement("Cognome", GetType(String)), XmlElement("Denominazione", GetType(String)), XmlElement("Nome", GetType(String)), XmlChoiceIdentifier("ItemsElementName")>
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property IdFiscaleIVA As IdFiscaleType
+            <XmlElement("Cognome", GetType(String), Form:=Xml.Schema.XmlSchemaForm.Unqualified), XmlElement("Denominazione", GetType(String), Form:=Xml.Schema.XmlSchemaForm.Unqualified), XmlElement("Nome", GetType(String), Form:=Xml.Schema.XmlSchemaForm.Unqualified), XmlChoiceIdentifier("ItemsElementName")>
             Public Property Items As String()
             <XmlElement("ItemsElementName"), XmlIgnore> Public Property ItemsElementName As ItemsChoiceType1()
         End Class
 
         Public Class CessionarioCommittenteType
-            Public Property DatiAnagrafici As DatiAnagraficiType
-            Public Property Sede As IndirizzoType
-            Public Property StabileOrganizzazione As IndirizzoType
-            Public Property RappresentanteFiscale As RappresentanteFiscaleCessionarioType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiAnagrafici As DatiAnagraficiType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Sede As IndirizzoType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property StabileOrganizzazione As IndirizzoType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property RappresentanteFiscale As RappresentanteFiscaleCessionarioType
         End Class
 
         Public Class FatturaElettronicaBodyType
-            Public Property DatiGenerali As DatiGeneraliType
-            Public Property DatiBeniServizi As DatiBeniServiziType
-            <XmlElement("DatiPagamento")> Public Property DatiPagamento As DatiPagamentoType()
-            <XmlElement("Allegati")> Public Property Allegati As AllegatiType()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiGenerali As DatiGeneraliType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiBeniServizi As DatiBeniServiziType
+            <XmlElement("DatiPagamento", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiPagamento As DatiPagamentoType()
+            <XmlElement("Allegati", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Allegati As AllegatiType()
         End Class
 
         Public Class DatiGeneraliType
-            Public Property DatiGeneraliDocumento As DatiGeneraliDocumentoType
-            <XmlElement("DatiOrdineAcquisto")> Public Property DatiOrdineAcquisto As DatiDocumentiCorrelatiType()
-            <XmlElement("DatiDDT")> Public Property DatiDDT As DatiDDTType()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiGeneraliDocumento As DatiGeneraliDocumentoType
+            <XmlElement("DatiOrdineAcquisto", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiOrdineAcquisto As DatiDocumentiCorrelatiType()
+            <XmlElement("DatiDDT", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiDDT As DatiDDTType()
         End Class
 
         Public Class DatiGeneraliDocumentoType
-            Public Property TipoDocumento As TipoDocumentoType
-            Public Property Divisa As String
-            <XmlElement(DataType:="date")> Public Property Data As Date
-            Public Property Numero As String
-            <XmlElement("DatiRitenuta")> Public Property DatiRitenuta As DatiRitenutaType()
-            Public Property DatiBollo As DatiBolloType
-            <XmlElement("DatiCassaPrevidenziale")> Public Property DatiCassaPrevidenziale As DatiCassaPrevidenzialeType()
-            Public Property ImportoTotaleDocumento As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property TipoDocumento As TipoDocumentoType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Divisa As String
+            <XmlElement(DataType:="date", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Data As Date
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Numero As String
+            <XmlElement("DatiRitenuta", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiRitenuta As DatiRitenutaType()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiBollo As DatiBolloType
+            <XmlElement("DatiCassaPrevidenziale", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiCassaPrevidenziale As DatiCassaPrevidenzialeType()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property ImportoTotaleDocumento As Decimal
             <XmlIgnore> Public Property ImportoTotaleDocumentoSpecified As Boolean
-            <XmlElement("Causale")> Public Property Causale As String()
+            <XmlElement("Causale", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Causale As String()
         End Class
 
         Public Class DatiRitenutaType
-            Public Property TipoRitenuta As String
-            Public Property ImportoRitenuta As Decimal
-            Public Property AliquotaRitenuta As Decimal
-            Public Property CausalePagamento As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property TipoRitenuta As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property ImportoRitenuta As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property AliquotaRitenuta As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CausalePagamento As String
         End Class
 
         Public Class DatiBolloType
-            Public Property BolloVirtuale As String
-            Public Property ImportoBollo As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property BolloVirtuale As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property ImportoBollo As Decimal
             <XmlIgnore> Public Property ImportoBolloSpecified As Boolean
         End Class
 
         Public Class DatiCassaPrevidenzialeType
-            Public Property TipoCassa As TipoCassaType
-            Public Property AlCassa As Decimal
-            Public Property ImportoContributoCassa As Decimal
-            Public Property AliquotaIVA As Decimal
-            Public Property Ritenuta As RitenutaType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property TipoCassa As TipoCassaType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property AlCassa As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property ImportoContributoCassa As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property AliquotaIVA As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Ritenuta As RitenutaType
             <XmlIgnore> Public Property RitenutaSpecified As Boolean
-            Public Property Natura As NaturaType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Natura As NaturaType
             <XmlIgnore> Public Property NaturaSpecified As Boolean
         End Class
 
         Public Class DatiDocumentiCorrelatiType
-            <XmlElement("RiferimentoNumeroLinea")> Public Property RiferimentoNumeroLinea As String()
-            Public Property IdDocumento As String
-            <XmlElement(DataType:="date")> Public Property Data As Date
+            <XmlElement("RiferimentoNumeroLinea", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property RiferimentoNumeroLinea As String()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property IdDocumento As String
+            <XmlElement(DataType:="date", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Data As Date
             <XmlIgnore> Public Property DataSpecified As Boolean
-            Public Property NumItem As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property NumItem As String
         End Class
 
         Public Class DatiDDTType
-            Public Property NumeroDDT As String
-            <XmlElement(DataType:="date")> Public Property DataDDT As Date
-            <XmlElement("RiferimentoNumeroLinea")> Public Property RiferimentoNumeroLinea As String()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property NumeroDDT As String
+            <XmlElement(DataType:="date", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DataDDT As Date
+            <XmlElement("RiferimentoNumeroLinea", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property RiferimentoNumeroLinea As String()
         End Class
 
         Public Class DatiBeniServiziType
-            <XmlElement("DettaglioLinee")> Public Property DettaglioLinee As DettaglioLineeType()
-            <XmlElement("DatiRiepilogo")> Public Property DatiRiepilogo As DatiRiepilogoType()
+            <XmlElement("DettaglioLinee", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DettaglioLinee As DettaglioLineeType()
+            <XmlElement("DatiRiepilogo", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DatiRiepilogo As DatiRiepilogoType()
         End Class
 
         Public Class CodiceArticoloType
-            Public Property CodiceTipo As String
-            Public Property CodiceValore As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CodiceTipo As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CodiceValore As String
         End Class
 
         Public Class ScontoMaggiorazioneType
-            Public Property Tipo As String
-            Public Property Percentuale As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Tipo As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Percentuale As Decimal
             <XmlIgnore> Public Property PercentualeSpecified As Boolean
-            Public Property Importo As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Importo As Decimal
             <XmlIgnore> Public Property ImportoSpecified As Boolean
         End Class
 
         Public Class AltriDatiGestionaliType
-            Public Property TipoDato As String
-            Public Property RiferimentoTesto As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property TipoDato As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property RiferimentoTesto As String
         End Class
 
         Public Class DettaglioLineeType
-            Public Property NumeroLinea As String
-            <XmlElement("CodiceArticolo")> Public Property CodiceArticolo As CodiceArticoloType()
-            Public Property Descrizione As String
-            Public Property Quantita As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property NumeroLinea As String
+            <XmlElement("CodiceArticolo", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CodiceArticolo As CodiceArticoloType()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Descrizione As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Quantita As Decimal
             <XmlIgnore> Public Property QuantitaSpecified As Boolean
-            Public Property UnitaMisura As String
-            <XmlElement(DataType:="date")> Public Property DataInizioPeriodo As Date
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property UnitaMisura As String
+            <XmlElement(DataType:="date", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DataInizioPeriodo As Date
             <XmlIgnore> Public Property DataInizioPeriodoSpecified As Boolean
-            <XmlElement(DataType:="date")> Public Property DataFinePeriodo As Date
+            <XmlElement(DataType:="date", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DataFinePeriodo As Date
             <XmlIgnore> Public Property DataFinePeriodoSpecified As Boolean
-            Public Property PrezzoUnitario As Decimal
-            <XmlElement("ScontoMaggiorazione")> Public Property ScontoMaggiorazione As ScontoMaggiorazioneType()
-            Public Property PrezzoTotale As Decimal
-            Public Property AliquotaIVA As Decimal
-            Public Property Ritenuta As RitenutaType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property PrezzoUnitario As Decimal
+            <XmlElement("ScontoMaggiorazione", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property ScontoMaggiorazione As ScontoMaggiorazioneType()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property PrezzoTotale As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property AliquotaIVA As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Ritenuta As RitenutaType
             <XmlIgnore> Public Property RitenutaSpecified As Boolean
-            Public Property Natura As NaturaType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Natura As NaturaType
             <XmlIgnore> Public Property NaturaSpecified As Boolean
-            <XmlElement("AltriDatiGestionali")> Public Property AltriDatiGestionali As AltriDatiGestionaliType()
+            <XmlElement("AltriDatiGestionali", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property AltriDatiGestionali As AltriDatiGestionaliType()
         End Class
 
         Public Class DatiRiepilogoType
-            Public Property AliquotaIVA As Decimal
-            Public Property Natura As NaturaType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property AliquotaIVA As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Natura As NaturaType
             <XmlIgnore> Public Property NaturaSpecified As Boolean
-            Public Property ImponibileImporto As Decimal
-            Public Property Imposta As Decimal
-            Public Property EsigibilitaIVA As EsigibilitaIVAType
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property ImponibileImporto As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Imposta As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property EsigibilitaIVA As EsigibilitaIVAType
             <XmlIgnore> Public Property EsigibilitaIVASpecified As Boolean
-            Public Property RiferimentoNormativo As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property RiferimentoNormativo As String
         End Class
 
         Public Class DatiPagamentoType
-            Public Property CondizioniPagamento As String
-            <XmlElement("DettaglioPagamento")> Public Property DettaglioPagamento As DettaglioPagamentoType()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CondizioniPagamento As String
+            <XmlElement("DettaglioPagamento", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DettaglioPagamento As DettaglioPagamentoType()
         End Class
 
         Public Class DettaglioPagamentoType
-            Public Property ModalitaPagamento As ModalitaPagamentoType
-            <XmlElement(DataType:="date")> Public Property DataScadenzaPagamento As Date
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property ModalitaPagamento As ModalitaPagamentoType
+            <XmlElement(DataType:="date", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property DataScadenzaPagamento As Date
             <XmlIgnore> Public Property DataScadenzaPagamentoSpecified As Boolean
-            Public Property ImportoPagamento As Decimal
-            Public Property IstitutoFinanziario As String
-            Public Property IBAN As String
-            Public Property ABI As String
-            Public Property CAB As String
-            Public Property BIC As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property ImportoPagamento As Decimal
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property IstitutoFinanziario As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property IBAN As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property ABI As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property CAB As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property BIC As String
         End Class
 
         Public Class AllegatiType
-            Public Property NomeAttachment As String
-            Public Property FormatoAttachment As String
-            <XmlElement(DataType:="base64Binary")> Public Property Attachment As Byte()
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property NomeAttachment As String
+            <XmlElement(Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property FormatoAttachment As String
+            <XmlElement(DataType:="base64Binary", Form:=Xml.Schema.XmlSchemaForm.Unqualified)> Public Property Attachment As Byte()
         End Class
 
     End Class

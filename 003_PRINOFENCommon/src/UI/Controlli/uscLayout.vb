@@ -520,7 +520,7 @@ Public Class uscLayout
                     End If
                 End If
             End If
-        Catch vex As ValidationException
+        Catch vex As System.ComponentModel.DataAnnotations.ValidationException
             ' Validation errors show only their message; other errors show the full exception
             ' text.
             XtraMessageBox.Show(vex.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -699,11 +699,11 @@ Public Class DXLayoutHelperDB
                     lay.CodiceUtenteCreazione = codiceUtente
                     lay.Visibilita = Layout.enVisibilita.Privata
                     ServiziLayout.Salva(lay)
-                Else : Throw New Servizi.ValidationException("Id controllo 2 non corrispondente.")
+                Else : Throw New System.ComponentModel.DataAnnotations.ValidationException("Id controllo 2 non corrispondente.")
                 End If
-            Else : Throw New Servizi.ValidationException("Id controllo 1 non corrispondente.")
+            Else : Throw New System.ComponentModel.DataAnnotations.ValidationException("Id controllo 1 non corrispondente.")
             End If
-        Else : Throw New Servizi.ValidationException("Id form non corrispondente.")
+        Else : Throw New System.ComponentModel.DataAnnotations.ValidationException("Id form non corrispondente.")
         End If
 
     End Sub
