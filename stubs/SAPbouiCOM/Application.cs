@@ -93,9 +93,9 @@ namespace SAPbouiCOM
         static string Where(Form f) => f == null ? "" : f.UniqueID + " (" + f.TypeEx + ")";
 
         /// <summary>Prints the event, then hands it to each handler in turn (one failing does not stop the others).</summary>
-        static bool Deliver(string what, bool before, Delegate d, Func<Delegate, bool, bool> call)
+        static bool Deliver(string what, bool? before, Delegate d, Func<Delegate, bool, bool> call)
         {
-            StandIn.Print("  " + what + (before ? " before" : " after"));
+            StandIn.Print("  " + what + (before == null ? "" : before.Value ? " before" : " after"));
             bool bubble = true;
             foreach (var h in d.GetInvocationList())
             {
@@ -153,7 +153,7 @@ namespace SAPbouiCOM
 
         internal void RaiseApp(BoAppEventTypes type)
         {
-            if (AppEvent != null) Deliver("AppEvent " + type, false, AppEvent, (h, b) => { ((_IApplicationEvents_AppEventEventHandler)h)(type); return b; });
+            if (AppEvent != null) Deliver("AppEvent " + type, null, AppEvent, (h, b) => { ((_IApplicationEvents_AppEventEventHandler)h)(type); return b; });
         }
     }
 

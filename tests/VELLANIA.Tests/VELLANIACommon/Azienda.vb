@@ -32,6 +32,11 @@ Friend Module Azienda
         Uscita = New IO.StringWriter()
         SAPbouiCOM.StandIn.Output = Uscita
         AddOn.Connect("Avvio in corso...", "", "0030002C0030")
+        ' The client lives as long as the process: what earlier tests left open is closed, and every event passes again.
+        For Each f As SAPbouiCOM.Form In AddOn.sboApp.Forms
+            f.Close()
+        Next
+        AddOn.ResetEventFilters()
         Return AddOn.sboApp
     End Function
 

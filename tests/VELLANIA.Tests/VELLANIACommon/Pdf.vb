@@ -19,6 +19,12 @@ Friend Module Pdf
         Return String.Join(vbLf, righe)
     End Function
 
+    Function TestoPagina(pagina As PdfPage) As String
+        Dim righe As New List(Of String)
+        Raccogli(ContentReader.ReadContent(pagina), righe)
+        Return String.Join(vbLf, righe)
+    End Function
+
     Private Sub Raccogli(oggetto As CObject, righe As List(Of String))
         If TypeOf oggetto Is CString Then righe.Add(DirectCast(oggetto, CString).Value)
         If TypeOf oggetto Is CSequence Then
