@@ -53,9 +53,9 @@ namespace SAPbouiCOM
             type = !string.IsNullOrEmpty(type) ? type : el != null ? A(el, "FormType") ?? A(el, "type") ?? "" : "";
             if (app.Forms.List.Any(f => f.UniqueID == uid)) throw new COMException("Form - Already exists (" + uid + ")", -10);
             var form = new Form(app, uid, type) { Modal = modal };
-            app.Forms.List.Add(form);
+            lock (app.Forms.List) app.Forms.List.Add(form);
             try { if (el != null) Apply(form, el); }
-            catch { app.Forms.List.Remove(form); throw; }
+            catch { lock (app.Forms.List) app.Forms.List.Remove(form); throw; }
             if (!string.IsNullOrEmpty(objectType)) form.ObjectType = objectType;
             StandIn.LastForm = form;
             return form;

@@ -55,7 +55,8 @@ namespace SAPbouiCOM
                 ?? throw new InvalidOperationException("no open form " + name);
         }
 
-        public IEnumerator GetEnumerator() => List.ToList().GetEnumerator();
+        /// <summary>The open forms (the add-on may close one from another thread while it walks them).</summary>
+        public IEnumerator GetEnumerator() { lock (List) return List.ToList().GetEnumerator(); }
     }
 
     public class FormCreationParams

@@ -14,7 +14,7 @@ namespace SAPbouiCOM
     internal static class Host
     {
         /// <summary>The choose-from-list a client list form was opened for.</summary>
-        internal sealed class Cfl { public Form Source; public string Item, Col; public int Row; public ChooseFromList List; }
+        internal sealed class Cfl { public Form Source; public string Item, Col; public int Row; public ChooseFromList List; public char[] Kinds; }
 
         static readonly Dictionary<Form, Cfl> lists = new Dictionary<Form, Cfl>();
 
@@ -42,7 +42,8 @@ namespace SAPbouiCOM
             StandIn.Print("  form " + f.UniqueID + " (" + formType + ") opened: " + f.Title);
             if (!app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_FORM_LOAD, BeforeAction = true }))
             {
-                app.Forms.List.Remove(f); f.Closed = true;
+                lock (app.Forms.List) app.Forms.List.Remove(f);
+                f.Closed = true;
                 return null;
             }
             f.Visible = true;
@@ -121,13 +122,14 @@ namespace SAPbouiCOM
             if (byUser && !app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_FORM_CLOSE, BeforeAction = true })) return false;
             if (byUser) app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_FORM_CLOSE, ActionSuccess = true });
             if (f.Closed) return true;
+            // A choose-from-list closed without a choice reports no rows (before its form unloads, as with a choice).
+            if (lists.TryGetValue(f, out var cfl)) { lists.Remove(f); Chosen(app, cfl, null); }
             app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_FORM_UNLOAD, BeforeAction = true });
             if (f.Closed) return true;
-            app.Forms.List.Remove(f);
+            lock (app.Forms.List) app.Forms.List.Remove(f);
             f.Closed = true;
             StandIn.Print("  form " + f.UniqueID + " (" + f.TypeEx + ") closed");
             app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_FORM_UNLOAD, ActionSuccess = true });
-            if (lists.TryGetValue(f, out var cfl)) { lists.Remove(f); Chosen(app, cfl, null); }
             return true;
         }
 
@@ -160,17 +162,19 @@ namespace SAPbouiCOM
             var app = f.App;
             if (lists.TryGetValue(f, out var cfl))
             {
-                var grid = f.Items.Item("7").Specific as Grid;
+                var m = (Matrix)f.Items.Item("7").Specific;
                 DataTable chosen = null;
-                if (uid == "1" && grid.Selected.Count > 0)
+                if (uid == "1" && m.Selected.Count > 0)
                 {
                     chosen = new DataTable(cfl.List.UniqueID);
-                    chosen.Cols.AddRange(grid.DataTable.Cols);
-                    foreach (var r in grid.Selected.OrderBy(r => r)) chosen.Data.Add((object[])grid.DataTable.Data[r].Clone());
+                    for (int i = 0; i < m.Cols.Count; i++)
+                        chosen.Cols.Add(new DataColumn(m.Cols[i].UniqueID, cfl.Kinds[i] == 'I' ? BoFieldsType.ft_Integer : cfl.Kinds[i] == 'N' ? BoFieldsType.ft_Float : cfl.Kinds[i] == 'D' ? BoFieldsType.ft_Date : BoFieldsType.ft_AlphaNumeric, 254));
+                    foreach (var r in m.Selected.OrderBy(r => r)) chosen.Data.Add(chosen.Cols.Select(c => Values.Typed(m.Data[r - 1][c.Name], c.Type)).ToArray());
                 }
+                // The choice reaches the form the list was opened from first; then the list's form unloads.
                 lists.Remove(f);
-                CloseForm(app, f, false);
                 Chosen(app, cfl, chosen);
+                CloseForm(app, f, false);
                 return;
             }
             if (uid == "2") { CloseForm(app, f, true); return; }
@@ -287,30 +291,32 @@ namespace SAPbouiCOM
         // ---- choose-from-lists ----
 
         /// <summary>The user opens an item's (or cell's) choose-from-list: CHOOSE_FROM_LIST before, then the client's list form
-        /// (grid 7 with the object's rows; select rows, then press 1 to choose or 2 to cancel).</summary>
+        /// (matrix 7, a column for each field of the object's table, a row for each record the list's conditions let through;
+        /// FORM_LOAD raised as for the client's other forms). Select rows, then press 1 to choose or 2 to cancel. The list
+        /// form's type: 10001 for business partners (the type the add-on's upgrade records for their list), else 9999.</summary>
         internal static void OpenChooseFromList(Form f, Item it, string cflUid, string col, int row)
         {
             var app = f.App;
             var list = f.ChooseFromLists.Item(cflUid);
             if (!app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_CHOOSE_FROM_LIST, ItemUID = it.UniqueID, ColUID = col, Row = row, BeforeAction = true, ChooseFromListUID = cflUid })) return;
             var table = StandIn.TableOf(list.ObjectType) ?? throw new InvalidOperationException("the stand-in knows no table of object " + list.ObjectType);
-            var lf = FormXml.Create(app, null, null, "9999", null, true);
-            lf.Title = "List of " + table;
-            ((Button)lf.Items.Add("1", BoFormItemTypes.it_BUTTON).Specific).Caption = "Choose";
-            ((Button)lf.Items.Add("2", BoFormItemTypes.it_BUTTON).Specific).Caption = "Cancel";
-            var grid = (Grid)lf.Items.Add("7", BoFormItemTypes.it_GRID).Specific;
-            var dt = lf.DataSources.DataTables.Add("DT");
             var args = new List<object>();
             var where = list.Current.Where(args);
             var t = StandIn.Db.Query("SELECT * FROM \"" + table + "\"" + (where == "" ? "" : " WHERE " + where), args.ToArray());
-            for (int i = 0; i < t.Names.Length; i++)
-                dt.Cols.Add(new DataColumn(t.Names[i], t.Kinds[i] == 'I' ? BoFieldsType.ft_Integer : t.Kinds[i] == 'N' ? BoFieldsType.ft_Float : t.Kinds[i] == 'D' ? BoFieldsType.ft_Date : BoFieldsType.ft_AlphaNumeric, 254));
-            foreach (var r in t.Rows) dt.Data.Add(r.Select((v, i) => Values.Typed(SAPbobsCOM.Db.Typed(v, t.Kinds[i]), dt.Cols[i].Type)).ToArray());
-            grid.DataTable = dt;
-            lists[lf] = new Cfl { Source = f, Item = it.UniqueID, Col = col, Row = row, List = list };
+            var lf = FormXml.Create(app, null, null, list.ObjectType == "2" ? "10001" : "9999", null, true);
+            lf.Title = "List of " + table;
+            ((Button)lf.Items.Add("1", BoFormItemTypes.it_BUTTON).Specific).Caption = "Choose";
+            ((Button)lf.Items.Add("2", BoFormItemTypes.it_BUTTON).Specific).Caption = "Cancel";
+            var m = (Matrix)lf.Items.Add("7", BoFormItemTypes.it_MATRIX).Specific;
+            foreach (var n in t.Names) m.Columns.Add(n, BoFormItemTypes.it_EDIT).Editable = false;
+            foreach (var r in t.Rows) m.Data.Add(t.Names.Select((n, i) => (n, v: Values.Text(SAPbobsCOM.Db.Typed(r[i], t.Kinds[i])))).ToDictionary(x => x.n, x => x.v));
+            lists[lf] = new Cfl { Source = f, Item = it.UniqueID, Col = col, Row = row, List = list, Kinds = t.Kinds };
+            StandIn.Print("  form " + lf.UniqueID + " (" + lf.TypeEx + ") opened: choose-from-list " + cflUid + " of " + table + ", " + t.Rows.Count + " rows");
+            if (!app.RaiseItem(lf, new ItemEvent { EventType = BoEventTypes.et_FORM_LOAD, BeforeAction = true })) { lists.Remove(lf); CloseForm(app, lf, false); return; }
             lf.Visible = true;
             lf.Select();
-            StandIn.Print("  form " + lf.UniqueID + " (9999) opened: choose-from-list " + cflUid + " of " + table + ", " + dt.Data.Count + " rows");
+            app.RaiseItem(lf, new ItemEvent { EventType = BoEventTypes.et_FORM_LOAD, ActionSuccess = true });
+            app.RaiseItem(lf, new ItemEvent { EventType = BoEventTypes.et_FORM_ACTIVATE, ActionSuccess = true });
         }
 
         static void Chosen(Application app, Cfl c, DataTable chosen)

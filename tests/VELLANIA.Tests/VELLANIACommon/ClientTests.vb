@@ -181,6 +181,43 @@ Public Class ClientTests
         Assert.Equal("22.5", m.Rows(1).Columns(m.GetColIndexByUniqueID("Aliquota")).Value)
     End Sub
 
+    ''' <summary>
+    ''' A lookup through ChooseFromListHelper: the list shows the rows its conditions let through, the row chosen reaches
+    ''' the caller, then the list's closing; the helper's own form goes shortly after.
+    ''' </summary>
+    <Fact>
+    Public Sub ChooseFromListHelper_RigaScelta()
+        Azienda.Client()
+        Azienda.Esegui("INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C001', 'Rossi Srl', 'C')")
+        Azienda.Esegui("INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('F001', 'Bianchi Spa', 'S')")
+        Dim eventi As New List(Of String)
+        Dim lista As New ChooseFromListHelper(SAPbobsCOM.BoObjectTypes.oBusinessPartners)
+        AddHandler lista.GetConditions, Sub(cfl As SAPbouiCOM.ChooseFromList)
+                                            Dim condizioni = cfl.GetConditions()
+                                            Dim c = condizioni.Add()
+                                            c.Alias = "CardType"
+                                            c.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL
+                                            c.CondVal = "S"
+                                            cfl.SetConditions(condizioni)
+                                        End Sub
+        AddHandler lista.SelezioneEffettuata, Sub(e As SAPbouiCOM.ChooseFromListEvent) eventi.Add(CStr(e.SelectedObjects.GetValue("CardCode", 0)))
+        AddHandler lista.CflFormClosed, Sub(istanza As ChooseFromListHelper) eventi.Add("chiusa")
+
+        ' As the add-on's start does with the list forms recorded in @BRABENEX_CFLFRMTYPE (10001: business partners).
+        AddOn.AddEventFilter(SAPbouiCOM.BoEventTypes.et_ALL_EVENTS, "10001")
+        lista.Show()
+        Azienda.Sessione("dump @last", "select @last 7 1", "press @last 1")
+
+        Assert.Equal({"F001", "chiusa"}, eventi)
+        Assert.Contains("1 rows", Azienda.Uscita.ToString())
+        Dim aperta = Function() AddOn.sboApp.Forms.Cast(Of SAPbouiCOM.Form).Any(Function(f) f.TypeEx = "BRABENEX_CFLFAKEFORM")
+        For i = 1 To 40
+            If Not aperta() Then Exit For
+            Threading.Thread.Sleep(50)
+        Next
+        Assert.False(aperta())
+    End Sub
+
     ''' <summary>A linked object opened from the add-on: the client's form of the business partner, on its record; no key, no form.</summary>
     <Fact>
     Public Sub OpenBusinessObjectInApplication_FormDelClienteSulRecord()
