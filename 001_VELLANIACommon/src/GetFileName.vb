@@ -25,7 +25,10 @@ Public Class GetFileName
 
     Private ReadOnly _dialog As FileDialog
 
-    Public Sub New(tipo As eFileDialog)
+    ''' <summary>
+    ''' A dialog of that kind; without one (as 004's report settings ask for a report to open), a file to open.
+    ''' </summary>
+    Public Sub New(Optional tipo As eFileDialog = eFileDialog.fdOpen)
         If tipo = eFileDialog.fdOpen OrElse tipo = eFileDialog.OpenDialog Then
             _dialog = New OpenFileDialog()
         Else
