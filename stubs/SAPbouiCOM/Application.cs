@@ -57,8 +57,7 @@ namespace SAPbouiCOM
             {
                 case BoCreatableObjectType.cot_FormCreationParams: return new FormCreationParams();
                 case BoCreatableObjectType.cot_ChooseFromListCreationParams: return new ChooseFromListCreationParams();
-                case BoCreatableObjectType.cot_Conditions: return new Conditions();
-                default: return new MenuCreationParams();
+                default: return new Conditions();
             }
         }
 
@@ -162,8 +161,6 @@ namespace SAPbouiCOM
         readonly List<EventFilter> list = new List<EventFilter>();
         public int Count => list.Count;
         public EventFilter Add(BoEventTypes EventType) { var f = new EventFilter(EventType); list.Add(f); return f; }
-        public EventFilter Item(object Index) => Index is BoEventTypes t ? list.First(f => f.EventType == t) : list[Convert.ToInt32(Index)];
-        public void Remove(BoEventTypes EventType) => list.RemoveAll(f => f.EventType == EventType);
         public void Reset() => list.Clear();
         public IEnumerator GetEnumerator() => list.ToList().GetEnumerator();
 
@@ -182,10 +179,7 @@ namespace SAPbouiCOM
         public BoEventTypes EventType { get; }
         public int Count => types.Count;
         public FormType AddEx(string FormType) { var t = new FormType(FormType); types.Add(t); return t; }
-        public void Add(int FormType) => AddEx(FormType.ToString());
         public void RemoveEx(string FormType) => types.RemoveAll(t => t.StringValue == FormType);
-        public void Clear() => types.Clear();
-        public FormType Item(int Index) => types[Index];
         public IEnumerator GetEnumerator() => types.ToList().GetEnumerator();
     }
 
@@ -199,9 +193,6 @@ namespace SAPbouiCOM
     public class Company
     {
         public string GetConnectionContext(string sCookie) => SAPbobsCOM.StandIn.LoginContext(SAPbobsCOM.StandIn.CompanyDB, SAPbobsCOM.StandIn.UserName);
-        public string Name => SAPbobsCOM.StandIn.CompanyDB;
-        public string DatabaseName => SAPbobsCOM.StandIn.CompanyDB;
-        public string UserName => SAPbobsCOM.StandIn.UserName;
         /// <summary>The installation and system of this stand-in client; a licence issued for a real installation never names them.</summary>
         public string InstallationId => "STAND-IN";
         public string SystemId => "STAND-IN";

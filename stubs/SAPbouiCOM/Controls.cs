@@ -147,8 +147,6 @@ namespace SAPbouiCOM
         public string ChooseFromListUID { get; set; } = "";
         public string ChooseFromListAlias { get; set; } = "";
         public bool IsPassword { get; set; }
-        public bool SuppressZeros { get; set; }
-        public int TabOrder { get; set; }
 
         /// <summary>Opens the edit text's choose-from-list, as the user's click on its picker does.</summary>
         public void ClickPicker() => Host.OpenChooseFromList(Owner.Form, Owner, ChooseFromListUID, "", -1);
@@ -163,7 +161,6 @@ namespace SAPbouiCOM
         /// <summary>The valid value now chosen; Nothing when the value is none of them.</summary>
         public ValidValue Selected => ValidValues.Find(Raw);
         public BoExpandType ExpandType { get; set; }
-        public int TabOrder { get; set; }
 
         public bool Active
         {
@@ -309,7 +306,6 @@ namespace SAPbouiCOM
         public Item Item { get; }
         public BoLinkedObject LinkedObject { get; set; } = BoLinkedObject.lf_None;
         public string LinkedObjectType { get; set; } = "";
-        public string LinkedFormXmlPath { get; set; } = "";
     }
 
     /// <summary>An ActiveX host: no control runs in this client, so Object is Nothing.</summary>

@@ -121,7 +121,6 @@ namespace SAPbouiCOM
         public string TableName { get; }
         public int Size => rows.Count;
         public int Offset { get; set; }
-        public DBDataSourceFields Fields => new DBDataSourceFields(names);
 
         internal int Column(string alias)
         {
@@ -171,13 +170,6 @@ namespace SAPbouiCOM
         }
     }
 
-    public class DBDataSourceFields
-    {
-        readonly string[] names;
-        internal DBDataSourceFields(string[] n) { names = n; }
-        public int Count => names.Length;
-    }
-
     public class DataTables : IEnumerable
     {
         readonly List<DataTable> list = new List<DataTable>();
@@ -199,7 +191,6 @@ namespace SAPbouiCOM
         public string UniqueID { get; }
         public DataColumns Columns { get; }
         public DataRows Rows { get; }
-        public bool IsEmpty => Data.Count == 0;
 
         internal int Col(object c)
         {
@@ -328,8 +319,6 @@ namespace SAPbouiCOM
         readonly DataTable t;
         internal DataRows(DataTable t) { this.t = t; }
         public int Count => t.Data.Count;
-        public int Offset { get; set; }
-
         public void Add(int Count = 1)
         {
             for (int i = 0; i < Count; i++) t.Data.Add(t.Cols.Select(c => Values.Typed("", c.Type)).ToArray());

@@ -29,7 +29,6 @@ namespace SAPbouiCOM
         public string FormUID { get; internal set; } = "";
         public string FormTypeEx { get; internal set; } = "";
         public int FormType => int.TryParse(FormTypeEx, out var t) ? t : 0;
-        public int FormTypeCount { get; internal set; } = 1;
         public int FormMode { get; internal set; }
         public string ItemUID { get; internal set; } = "";
         public string ColUID { get; internal set; } = "";
@@ -40,7 +39,6 @@ namespace SAPbouiCOM
         public bool ItemChanged { get; internal set; }
         public int CharPressed { get; internal set; }
         public BoModifiersEnum Modifiers { get; internal set; }
-        public bool PopUpIndicator { get; internal set; }
         public string ChooseFromListUID { get; internal set; } = "";
         public DataTable SelectedObjects { get; internal set; }
     }

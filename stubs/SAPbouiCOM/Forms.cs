@@ -27,12 +27,6 @@ namespace SAPbouiCOM
 
         public Form ActiveForm => List.LastOrDefault(f => f.Selected) ?? List.LastOrDefault();
 
-        /// <summary>A form of the given type: the Count-th one opened (1 the first).</summary>
-        public Form GetForm(string Type, int Count) =>
-            List.Where(f => f.TypeEx == Type).ElementAtOrDefault(Count - 1) ?? throw new COMException("Form - Invalid Form (" + Type + ")", -7020);
-
-        public Form GetFormByTypeAndCount(int Type, int Count) => GetForm(Type.ToString(), Count);
-
         /// <summary>Builds the form from the XML in XmlData (or an empty one); the other parameters win over the XML.</summary>
         public Form AddEx(FormCreationParams creationPackage)
         {
@@ -40,8 +34,6 @@ namespace SAPbouiCOM
             StandIn.Print("  form " + f.UniqueID + " (" + f.TypeEx + ") made by the add-on");
             return f;
         }
-
-        public Form Add(string FormType, int FormKind = 0, int FormPosition = 0) => AddEx(new FormCreationParams { FormType = FormType });
 
         internal string NewUid() => "F_" + (++counter);
 
@@ -87,11 +79,9 @@ namespace SAPbouiCOM
         public string UniqueID { get; }
         public string TypeEx { get; }
         public int Type => int.TryParse(TypeEx, out var t) ? t : -1;
-        public int TypeCount => App.Forms.List.Where(f => f.TypeEx == TypeEx).ToList().IndexOf(this) + 1;
         public string ObjectType { get; internal set; } = "";
         /// <summary>Where the key sits in the ObjectKey of its FormDataEvents (e.g. DocumentParams/DocEntry), and its field.</summary>
         internal string KeyPath = "", KeyField = "";
-        public string BusinessObject => ObjectType;
         public Items Items { get; }
         public DataSources DataSources { get; }
         public FormSettings Settings { get; } = new FormSettings();
@@ -106,10 +96,9 @@ namespace SAPbouiCOM
         public int ClientHeight { get => Height - 39; set => Height = value + 39; }
         public bool Visible { get; set; }
         public bool Selected { get; internal set; }
-        public bool Modal { get; internal set; }
+        internal bool Modal;
         public string DefButton { get; set; } = "";
         public int SupportedModes { get; set; } = 15;
-        public BoAutoFormMode AutoManaged { get; set; }
         public BoFormStateEnum State { get; set; } = BoFormStateEnum.fs_Restore;
         internal bool Frozen;
 
@@ -129,9 +118,6 @@ namespace SAPbouiCOM
         }
 
         public void Freeze(bool newVal) => Frozen = newVal;
-        public void Refresh() { }
-        public void Update() { }
-        public void Resize(int lWidth, int lHeight) { Width += lWidth; Height += lHeight; }
         public void EnableFormatSearch() { }
         public void EnableMenu(string MenuUID, bool EnableFlag) { if (EnableFlag) DisabledMenus.Remove(MenuUID); else DisabledMenus.Add(MenuUID); }
 
@@ -151,7 +137,6 @@ namespace SAPbouiCOM
     {
         public bool Enabled { get; set; } = true;
         public string MatrixUID { get; set; } = "";
-        public bool EnableRowFormat { get; set; }
     }
 
     public class DataBrowser
@@ -230,8 +215,6 @@ namespace SAPbouiCOM
 
         /// <summary>A click as the user's: the client's events, and what the control does with it.</summary>
         public void Click(BoCellClickType ClickType = BoCellClickType.ct_Regular) => Host.Press(Form, this, ClickType == BoCellClickType.ct_Double);
-
-        public void SetAutoManagedAttribute(int Attribute, int AfectedModes, int Value) { }
 
         internal void AfterEvent(ItemEvent e) => (Specific as Controls.IRaises)?.After(e);
     }

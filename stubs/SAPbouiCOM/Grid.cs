@@ -176,19 +176,16 @@ namespace SAPbouiCOM
         public string Caption { get; set; }
         public bool Sortable { get; set; }
         public void Click(BoCellClickType ClickType = BoCellClickType.ct_Regular, int ModifiersFlag = 0) { }
-        public void Sort(int SortType) { }
     }
 
     public class ColumnSetting
     {
         public BoColumnSumType SumType { get; set; }
-        public string SumValue { get; set; } = "";
     }
 
     public class RowHeaders
     {
         public int Width { get; set; } = 20;
-        public string TitleObject { get; set; } = "";
     }
 
     public class CommonSetting
@@ -196,10 +193,7 @@ namespace SAPbouiCOM
         public int FixedColumnsCount { get; set; }
         public void SetCellFontColor(int Row, int Column, int Color) { }
         public void SetRowBackColor(int Row, int Color) { }
-        public void SetRowFontColor(int Row, int Color) { }
-        public void SetCellBackColor(int Row, int Column, int Color) { }
         public void SetCellEditable(int Row, int Column, bool Editable) { }
-        public void SetRowEditable(int Row, bool Editable) { }
     }
 
     public class GridRows
@@ -212,8 +206,6 @@ namespace SAPbouiCOM
         public bool IsSelected(int RowIndex) => g.Selected.Contains(RowIndex);
         public void ExpandAll() { }
         public void CollapseAll() { }
-        public void Expand(int RowIndex) { }
-        public void Collapse(int RowIndex) { }
     }
 
     public class SelectedRows

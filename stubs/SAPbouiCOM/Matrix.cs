@@ -169,7 +169,6 @@ namespace SAPbouiCOM
             DataBind = new DataBind(m.Item.Form);
             TitleObject = new TitleObject(uid);
             Cells = new Cells(this);
-            if (type == BoFormItemTypes.it_LINKED_BUTTON) ExtendedObject = new LinkedButton(null);
         }
 
         public string UniqueID { get; }
@@ -179,7 +178,6 @@ namespace SAPbouiCOM
         public Cells Cells { get; }
         public ValidValues ValidValues { get; } = new ValidValues();
         public ColumnSetting ColumnSetting { get; } = new ColumnSetting();
-        public object ExtendedObject { get; }
         public string Description { get; set; } = "";
         public bool Visible { get; set; } = true;
         public bool Editable { get; set; } = true;
@@ -195,11 +193,6 @@ namespace SAPbouiCOM
         public int BackColor { get; set; } = -1;
         public int TextStyle { get; set; }
         public bool AffectsFormMode { get; set; } = true;
-
-        public void Click(int RowIndex = 1, bool DoubleClick = false, int Modifiers = 0)
-        {
-            if (UniqueID == "0" || UniqueID == "#") M.SelectRow(RowIndex, true, false);
-        }
 
         internal string Default = "";
         internal BoDataType ValueType => DataBind.DataBound ? DataBind.DataType : BoDataType.dt_SHORT_TEXT;

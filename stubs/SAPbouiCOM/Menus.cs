@@ -42,13 +42,6 @@ namespace SAPbouiCOM
             return m;
         }
 
-        public MenuItem AddEx(MenuCreationParams oCreationPackage)
-        {
-            var m = Add(oCreationPackage.UniqueID, oCreationPackage.String, oCreationPackage.Type, oCreationPackage.Position < 0 ? List.Count : oCreationPackage.Position);
-            m.Enabled = oCreationPackage.Enabled; m.Image = oCreationPackage.Image;
-            return m;
-        }
-
         /// <summary>Removes the menu (and what is under it) wherever it is below this one.</summary>
         public void RemoveEx(string MenuUID)
         {
@@ -57,7 +50,6 @@ namespace SAPbouiCOM
             throw new COMException("Menu - Not found (" + MenuUID + ")", -7030);
         }
 
-        public void Remove(MenuItem oMenuItem) => RemoveEx(oMenuItem.UID);
         public IEnumerator GetEnumerator() => List.ToList().GetEnumerator();
     }
 
@@ -68,22 +60,9 @@ namespace SAPbouiCOM
         public string String { get; set; }
         public BoMenuType Type { get; }
         public bool Enabled { get; set; } = true;
-        public bool Checked { get; set; }
         public string Image { get; set; } = "";
         public Menus SubMenus { get; }
         /// <summary>The client's form this client menu opens ("" for the add-on's menus and the client's commands).</summary>
         internal string OpensForm = "";
-        public void Activate() => StandIn.Application.ActivateMenuItem(UID);
-    }
-
-    public class MenuCreationParams
-    {
-        public string UniqueID { get; set; } = "";
-        public string String { get; set; } = "";
-        public BoMenuType Type { get; set; } = BoMenuType.mt_STRING;
-        public int Position { get; set; } = -1;
-        public bool Enabled { get; set; } = true;
-        public bool Checked { get; set; }
-        public string Image { get; set; } = "";
     }
 }

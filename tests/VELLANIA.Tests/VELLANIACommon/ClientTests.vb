@@ -230,7 +230,7 @@ Public Class ClientTests
 
         AddOn.OpenBusinessObjectInApplication("C001", SAPbouiCOM.BoLinkedObject.lf_BusinessPartner)
 
-        Dim bp = AddOn.sboApp.Forms.GetForm("134", 1)
+        Dim bp = AddOn.sboApp.Forms.Cast(Of SAPbouiCOM.Form).Single(Function(f) f.TypeEx = "134")
         Assert.Equal(aperti + 1, AddOn.sboApp.Forms.Count)
         Assert.Equal("Rossi Srl", DirectCast(bp.Items.Item("7").Specific, SAPbouiCOM.EditText).Value)
         Assert.Equal(SAPbouiCOM.BoFormMode.fm_OK_MODE, bp.Mode)
