@@ -67,9 +67,11 @@ Public Class ClientTests
     <Fact>
     Public Sub Connect_LoginRifiutato_ErroreConDescrizioneECodice()
         Azienda.Client()
+        Dim precedente = SAPbobsCOM.StandIn.CompanyDB
         SAPbobsCOM.StandIn.CompanyDB = ""
 
         Dim ex = Assert.Throws(Of ApplicationException)(Sub() AddOn.Connect("Connessione...", "", "0030002C0030002C0053"))
+        SAPbobsCOM.StandIn.CompanyDB = precedente
 
         Assert.Equal("Errore nel metodo 'Connect': Errore in 'SetCompany': Company database not specified(-111)", ex.Message)
     End Sub
