@@ -3,6 +3,7 @@ Public Module EnumTipoDataIVAExtensions
     ''' The codes "P" and "V" must stay in step with CodiceToEnum so a stored code maps back to the
     ''' same value.
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Public Function GetCodice(value As EnumTipoDataIVA) As String
         Select Case value
             Case EnumTipoDataIVA.DataRegistrazione : Return "P"
@@ -11,6 +12,7 @@ Public Module EnumTipoDataIVAExtensions
         End Select
     End Function
 
+    <Runtime.CompilerServices.Extension>
     Public Function GetDescrizione(value As EnumTipoDataIVA) As String
         Select Case value
             Case EnumTipoDataIVA.DataRegistrazione : Return "Data di registrazione"
@@ -23,6 +25,7 @@ Public Module EnumTipoDataIVAExtensions
     ''' The result depends on codice alone, which is matched case-sensitively. value is read only to
     ''' build the error message.
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Public Function CodiceToEnum(value As EnumTipoDataIVA, codice As String) As EnumTipoDataIVA
         Select Case codice
             Case "P" : Return EnumTipoDataIVA.DataRegistrazione

@@ -573,7 +573,7 @@ Public Class ServiziLiquidazioneIva
     ''' opposite its source. Debito 100 and credito 250 give debito 150, credito 0. Debito 250
     ''' and credito 100 give debito 0, credito 150. Equal values leave both at zero.
     ''' </summary>
-    Private Shared Sub SetDebitoCredito(ByRef debito As Decimal, ByRef credito As Decimal, doSwap As Boolean)
+    Friend Shared Sub SetDebitoCredito(ByRef debito As Decimal, ByRef credito As Decimal, doSwap As Boolean)
         Dim diff As Decimal = credito - debito
         Dim modulo As Decimal = Math.Abs(diff)
         If diff > 0 Then

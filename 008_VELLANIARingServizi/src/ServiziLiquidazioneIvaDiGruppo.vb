@@ -38,7 +38,7 @@ Public Class ServiziLiquidazioneIvaDiGruppo
         ' Sequence, company and total checks run only on creation. The parent-company check above
         ' always runs.
         If crea Then
-            If Not ServiziStampeFiscali.ValidaModalitaIvaPeriodoConModalitaIvaParametrizzazione(ServiziStampeFiscali.GetPeriodo(liqIvaGrp.Periodo), messaggioValidazione) Then
+            If Not ServiziStampeFiscali.ValidaTipoPeriodoConTipoPeriodoParametrizzazione(ServiziStampeFiscali.GetPeriodo(liqIvaGrp.Periodo), messaggioValidazione) Then
                 Return False
             End If
             If Not ValidaProgressivo(liqIvaGrp.Periodo, liqIvaGrp.Anno, messaggioValidazione) Then
@@ -84,7 +84,7 @@ Public Class ServiziLiquidazioneIvaDiGruppo
 
         ' An annual period must directly follow the last settlement printed in its own year, not
         ' the absolute last one.
-        If ServiziStampeFiscali.GetPeriodo(codicePeriodoInStampa).ModalitaIva = EnumModalitaIVA.Annuale Then
+        If ServiziStampeFiscali.GetPeriodo(codicePeriodoInStampa).TipoPeriodo = EnumModalitaIVA.Annuale Then
             Dim ultimaLiqIvaGrpInAnno = GetLastByAnno(annoInStampa)
             If TypeOf ultimaLiqIvaGrpInAnno Is LiquidazioneIvaDiGruppoSconosciuta Then
                 messaggioValidazione = "Per l'anno in questione non è stato stampato nessun periodo precedente."
@@ -167,7 +167,7 @@ Public Class ServiziLiquidazioneIvaDiGruppo
 
         ' Annual settlements can always be deleted. Intermediate ones only when they are the
         ' absolute last, so the sequence stays unbroken.
-        If ServiziStampeFiscali.GetPeriodo(e.Periodo).ModalitaIva = EnumModalitaIVA.Annuale Then
+        If ServiziStampeFiscali.GetPeriodo(e.Periodo).TipoPeriodo = EnumModalitaIVA.Annuale Then
             Return True
         End If
 
@@ -228,7 +228,7 @@ Public Class ServiziLiquidazioneIvaDiGruppo
         Dim periodo As PeriodoIva = ServiziStampeFiscali.GetPeriodo(codicePeriodo)
         Dim dataInizialePeriodoStampa As DateTime = ServiziStampeFiscali.GetDataInizialePeriodoByAnno(codicePeriodo, anno)
 
-        If periodo.ModalitaIva = EnumModalitaIVA.Annuale Then
+        If periodo.TipoPeriodo = EnumModalitaIVA.Annuale Then
             Dim codicePrimoPeriodo = ServiziStampeFiscali.GetPrimoPeriodo(Context.RingParams.LiquidazioneIVA.Modalita).CodPeriodo
             Dim primaLiquidazioneIvaDiGruppo As LiquidazioneIvaDiGruppo = GetByKey(anno, codicePrimoPeriodo)
             ' If the year's first period has no group settlement, the previous-year credit comes
@@ -292,7 +292,7 @@ Public Class ServiziLiquidazioneIvaDiGruppo
         FillCreditiPrecedenti(liqIvaGrp)
         ' Credits are filled first. Annual and intermediate periods gather company amounts
         ' differently.
-        If ServiziStampeFiscali.GetPeriodo(periodo).ModalitaIva = EnumModalitaIVA.Annuale Then
+        If ServiziStampeFiscali.GetPeriodo(periodo).TipoPeriodo = EnumModalitaIVA.Annuale Then
             FillLiquidazioneAnnuale(liqIvaGrp)
         Else
             FillLiquidazione(liqIvaGrp)
@@ -311,7 +311,7 @@ Public Class ServiziLiquidazioneIvaDiGruppo
     'Ultima pagina in ordine di anno e periodo che debba essere calcolata, la cui liquidazione debba cioè essere modificabile/eliminabile
     Public Shared Function IsUltimaPaginaModificabile(liqIvaGrp As LiquidazioneIvaDiGruppo) As Boolean
         ' Annual settlements are never treated as the last modifiable page.
-        If ServiziStampeFiscali.GetPeriodo(liqIvaGrp.Periodo).ModalitaIva = EnumModalitaIVA.Annuale Then
+        If ServiziStampeFiscali.GetPeriodo(liqIvaGrp.Periodo).TipoPeriodo = EnumModalitaIVA.Annuale Then
             Return False
         End If
 
@@ -342,7 +342,7 @@ Public Class ServiziLiquidazioneIvaDiGruppo
     End Sub
 
     Private Shared Function GetPaginaIniziale(dataInizialePeriodoStampa As DateTime, codicePeriodo As String) As Integer
-        Dim periodo As EnumModalitaIVA = ServiziStampeFiscali.GetPeriodo(codicePeriodo).ModalitaIva
+        Dim periodo As EnumModalitaIVA = ServiziStampeFiscali.GetPeriodo(codicePeriodo).TipoPeriodo
 
         ' Non-annual periods starting in January restart numbering at page 1. Annual periods never
         ' restart, even when their start date falls in January.
@@ -407,7 +407,7 @@ Public Class ServiziLiquidazioneIvaDiGruppo
             connection.LoginAsync().GetAwaiter().GetResult()
             Try
                 Dim companyServiceClient As New ServiceLayerClient.Clients.CompanyServiceClient(connection)
-                Dim companyInfo As ServiceLayerClient.Models.CompanyInfo = companyServiceClient.GetCompanyInfoAsync().GetAwaiter().GetResult()
+                Dim companyInfo As ServiceLayerClient.Models.CompanyService.CompanyInfoResponse = companyServiceClient.GetCompanyInfoAsync().GetAwaiter().GetResult()
                 socLiqGrp.RagioneSociale = companyInfo.CompanyName
 
                 'Controllo che la società controllata sia stata configurata come tale nella relativa parametrizzazione.
@@ -449,7 +449,7 @@ Public Class ServiziLiquidazioneIvaDiGruppo
         Dim liquidazioniDiGruppoAnno As IList(Of LiquidazioneIvaDiGruppo) = GetByAnno(liqIvaGrp.Anno)
 
         'Solo liquidazioni intermedie
-        Dim listaLiquidazioniPeriodiIntermedi As List(Of LiquidazioneIvaDiGruppo) = liquidazioniDiGruppoAnno.Where(Function(l) Not ServiziStampeFiscali.GetPeriodo(l.Periodo).ModalitaIva = EnumModalitaIVA.Annuale).ToList()
+        Dim listaLiquidazioniPeriodiIntermedi As List(Of LiquidazioneIvaDiGruppo) = liquidazioniDiGruppoAnno.Where(Function(l) Not ServiziStampeFiscali.GetPeriodo(l.Periodo).TipoPeriodo = EnumModalitaIVA.Annuale).ToList()
 
         For Each p In listaLiquidazioniPeriodiIntermedi
             For Each soc In p.ElencoSocieta

@@ -2,9 +2,9 @@
 ''' Holds the fixed table of monthly, quarterly and yearly VAT periods and derives their dates,
 ''' order, sequence and predecessor.
 ''' </summary>
-Friend Class ServiziStampeFiscali
+Public Class ServiziStampeFiscali
 
-    Friend Const MESE_INIZIO_DICHIARAZIONE_IVA As Integer = 1
+    Public Const MESE_INIZIO_DICHIARAZIONE_IVA As Integer = 1
     ''' <summary>
     ''' Filled once by the shared constructor; every lookup below reads this list in insertion
     ''' order.
@@ -41,13 +41,13 @@ Friend Class ServiziStampeFiscali
         Return ElencoPeriodi.Where(Function(Lst) modalita.Contains(Lst.TipoPeriodo))
     End Function
 
-    Friend Shared Function GetPeriodo(codPeriodo As String) As BO.PeriodoIva
+    Public Shared Function GetPeriodo(codPeriodo As String) As BO.PeriodoIva
         ' An unknown code throws InvalidOperationException from First rather than returning
         ' Nothing.
         Return ElencoPeriodi.Where(Function(Lst) Lst.CodPeriodo = codPeriodo).First()
     End Function
 
-    Friend Shared Function GetPeriodoByMese(mese As Integer) As BO.PeriodoIva
+    Public Shared Function GetPeriodoByMese(mese As Integer) As BO.PeriodoIva
         ' A month outside 1 to 12 throws, because no monthly period matches.
         Return GetPeriodi(BO.EnumModalitaIVA.Mensile).Where(Function(Periodo) Periodo.MeseInizio = mese).Select(Function(Periodo) Periodo).First()
     End Function
@@ -193,7 +193,7 @@ Friend Class ServiziStampeFiscali
         Dim param As SAPbobsCOM.PeriodCategoryParamsCollection
         Dim p As SAPbobsCOM.PeriodCategory
 
-        service = mdlMain.Company.GetCompanyService()
+        service = Context.Company.GetCompanyService()
         dataInizio = GetDataInizialePeriodoByAnno(periodo, anno)
         p = service.GetDataInterface(SAPbobsCOM.CompanyServiceDataInterfaces.csdiPeriodCategory)
         param = service.GetPeriods()
@@ -225,7 +225,7 @@ Friend Class ServiziStampeFiscali
         Return Common.Context.B1Params.B1AppVersion >= 930200
     End Function
 
-    Friend Shared Function GetPrimoPeriodo(modalitaIVA As BO.EnumModalitaIVA) As BO.PeriodoIva
+    Public Shared Function GetPrimoPeriodo(modalitaIVA As BO.EnumModalitaIVA) As BO.PeriodoIva
         Dim periodi As IEnumerable(Of BO.PeriodoIva)
         periodi = GetPeriodi(modalitaIVA)
         ' Gives M01, T01 or AAA, whichever belongs to the mode.
@@ -233,9 +233,20 @@ Friend Class ServiziStampeFiscali
     End Function
 
     ''' <summary>
+    ''' A period must be of the VAT mode the settings give (monthly or quarterly); the year is always
+    ''' allowed. On failure messaggioValidazione says why.
+    ''' </summary>
+    Public Shared Function ValidaTipoPeriodoConTipoPeriodoParametrizzazione(periodo As BO.PeriodoIva, ByRef messaggioValidazione As String) As Boolean
+        Dim modalita As BO.EnumModalitaIVA = Context.RingParams.LiquidazioneIVA.Modalita
+        If periodo.TipoPeriodo = BO.EnumModalitaIVA.Annuale OrElse periodo.TipoPeriodo = modalita Then Return True
+        messaggioValidazione = String.Format("Il periodo {0} non corrisponde alla modalità IVA impostata nella parametrizzazione ({1}).", periodo.DesPeriodo, modalita)
+        Return False
+    End Function
+
+    ''' <summary>
     ''' Test di debug
     ''' </summary>
-    Friend Shared Sub Test()
+    Public Shared Sub Test()
 
     End Sub
 
