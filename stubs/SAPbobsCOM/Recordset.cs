@@ -44,11 +44,8 @@ namespace SAPbobsCOM
         public Fields Fields => new Fields(Enumerable.Range(0, table.Names.Length).Select(k => RowField(k)).ToList());
         internal object[] Current => pos < table.Rows.Count ? table.Rows[pos] : null;
 
-        Field RowField(int k)
-        {
-            var row = Current;
-            return new Field(table.Names[k], table.Kinds[k], () => row?[k], v => { if (row != null) row[k] = v; });
-        }
+        // A field reads the current row whenever it is read, so a Fields taken once follows MoveNext, as the host's does.
+        Field RowField(int k) => new Field(table.Names[k], table.Kinds[k], () => Current?[k], v => { var row = Current; if (row != null) row[k] = v; });
 
         /// <summary>The rows as the data API's XML: Recordset/Rows/Row/Fields/Field with Alias and Value (dates yyyyMMdd, numbers with '.').</summary>
         public string GetFixedXML(RecordsetXMLModeEnum Mode)

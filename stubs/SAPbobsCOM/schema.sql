@@ -94,25 +94,42 @@ CREATE TABLE OUPT (AbsId nvarchar PRIMARY KEY, Name nvarchar, ParentID nvarchar,
 CREATE TABLE UPT1 (PermId nvarchar, LineNum int, FormType nvarchar);
 
 -- The host's views of all marketing documents and of all payments (made before their tables, which SQLite allows).
-CREATE VIEW B1_MarketingDocumentsView AS SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OINV
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORIN
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ODLN
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORDN
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORDR
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OQUT
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OPCH
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORPC
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OPDN
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORPD
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OPOR
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ODPI
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ODPO
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OCPI
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OCPV
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OCSI
-  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OCSV;
+CREATE VIEW B1_MarketingDocumentsView AS SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OINV
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM ORIN
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM ODLN
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM ORDN
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM ORDR
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OQUT
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OPCH
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM ORPC
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OPDN
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM ORPD
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OPOR
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM ODPI
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM ODPO
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OCPI
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OCPV
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OCSI
+  UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OCSV;
 CREATE VIEW B1_PaymentsView AS SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM ORCT
   UNION ALL SELECT DocEntry, ObjType, DocNum, CardCode, CardName FROM OVPM;
+
+-- The host's view of VAT: one row for each VAT line of a journal entry (a document's posting or a manual entry), with
+-- its VAT group's kind and the document's number and partner. The deductible VAT leaves out the group's non-deductible
+-- percentage.
+CREATE VIEW B1_VatView AS SELECT J.TransId AS AbsEntry, J.TransType AS SrcObjType, COALESCE(J.CreatedBy, J.TransId) AS SrcObjAbs,
+  COALESCE(M.DocNum, J.Number) AS DocNum, L.VatGroup AS Code, G.Name, COALESCE(L.VatRate, G.Rate) AS VatPercent, G.Category,
+  G.IsEC, G.AcqstnRvrs AS IsAcq, G.SplitPaymt AS IsSplitPay, L.DebCred AS CrditDebit, L.BaseSum,
+  COALESCE(L.Debit, 0) + COALESCE(L.Credit, 0) AS VatSum,
+  (COALESCE(L.Debit, 0) + COALESCE(L.Credit, 0)) * (100 - COALESCE(G.NonDedct, 0)) / 100 AS DeductSum,
+  COALESCE(L.EquVatSum, 0) AS EqSum, 0 AS BaseSumFc, COALESCE(L.FCDebit, 0) + COALESCE(L.FCCredit, 0) AS VatSumFc,
+  COALESCE(L.FCCurrency, (SELECT MainCurncy FROM OADM)) AS DocCur, COALESCE(J.DocSeries, J.Series) AS Series,
+  COALESCE(M.CANCELED, 'N') AS CANCELED, M.CardName, C.LicTradNum, C.AddID, M.NumAtCard, J.RefDate AS DocDate, J.TaxDate,
+  J.VatDate, COALESCE(J.DeferedTax, 'N') AS Isdeferred
+  FROM JDT1 L JOIN OJDT J ON J.TransId = L.TransId JOIN OVTG G ON G.Code = L.VatGroup
+  LEFT JOIN B1_MarketingDocumentsView M ON M.ObjType = J.TransType AND M.DocEntry = J.CreatedBy
+  LEFT JOIN OCRD C ON C.CardCode = M.CardCode
+  WHERE L.VatLine = 'Y';
 
 -- What the stand-in's SQL dialect bridge maps the catalogue, msdb and procedures to (see Dialect.cs).
 CREATE TABLE SBO_PROCEDURES (Name nvarchar PRIMARY KEY, Params nvarchar, Body nvarchar);
