@@ -118,4 +118,27 @@ Public Class StampeFiscaliTests
         Assert.Equal(Pdf.Apri(stampa).PageCount, progressivo.PaginaFinale)
     End Sub
 
+    ''' <summary>
+    ''' J67: a reverse-charge purchase register (type "Y") prints only the reverse-charge rows of its series, with their
+    ''' amounts negated; the ordinary purchase of the same series stays out.
+    ''' </summary>
+    <Fact>
+    Public Sub RegistroIva_ReverseChargeAcquisti()
+        Azienda.Esegui("INSERT INTO OVTG (Code, Name, Rate, Category, Inactive, IsEC, AcqstnRvrs, SplitPaymt, NonDedct) VALUES ('RC22', 'RC', 22, 'I', 'N', 'N', 'Y', 'N', 0)")
+        DocumentiIva.Fattura(BoObjectTypes.oPurchaseInvoices, "F002", 2, Gennaio, 100, "RC22", 22)
+        Azienda.Esegui("INSERT INTO ""@BRABENEX_REGIVADEF"" (""Code"", ""Name"", ""U_Report"", ""U_UltPagPrec"", ""U_Tipo"", ""U_CatRevChargeLiqIva"", ""U_Obsoleto"") " &
+                       "VALUES ('RCA', 'Reverse charge acquisti', '', 0, 'Y', 'U', 'N')")
+        Azienda.Esegui("INSERT INTO ""@BRABENEX_REGIVASERIE"" (""Code"", ""LineId"", ""U_Serie"", ""U_SelRevCharge"") VALUES ('RCA', 1, 2, 'N')")
+
+        Dim stampa = ServiziRegistriIva.StampaInPdf(ServiziRegistroIvaDefinizione.GetByKey("RCA"), Common.AddOn.GetAdminInfo(), 2024,
+                                                    ServiziStampeFiscali.GetPeriodo("M01"), False, EnumTipoDataIVA.DataRegistrazione)
+
+        Dim testo = Pdf.Testo(Pdf.Apri(stampa))
+        Assert.Contains("ISACQ", testo)
+        Assert.DoesNotContain("STD", testo)
+        Assert.Contains("Ragione F002", testo)
+        Assert.Contains("-100", testo)
+        Assert.DoesNotContain("Ragione F001", testo)
+    End Sub
+
 End Class
