@@ -2,8 +2,7 @@ Imports System.Data.SqlClient
 Imports SAPbobsCOM
 Imports VELLANIA.Common
 Imports VELLANIA.Ring.BO
-Imports VELLANIA.Ring.DAL.DLU
-Imports VELLANIA.Common.IBException
+Imports VELLANIA.Common.Eccezioni
 Imports VELLANIA.ServiceLayerClient.Connection
 Imports VELLANIA.Ring.DAL
 Imports VELLANIA.Ring.DAL.SL
