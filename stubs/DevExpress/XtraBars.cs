@@ -339,10 +339,11 @@ namespace DevExpress.XtraTab
     }
     public delegate void TabPageChangedEventHandler(object sender, TabPageChangedEventArgs e);
 
-    /// <summary>Shows the selected page and hides the others.</summary>
+    /// <summary>Shows the selected page and hides the others; between BeginInit and EndInit a change of page raises no event.</summary>
     public class XtraTabControl : Control, ISupportInitialize
     {
         private XtraTabPage selected;
+        private bool initializing;
         public XtraTabControl() { TabPages = new XtraTabPageCollection(this); }
         public XtraTabPageCollection TabPages { get; }
         public XtraTabPage SelectedTabPage
@@ -353,12 +354,12 @@ namespace DevExpress.XtraTab
                 if (selected == value) return;
                 var prev = selected; selected = value;
                 foreach (var p in TabPages) p.Visible = p == value;
-                SelectedPageChanged?.Invoke(this, new TabPageChangedEventArgs(prev, value));
+                if (!initializing) SelectedPageChanged?.Invoke(this, new TabPageChangedEventArgs(prev, value));
             }
         }
         public int SelectedTabPageIndex { get => TabPages.IndexOf(selected); set => SelectedTabPage = TabPages[value]; }
         public event TabPageChangedEventHandler SelectedPageChanged;
-        public void BeginInit() { }
-        public void EndInit() { }
+        public void BeginInit() => initializing = true;
+        public void EndInit() => initializing = false;
     }
 }

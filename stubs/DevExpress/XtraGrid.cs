@@ -281,7 +281,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public void SaveLayoutToXml(string xmlFile) => SaveLayoutToXml(xmlFile, OptionsLayoutBase.FullLayout);
         public void SaveLayoutToXml(string xmlFile, OptionsLayoutBase options) => WriteLayout().Save(xmlFile);
         public void RestoreLayoutFromXml(string xmlFile) => RestoreLayoutFromXml(xmlFile, OptionsLayoutBase.FullLayout);
-        public void RestoreLayoutFromXml(string xmlFile, OptionsLayoutBase options) => ReadLayout(XDocument.Load(xmlFile));
+        public void RestoreLayoutFromXml(string xmlFile, OptionsLayoutBase options) { using (var s = File.OpenRead(xmlFile)) ReadLayout(XDocument.Load(s)); }
         public void SaveLayoutToStream(Stream stream) => SaveLayoutToStream(stream, OptionsLayoutBase.FullLayout);
         public void SaveLayoutToStream(Stream stream, OptionsLayoutBase options) => WriteLayout().Save(stream);
         public void RestoreLayoutFromStream(Stream stream) => RestoreLayoutFromStream(stream, OptionsLayoutBase.FullLayout);
