@@ -48,4 +48,125 @@ Public Class SchermateTests
         End Using
     End Sub
 
+    ''' <summary>Runs an action that ends in a message box and closes the box, as the user who reads it.</summary>
+    Private Shared Sub ChiudendoIlMessaggio(azione As Action)
+        Using t As New Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(m) m.GetType().Name = "MessageBoxForm")?.Close()
+            t.Start()
+            azione()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Csv_ConfermaSelezione_RigaSceltaRestituita()
+        Dim file = ServiziSchermateTests.ScriviCsv(ServiziSchermateTests.CartellaWindows(), "1;Rossi Srl;1234,50" & vbCrLf & "2;Bianchi Spa;10" & vbCrLf)
+        Using f As New UI.Csv.frmCsv("Fatture", file, ServiziSchermateTests.CartellaWindows(), "fatture", True, UI.Csv.frmCsv.EnModalitaSelezione.RigaMultipla)
+            f.Show()
+            Application.DoEvents()
+            f.gvCsv.SelectRow(1)
+            f.bbiConfermaSelezione.PerformClick()
+            Assert.Equal("Bianchi Spa", Assert.Single(f.RigheSelezionate)("Ragione sociale"))
+            Assert.False(f.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VisualizzaImmagini_Stampa_ImmagineDelFileAllaStampaEFinestraChiusa()
+        Dim png = Path.GetTempFileName() & ".png"
+        Using b As New Drawing.Bitmap(40, 20)
+            b.Save(png, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Dim stampate As New List(Of String)
+        Dim immagine As New UI.Utils.VisualizzaImmagini.Immagine With {.FileImmagine = png, .AbilitaStampa = True}
+        ' Not in a Using: printing closes the window, and a window shown without ShowDialog is disposed when it closes.
+        Dim f As New UI.Utils.frmVisualizzaImmagini({immagine})
+        AddHandler f.Print, Sub(img, file, alternativo) stampate.Add(file & " " & img.Width & "x" & img.Height)
+        f.Show()
+        Application.DoEvents()
+        Assert.Equal(Path.GetFileNameWithoutExtension(png), f.XtraTabPage1.Text)
+        f.UscVisualizzaImmagine1.bbiStampa.PerformClick()
+        Assert.True(f.IsDisposed)
+        Assert.Equal(png & " 40x20", Assert.Single(stampate))
+    End Sub
+
+    ''' <summary>Layouts kept in memory, as a host application hands its own service to the layout control.</summary>
+    Private Class ServiziLayoutInMemoria
+        Inherits Servizi.ServiziLayoutBase
+        Public ReadOnly Layouts As New List(Of Core.Layout)
+        Public Overrides Function GetByFormID(formID As String, codUte As String) As IList(Of Core.Layout)
+            Return Layouts.Where(Function(l) l.IDForm = formID).ToList()
+        End Function
+        Public Overrides Sub Salva(lay As Core.Layout)
+            If Not Valida(lay) Then Throw New System.ComponentModel.DataAnnotations.ValidationException(_MessaggioValidazione)
+            lay.Id = Layouts.Count + 1
+            Layouts.Add(lay)
+        End Sub
+        Public Overrides Sub Aggiorna(lay As Core.Layout)
+        End Sub
+        Public Overrides Sub Elimina(lay As Core.Layout)
+        End Sub
+        Public Overrides Sub SetDefault(codUtente As String, ByRef lay As Core.Layout)
+        End Sub
+        Public Overrides Function GetDefault(codUtente As String, idForm As String, idControllo1 As String) As Core.Layout
+            Return New Core.LayoutSconosciuto
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub Layout_Scelto_ApplicatoAllaGriglia()
+        Dim righe As New DataTable
+        righe.Columns.Add("Articolo")
+        righe.Columns.Add("Importo", GetType(Decimal))
+        righe.Rows.Add("Viti", 10D)
+        Dim grid As New DevExpress.XtraGrid.GridControl With {.Tag = "gcRighe"}
+        Dim gv As New DevExpress.XtraGrid.Views.Grid.GridView(grid) With {.Tag = "gvRighe"}
+        grid.MainView = gv
+        grid.ViewCollection.Add(gv)
+        grid.DataSource = righe
+        gv.Columns("Importo").Width = 200
+        Dim srv As New ServiziLayoutInMemoria
+        srv.Salva(New UI.Utils.DXLayoutHelperDB(srv, "U1").GetLayout(UI.Utils.DXLayoutHelperDB.enTipoLayout.ConNome, "frmOrdini", grid, "U1", "Importi larghi"))
+        gv.Columns("Importo").Width = 75
+        Using f As New Form With {.Tag = "frmOrdini"}
+            Dim usc As New UI.Controlli.uscLayout With {.Dock = DockStyle.Top}
+            f.Controls.Add(grid)
+            f.Controls.Add(usc)
+            usc.Initialize(f, grid, srv, "U1")
+            f.Show()
+            Application.DoEvents()
+            usc.Lke.EditValue = 1
+            Assert.Equal(200, gv.Columns("Importo").Width)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VisualizzatoreDocElettronici_Visualizza_AllegatiDellaFatturaElencati()
+        Dim xml = Path.GetTempFileName() & ".xml"
+        File.WriteAllBytes(xml, ServiziSchermateTests.FatturaPA("TD01"))
+        Using f As New UI.Client.frmVisualizzatoreDocElettronici
+            f.Show()
+            f.txtFile.Text = xml
+            f.btnApri.PerformClick()
+            Application.DoEvents()
+            Dim usc = CType(Assert.Single(f.pnlDocumento.Controls.Cast(Of Control)), UscVisualizzaDocumentoElettronico)
+            Assert.Equal("ddt.txt", usc.wvAllegati.GetRowCellValue(0, "NomeFile"))
+            Assert.False(usc.SplitContainerControl1.Collapsed)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RimozioneFirmeCAdES_RimuoviFirme_ContenutoScrittoAccanto()
+        Dim cartella = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(cartella)
+        Dim p7m = Path.Combine(cartella, "fattura.xml.p7m")
+        Dim firmato = New Org.BouncyCastle.Cms.CmsSignedDataGenerator().Generate(New Org.BouncyCastle.Cms.CmsProcessableByteArray(ServiziSchermateTests.FatturaPA("TD01")), True)
+        File.WriteAllBytes(p7m, firmato.GetEncoded())
+        Using f As New UI.Client.frmRimozioneFirmeCAdES
+            f.Show()
+            f.txtFiles.Text = p7m
+            ChiudendoIlMessaggio(Sub() f.btnSbusta.PerformClick())
+        End Using
+        Assert.Equal(ServiziSchermateTests.FatturaPA("TD01"), File.ReadAllBytes(Path.Combine(cartella, "fattura.xml")))
+    End Sub
+
 End Class
