@@ -658,6 +658,7 @@ Friend Class frmCsv
 #Region "Form Layout"
 
     Private Sub frmCsv_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        RemoveHandler PRINOFEN.Common.Servizi.ServiziCsv.ErroreCsvManual, AddressOf ErroreCsvManualHandler
         SaveFormSettings()
     End Sub
     Private Sub LoadFormSettings()
