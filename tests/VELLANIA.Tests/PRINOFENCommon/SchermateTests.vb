@@ -3,7 +3,9 @@ Imports System.Windows.Forms
 Imports PRINOFEN.Common
 Imports Xunit
 
-''' <summary>One short run of each library dialog under Xvfb: opened on data the test makes, one action, closed.</summary>
+''' <summary>One short run of each library dialog under Xvfb: opened on data the test makes, one action, closed. The CSV window
+''' listens to ServiziCsv's shared error event while it is open, so these runs and the services' tests don't run side by side.</summary>
+<Collection("Schermate")>
 Public Class SchermateTests
 
     <Fact>

@@ -6,6 +6,7 @@ Imports PRINOFEN.Common.Servizi.ComunicazioniElettroniche
 Imports Xunit
 
 ''' <summary>The services behind 003's screens (J73): CSV viewer, notes, translations, electronic invoices.</summary>
+<Collection("Schermate")>
 Public Class ServiziSchermateTests
 
     ''' <summary>A new folder as a Windows network path ("\\tmp\x"), as the CSV parser takes paths; MONO_IOMAP maps it back.</summary>
