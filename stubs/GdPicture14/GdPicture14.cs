@@ -31,10 +31,10 @@ namespace GdPicture14
         public static void Release(int id) { if (images.TryGetValue(id, out var i)) { i.Dispose(); images.Remove(id); } }
     }
 
+    // The toolkit's licence: no key is valid with the stand-in, so registering one always fails.
     public class LicenseManager
     {
-        public string Key { get; private set; } = "";
-        public bool RegisterKEY(string key) { Key = key ?? ""; return true; }
+        public bool RegisterKEY(string key) => false;
     }
 
     public class GdPictureImaging : IDisposable
