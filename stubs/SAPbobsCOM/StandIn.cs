@@ -11,6 +11,8 @@ using System.IO;
 
 // The UI API stand-in reads the same company databases (its grids, data sources and choose-from-lists).
 [assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Interop.SAPbouiCOM")]
+// So does the Service Layer stand-in (its logins and OData reads).
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ServiceLayer")]
 
 namespace SAPbobsCOM
 {

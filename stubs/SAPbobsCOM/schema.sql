@@ -57,8 +57,9 @@ CREATE TABLE OPYM (PayMethCod nvarchar PRIMARY KEY, Descript nvarchar, Type nvar
   PayMeans nvarchar, Active nvarchar);
 CREATE TABLE OBNK (AcctCode nvarchar, Sequence int, CardCode nvarchar, DueDate datetime, DebAmount numeric, CredAmnt numeric,
   Memo nvarchar, PRIMARY KEY (AcctCode, Sequence));
+-- PASSWORD: the user's password, which the Service Layer stand-in checks at login (kept in clear by the stand-in).
 CREATE TABLE OUSR (USERID int PRIMARY KEY, USER_CODE nvarchar, U_NAME nvarchar, E_Mail nvarchar, SUPERUSER nvarchar, GROUPS int,
-  Locked nvarchar, Branch int, Department int);
+  Locked nvarchar, Branch int, Department int, PASSWORD nvarchar);
 CREATE TABLE USR3 (UserLink int, PermId nvarchar, Permission nvarchar, PRIMARY KEY (UserLink, PermId));
 CREATE TABLE OUDG (Code nvarchar PRIMARY KEY, Name nvarchar, PaymentBP nvarchar);
 CREATE TABLE OCLT (Code int PRIMARY KEY, Name nvarchar);
