@@ -186,6 +186,9 @@ Public Class ParametriDM
 
                         Case "MCREPORT" : o.MastriniContabili.PercorsoCompletoFileReport = stringaValue
 
+                        Case "SLBASURL" : o.ServiceLayer.BaseUrl = stringaValue
+                        Case "SLIGNSSL" : o.ServiceLayer.IgnoraValidazioneCertificatoSSL = ValoreStringaToBoolean(stringaValue)
+
                     End Select
 
                     Call oRs.MoveNext()
@@ -358,6 +361,10 @@ Public Class ParametriDM
 
             'Mastrini contabili
             Call SalvaParametroStringa("MCREPORT", o.MastriniContabili.PercorsoCompletoFileReport)
+
+            'Service Layer
+            Call SalvaParametroStringa("SLBASURL", o.ServiceLayer.BaseUrl)
+            Call SalvaParametroStringa("SLIGNSSL", ValoreBooleanToString(o.ServiceLayer.IgnoraValidazioneCertificatoSSL))
 
             ' Commits only after every parameter and the change log have been written. A
             ' failure at any step skips this line and goes to the rollback.
