@@ -4,6 +4,8 @@ Imports VELLANIA.Common
 ''' <summary>
 ''' A company database as the add-on's DB upgrade leaves it, for what the VAT jobs read and write: the tables, fields
 ''' and user-defined objects made through DbUtil as the upgrade steps make them, and the add-on recorded at version 1073.
+''' The group VAT settlement's tables and objects (PaLiIvaGr, LiqIvaGrp, the amounts LiqIva transfers to the parent),
+''' which no upgrade step of the code makes, have the fields the DAL and the Service Layer clients read.
 ''' Fields: A text, N number, F amount, D date, M memo.
 ''' </summary>
 Friend Module StrutturaRing
@@ -21,7 +23,12 @@ Friend Module StrutturaRing
             "IvaRevChaD:F IvaRevChaC:F ScissionePagC:F ErroreMesePrecD:F ErroreMesePrecC:F MesePrecC:F NonPagatoMesePrecD:F AnnoPrecC:F " &
             "AccontoVersatoC:F VariazioniD:F VariazioniC:F DescVariazioni:M RimbCompD:F PercInteresseTrim:F SommaD:F SommaC:F ImpIntTrim:F " &
             "TotImpD:F TotImpC:F Avvisi:M ImportoPagato:F DataPagamento:D MotivoPagamento:A UfficioImposte:A ModalitaPagamento:A " &
-            "PlafondIniziale:F PlafondResiduo:F PlafondValAcq:F PlafondValGrp1:F PlafondValGrp2:F")}
+            "PlafondIniziale:F PlafondResiduo:F PlafondValAcq:F PlafondValGrp1:F PlafondValGrp2:F TrasfContrD:F TrasfContrC:F"),
+        ("BRABENEX_PALIIVAGR", BoUTBTableType.bott_MasterData, "TipoSoc:A CreditoPrec:F UltPagPrec:N"),
+        ("BRABENEX_PALIIVAGRS", BoUTBTableType.bott_MasterDataLines, "NomeDB:A CodUtenteB1:A PasswordB1:A DataInizio:D DataFine:D"),
+        ("BRABENEX_LIQIVAGRP", BoUTBTableType.bott_MasterData, "Periodo:A Anno:N PaginaInizio:N PaginaFine:N PeriodoPrecC:F AnnoPrecC:F " &
+            "ImportoPagato:F DataPagamento:D MotivoPagamento:A UfficioImposte:A ModalitaPagamento:A"),
+        ("BRABENEX_LIQIVAGRPS", BoUTBTableType.bott_MasterDataLines, "NomeDB:A RagioneSociale:A IvaDebito:F IvaCredito:F")}
 
     ''' <summary>Prepares the company the add-on is connected to (Azienda.Nuova).</summary>
     Sub Prepara()
@@ -32,6 +39,8 @@ Friend Module StrutturaRing
         AggiungiCampi("OVTG", "BRABENEX_Plafond:A BRABENEX_GrpPlafond:A BRABENEX_EsclLiqIva:A")
         AggiungiUdo("BRABENEX_LiqIva", "BRABENEX_LIQIVA", Nothing)
         AggiungiUdo("BRABENEX_RegIvaDef", "BRABENEX_REGIVADEF", "BRABENEX_REGIVASERIE")
+        AggiungiUdo("BRABENEX_PaLiIvaGr", "BRABENEX_PALIIVAGR", "BRABENEX_PALIIVAGRS")
+        AggiungiUdo("BRABENEX_LiqIvaGrp", "BRABENEX_LIQIVAGRP", "BRABENEX_LIQIVAGRPS")
         DAL.AddonsDM.UpdateVersion("Ring", 1073)
     End Sub
 
