@@ -120,7 +120,7 @@ namespace SAPbobsCOM
         public Table Run(string sql)
         {
             var head = Dialect.Lex(sql).Where(t => t.Type != 'b').Take(2).Select(t => t.Text.ToUpperInvariant()).ToList();
-            var stmts = head.Count == 2 && head[0] == "CREATE" && head[1].StartsWith("PROC") ? new[] { sql } : Dialect.Statements(sql);
+            var stmts = head.Count == 2 && (head[0] == "CREATE" || head[0] == "ALTER") && head[1].StartsWith("PROC") ? new[] { sql } : Dialect.Statements(sql);
             Table last = null;
             foreach (var stmt in stmts)
             {

@@ -9,6 +9,7 @@
 //   sys.objects, OBJECT_ID(N'x')   -> SBO_OBJECTS, a view of schema.sql over sqlite_master and SBO_PROCEDURES; 'x'
 //   YEAR, MONTH, DAY, CONCAT       -> functions registered on every connection
 //   CREATE / DROP PROCEDURE        -> the text is kept in / removed from SBO_PROCEDURES
+//   ALTER PROCEDURE                -> as CREATE, for a procedure that exists (SQL Server's way to replace one)
 //   EXEC name a, b / CALL name(a, b) -> the procedure's plain statements run with @p / :p bound to the arguments
 // It also splits a script into its statements and tells the kind of a computed column from its expression.
 using System;
@@ -163,16 +164,18 @@ namespace SAPbobsCOM
 
         // ---- procedures ----
 
-        /// <summary>Runs CREATE/DROP PROCEDURE, EXEC and CALL; returns false for any other statement.</summary>
+        /// <summary>Runs CREATE/ALTER/DROP PROCEDURE, EXEC and CALL; returns false for any other statement.</summary>
         internal static bool Procedure(Db db, string sql, Func<string, Table> run, out Table result)
         {
             result = null;
             var t = Solid(Lex(sql));
             if (t.Count < 2) return false;
-            if (t[0].Is("CREATE") && (t[1].Is("PROCEDURE") || t[1].Is("PROC")))
+            if ((t[0].Is("CREATE") || t[0].Is("ALTER")) && (t[1].Is("PROCEDURE") || t[1].Is("PROC")))
             {
                 int i = 2;
                 var name = ProcName(t, ref i);
+                if (t[0].Is("ALTER") && db.Query("SELECT Name FROM SBO_PROCEDURES WHERE Name = @p0", name).Rows.Count == 0)
+                    throw new SqliteException("Cannot alter the procedure '" + name + "', because it does not exist.");
                 var pars = new List<string>();
                 int asAt = t.FindIndex(i, x => x.Is("AS"));
                 for (int k = i; k < asAt; k++)

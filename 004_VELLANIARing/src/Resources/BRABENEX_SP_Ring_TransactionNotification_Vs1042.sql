@@ -1,0 +1,47 @@
+-- BRABENEX_SP_Ring_TransactionNotification (SQL Server): the add-on's checks of a transaction, for the ERP's SBO_SP_TransactionNotification.
+-- Parameters: the ERP's own (object type, transaction type A/U/D/C/L, number of key columns, key column names, key
+-- values: the DocEntry of a document, the TransId of a journal entry; compared as text, so other objects' keys pass).
+-- Result: one row per error found, "error" (code) and "error_message", lowest code first; no rows: nothing to refuse.
+-- The hook takes the first row as its @error/@error_message (SQL Server: INSERT INTO a table variable EXEC this).
+-- Checks: a line's VAT code blocked for the series of its document or journal entry (@BRABENEX_BLOCIVASER, add and
+-- update); an A/P invoice or credit note of a series in the locked series group (settings COPNSRGR, COPNGRUP), unless
+-- the user has a temporary unlock of that series (@BRABENEX_SBLOCUTENTE).
+-- Run by DbUpgradeToVs1042 with no DROP before it. Nothing in this step says what changed: the body is the one of the version before.
+ALTER PROCEDURE BRABENEX_SP_Ring_TransactionNotification
+    @object_type NVARCHAR(30),
+    @transaction_type NCHAR(1),
+    @num_of_cols_in_key INTEGER,
+    @list_of_key_cols_tab_del NVARCHAR(255),
+    @list_of_cols_val_tab_del NVARCHAR(255)
+AS
+BEGIN
+    SET NOCOUNT ON;
+    WITH R AS (
+        SELECT H."Series", H."UserSign", H."CardCode", H."DocDate", L."VatGroup", L."AcctCode" AS "Account"
+        FROM "OINV" H INNER JOIN "INV1" L ON L."DocEntry" = H."DocEntry"
+        WHERE @object_type = '13' AND CAST(H."DocEntry" AS NVARCHAR(20)) = @list_of_cols_val_tab_del
+        UNION ALL SELECT H."Series", H."UserSign", H."CardCode", H."DocDate", L."VatGroup", L."AcctCode" AS "Account"
+        FROM "ORIN" H INNER JOIN "RIN1" L ON L."DocEntry" = H."DocEntry"
+        WHERE @object_type = '14' AND CAST(H."DocEntry" AS NVARCHAR(20)) = @list_of_cols_val_tab_del
+        UNION ALL SELECT H."Series", H."UserSign", H."CardCode", H."DocDate", L."VatGroup", L."AcctCode" AS "Account"
+        FROM "OPCH" H INNER JOIN "PCH1" L ON L."DocEntry" = H."DocEntry"
+        WHERE @object_type = '18' AND CAST(H."DocEntry" AS NVARCHAR(20)) = @list_of_cols_val_tab_del
+        UNION ALL SELECT H."Series", H."UserSign", H."CardCode", H."DocDate", L."VatGroup", L."AcctCode" AS "Account"
+        FROM "ORPC" H INNER JOIN "RPC1" L ON L."DocEntry" = H."DocEntry"
+        WHERE @object_type = '19' AND CAST(H."DocEntry" AS NVARCHAR(20)) = @list_of_cols_val_tab_del
+        UNION ALL SELECT H."Series", H."UserSign", NULL, H."RefDate", L."VatGroup", L."Account"
+        FROM "OJDT" H INNER JOIN "JDT1" L ON L."TransId" = H."TransId"
+        WHERE @object_type = '30' AND CAST(H."TransId" AS NVARCHAR(20)) = @list_of_cols_val_tab_del)
+    SELECT DISTINCT E."error", E."error_message" FROM (
+        SELECT 10001 AS "error", CONCAT('Codice IVA bloccato per la serie di numerazione: ', R."VatGroup") AS "error_message"
+        FROM R INNER JOIN "@BRABENEX_BLOCIVASER" B ON B."U_Series" = R."Series" AND B."U_CodiceIva" = R."VatGroup"
+        WHERE @transaction_type IN ('A', 'U')
+        UNION ALL
+        SELECT 10002, 'Serie di numerazione bloccata: la registrazione richiede lo sblocco temporaneo della serie.'
+        FROM R INNER JOIN "NNM1" S ON S."Series" = R."Series"
+        INNER JOIN "@BRABENEX_RINGPARAMS" P ON P."Code" = 'COPNSRGR' AND CAST(P."U_ValoreStringa" AS NVARCHAR(10)) = 'S'
+        INNER JOIN "@BRABENEX_RINGPARAMS" G ON G."Code" = 'COPNGRUP' AND S."GroupCode" = CAST(G."U_ValoreIntero" AS NVARCHAR(10))
+        WHERE @object_type IN ('18', '19') AND @transaction_type = 'A'
+        AND NOT EXISTS (SELECT 1 FROM "@BRABENEX_SBLOCUTENTE" U WHERE U."U_IdUtente" = R."UserSign" AND U."U_IdSerie" = R."Series")) E
+    ORDER BY E."error";
+END
