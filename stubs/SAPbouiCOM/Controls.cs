@@ -198,9 +198,8 @@ namespace SAPbouiCOM
             {
                 if (!value) { if (!DataBind.DataBound) Raw = ValOff; return; }
                 Raw = ValOn;
-                if (!DataBind.DataBound)
-                    foreach (var o in Owner.Form.Items.List.Select(i => i.Specific).OfType<OptionBtn>())
-                        if (o != this && o.Group != null && o.Group == Group) o.Own = o.ValOff;
+                foreach (var o in Owner.Form.Items.List.Select(i => i.Specific).OfType<OptionBtn>())
+                    if (o != this && o.Group != null && o.Group == Group && !(DataBind.DataBound && o.DataBind.DataBound && o.DataBind.TableName == DataBind.TableName && o.DataBind.Alias == DataBind.Alias)) o.Raw = o.ValOff;
             }
         }
 
