@@ -200,6 +200,14 @@ Partial Public Class AddOn
         Return Decimal.Parse(udsString, p)
     End Function
 
+    ''' <summary>
+    ''' An integer written in a data source; an empty or unreadable value gives defaultValue.
+    ''' </summary>
+    Public Shared Function UdsStringToInteger(ByVal udsString As String, ByVal defaultValue As Integer) As Integer
+        Dim value As Integer
+        Return If(Integer.TryParse(udsString, NumberStyles.Integer, CultureInfo.InvariantCulture, value), value, defaultValue)
+    End Function
+
     Public Shared Function DecimalToUdsString(ByVal value As Decimal) As String
         Dim p As NumberFormatInfo = CType(CultureInfo.InvariantCulture.NumberFormat.Clone(), NumberFormatInfo)
         p.NumberDecimalSeparator = "."
@@ -289,6 +297,19 @@ Partial Public Class AddOn
             oRs.MoveNext()
         End While
         System.GC.Collect()
+        Return dbList
+    End Function
+
+    ''' <summary>
+    ''' The company databases on the connected company's server: database name (key) and company name (value).
+    ''' </summary>
+    Public Shared Function GetDbList() As IList(Of (key As String, value As String))
+        Dim dbList As New List(Of (key As String, value As String))
+        Dim oRs As SAPbobsCOM.Recordset = Company.GetCompanyList()
+        While Not oRs.EoF
+            dbList.Add((oRs.Fields.Item(0).Value.ToString(), oRs.Fields.Item(1).Value.ToString()))
+            oRs.MoveNext()
+        End While
         Return dbList
     End Function
 

@@ -191,7 +191,7 @@ Partial Public Class CatchAggiornaRigaDocumento
             Doc = GetDocIstance(_ObjectType, ObjKey)
             ' Grid row numbers are converted to the document's own line index before the dialog
             ' opens.
-            DocLine = ServiziDocumento.GetDocLineIndex(Doc, CurrMatrixRow)
+            DocLine = Common.Servizi.ServiziDocumento.GetDocLineIndex(Doc, CurrMatrixRow)
         End If
 
         Dim frm As New frmAggiornaRigaDocumento(Doc, DocLine)

@@ -26,7 +26,7 @@ Partial Public Class CatchArcDocs
             Form.Freeze(False)
             _DomandaArcDopoAggiunta = RingParams.Archiviazione.AbilitaRichiestaArchiviazioneDopoAggiunta
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString)
         End Try
     End Sub
@@ -135,7 +135,7 @@ Partial Public Class CatchArcDocs
                     End If
                 End If
             Catch ex As Exception
-                Servizi.ServiziLog.LogException(ex)
+                Common.Servizi.ServiziLog.LogException(ex)
                 AddOn.sboApp.MessageBox(ex.ToString)
             End Try
         End If

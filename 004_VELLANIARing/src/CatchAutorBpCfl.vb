@@ -65,7 +65,8 @@ Partial Public Class CatchAutorBpCfl
                         Case SAPbouiCOM.BoEventTypes.et_FORM_LOAD
                             ' Only form types in CflFormTypeList are filtered. The first match
                             ' gives the column that holds the partner code.
-                            Dim cfl = CflFormTypeList.Where(Function(x) x.FormType = pVal.FormTypeEx)
+                            Dim formTypeEx = pVal.FormTypeEx
+                            Dim cfl = CflFormTypeList.Where(Function(x) x.FormType = formTypeEx)
                             If cfl.Count > 0 Then
                                 SetWait = True
                                 Form = sboApp.Forms.Item(FormUID)
@@ -137,7 +138,7 @@ Partial Public Class CatchAutorBpCfl
         Dim DeserializeTime As TimeSpan = Date.Now.Subtract(StartTime)
         If NetMatrix.Rows.Length > 0 Then
             ' The partner column index is found on the first row only and is used for every row.
-            For i = NetMatrix.Rows(0).Columns.GetLowerBound(0) To NetMatrix.Rows(0).Columns.GetUpperBound(0)
+            For i = 0 To NetMatrix.Rows(0).Columns.Count - 1
                 If NetMatrix.Rows(0).Columns(i).ID = UID_BpCol Then
                     IndexBpCol = i
                     Exit For

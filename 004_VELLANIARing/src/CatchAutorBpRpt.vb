@@ -10,7 +10,7 @@ Imports VELLANIA.Ring.BO
 ''' serves every report form type in RptFormTypeList. The form, matrix and partner column are taken
 ''' again on each matching FORM_LOAD, so only the most recently loaded report is tracked.
 ''' </summary>
-Public Class CatchAutorBpRpt
+Partial Public Class CatchAutorBpRpt
 
 #Region "Costanti"
 

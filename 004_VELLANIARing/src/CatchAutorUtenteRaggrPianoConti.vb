@@ -10,7 +10,7 @@ Imports VELLANIA.Ring.DAL
 ''' Removes rows from matrix "3" whose document is not among those allowed by the user's account
 ''' grouping codes. There is one instance per form, and events from other forms are ignored.
 ''' </summary>
-Public Class CatchAutorUtenteRaggrPianoConti
+Partial Public Class CatchAutorUtenteRaggrPianoConti
 
 #Region "Costanti"
 

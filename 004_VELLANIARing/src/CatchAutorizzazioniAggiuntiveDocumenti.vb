@@ -5,7 +5,7 @@ Imports VELLANIA.Common.AddOn
 Imports VELLANIA.Common.Servizi
 
 <System.Obsolete()> _
-Public NotInheritable Class CatchAutorizzazioniAggiuntiveDocumenti
+Partial Public NotInheritable Class CatchAutorizzazioniAggiuntiveDocumenti
 
 #Region "Costanti"
 

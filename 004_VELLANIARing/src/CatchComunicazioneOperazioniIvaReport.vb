@@ -43,7 +43,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
             Form.Freeze(False)
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox("Errore durante il caricamento." & ex.ToString)
         End Try
     End Sub
@@ -134,7 +134,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
             End If
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.ToString)
         End Try
     End Sub
@@ -177,7 +177,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
             End If
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
             sboApp.MessageBox("Errore durante l'operazione." & ex.ToString)
         End Try
@@ -216,7 +216,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
             StatusBarMsg("Operazione completata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             StopProgressBar()
             StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
             sboApp.MessageBox("Errore durante l'operazione." & ex.ToString)
@@ -225,7 +225,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
         End Try
     End Sub
     Private Sub DeselezionaDocumentiEscludibili()
-        Dim nMtx As XmlStructure.Matrix = Servizi.ServiziMatrix.GetNetMatrix(Mtx)
+        Dim nMtx As XmlStructure.Matrix = Common.Servizi.ServiziMatrix.GetNetMatrix(Mtx)
 
         ' UI matrix rows start at 1. row advances once for every net row, skipped or not, so it
         ' stays aligned with the cell that is unticked below.
@@ -305,7 +305,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
             StatusBarMsg("Operazione completata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
             sboApp.MessageBox("Errore durante l'operazione." & ex.ToString)
         Finally
@@ -313,7 +313,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
         End Try
     End Sub
     Private Sub MemorizzaFlagEscludibile()
-        Dim nMtx As XmlStructure.Matrix = Servizi.ServiziMatrix.GetNetMatrix(Mtx)
+        Dim nMtx As XmlStructure.Matrix = Common.Servizi.ServiziMatrix.GetNetMatrix(Mtx)
 
         Dim oDoc As SAPbobsCOM.Documents = Nothing
         Dim flagEscludibile As String
@@ -437,7 +437,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
             End If
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
             sboApp.MessageBox("Errore durante l'operazione." & ex.ToString)
         Finally
@@ -452,7 +452,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
         End If
     End Sub
     Private Function BuildDtoAnomalieFromMatrix() As IList(Of BO.DtoAnomaliaSpesometro)
-        Dim nMtx As XmlStructure.Matrix = Servizi.ServiziMatrix.GetNetMatrix(Mtx)
+        Dim nMtx As XmlStructure.Matrix = Common.Servizi.ServiziMatrix.GetNetMatrix(Mtx)
 
         Dim indiceColonnaComprendi As Integer = nMtx.GetColIndexByUniqueID(UID_ColComprendi)
         Dim indiceColonnaCodiceCliente As Integer = nMtx.GetColIndexByUniqueID(UID_ColCodiceBP)

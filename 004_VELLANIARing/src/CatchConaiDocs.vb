@@ -26,7 +26,7 @@ Partial Public Class CatchConaiDocs
             SetForm()
             Form.Freeze(False)
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString(), 1, "Ok", "", "")
         End Try
     End Sub
@@ -90,7 +90,7 @@ Partial Public Class CatchConaiDocs
             If BusinessObjectInfo.BeforeAction = False Then
                 If BusinessObjectInfo.ActionSuccess Then
                     'Leggo l'id del documento
-                    _CurrentDocId = Servizi.ServiziXml.GetNodeValueFromXml(BusinessObjectInfo.ObjectKey, DocIdNode)
+                    _CurrentDocId = Common.Servizi.ServiziXml.GetNodeValueFromXml(BusinessObjectInfo.ObjectKey, DocIdNode)
 
                     Select Case BusinessObjectInfo.EventType
 
@@ -147,7 +147,7 @@ Partial Public Class CatchConaiDocs
                 End If
             Catch ex As Exception
                 StatusBarMsg("Errore durante gestione CONAI.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-                Servizi.ServiziLog.LogException(ex)
+                Common.Servizi.ServiziLog.LogException(ex)
                 sboApp.MessageBox(ex.ToString(), 1, "Ok", "", "")
             Finally
                 ' Runs even on failure, so the next document added on this form starts with the

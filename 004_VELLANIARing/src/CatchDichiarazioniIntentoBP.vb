@@ -31,7 +31,7 @@ Partial Public Class CatchDichiarazioniIntentoBP
             SetForm()
             Form.Freeze(False)
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString)
         End Try
     End Sub
@@ -105,7 +105,7 @@ Partial Public Class CatchDichiarazioniIntentoBP
                     RimuoviMenuContestuale()
                 End If
             Catch ex As Exception
-                Servizi.ServiziLog.LogException(ex)
+                Common.Servizi.ServiziLog.LogException(ex)
                 AddOn.sboApp.MessageBox(ex.ToString)
                 ' Removed on error too, so a half-built entry is not left in the shared menu.
                 RimuoviMenuContestuale()
@@ -134,7 +134,7 @@ Partial Public Class CatchDichiarazioniIntentoBP
                 End If
             End If
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             StatusBarMsg("Errore durante l'operazione.", BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Error)
             AddOn.sboApp.MessageBox("Errore durante l'operazione." & ex.ToString)
         End Try
@@ -142,7 +142,7 @@ Partial Public Class CatchDichiarazioniIntentoBP
 
     Private Sub MostraFormDichiarazioniIntento()
         ' ObjKey is the XML key from the last data load; the card code is read from it.
-        Dim _frm As New frmDichiarazioniIntentoBP(Servizi.ServiziXml.GetCardCodeFromXml(ObjKey))
+        Dim _frm As New frmDichiarazioniIntentoBP(Common.Servizi.ServiziXml.GetCardCodeFromXml(ObjKey))
         _frm.Show()
     End Sub
 

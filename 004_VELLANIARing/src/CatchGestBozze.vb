@@ -7,7 +7,7 @@ Imports VELLANIA.Common.Servizi
 ''' Adds a draft button to a document form in draft management. nuovaBozza chooses between creating
 ''' a new draft and saving an existing one.
 ''' </summary>
-Public Class CatchGestBozze
+Partial Public Class CatchGestBozze
 
 #Region "Costanti"
 

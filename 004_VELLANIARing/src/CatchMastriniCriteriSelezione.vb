@@ -79,7 +79,7 @@ Partial Public Class CatchMastriniCriteriSelezione
 			Form.Freeze(False)
 
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString)
 		End Try
 	End Sub
@@ -155,7 +155,7 @@ Partial Public Class CatchMastriniCriteriSelezione
 				RimuoviMenuContestuale()
 			End If
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.sboApp.MessageBox(ex.ToString)
 		End Try
 	End Sub
@@ -184,7 +184,7 @@ Partial Public Class CatchMastriniCriteriSelezione
 			End If
 
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
 			AddOn.sboApp.MessageBox("Errore durante l'operazione." & ex.ToString)
 		End Try
@@ -219,7 +219,7 @@ Partial Public Class CatchMastriniCriteriSelezione
 		End If
 		opzioni.AnalizzaConti = chkConti.Checked
 		If opzioni.AnalizzaConti Then
-			Dim maConti = Servizi.ServiziMatrix.GetNetMatrix(mtxConti)
+			Dim maConti = Common.Servizi.ServiziMatrix.GetNetMatrix(mtxConti)
 			For i = 0 To maConti.Rows.Length - 1
 				' Only rows marked "X" in either case are used, and only accounts above level 1;
 				' level 1 rows never reach the filter. A level that is not numeric makes CInt

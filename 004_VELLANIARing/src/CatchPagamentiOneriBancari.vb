@@ -30,7 +30,7 @@ Partial Public Class CatchPagamentiOneriBancari
             Form.Freeze(False)
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString())
         End Try
 
@@ -73,7 +73,7 @@ Partial Public Class CatchPagamentiOneriBancari
                             Try
                                 CompilaCampiPrimaNota(pVal.FormUID)
                             Catch ex As Exception
-                                Servizi.ServiziLog.LogException(ex)
+                                Common.Servizi.ServiziLog.LogException(ex)
                                 AddOn.sboApp.MessageBox(ex.ToString())
                             End Try
 
@@ -141,7 +141,7 @@ Partial Public Class CatchPagamentiOneriBancari
                                             AddOn.sboApp.ActivateMenuItem("1540")
 
                                         Catch ex As Exception
-                                            Servizi.ServiziLog.LogException(ex)
+                                            Common.Servizi.ServiziLog.LogException(ex)
                                             AddOn.sboApp.MessageBox(ex.ToString())
                                         Finally
                                             CompilaCampi = False

@@ -38,7 +38,7 @@ Partial Public Class CatchReportFiscaleDichiarazioneDocumentiCollegati
 			Form.Freeze(False)
 
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString)
 		End Try
 	End Sub
@@ -97,7 +97,7 @@ Partial Public Class CatchReportFiscaleDichiarazioneDocumentiCollegati
 				RimuoviMenuContestuale()
 			End If
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.sboApp.MessageBox(ex.ToString)
 			' On error the menu is removed so no partly built popup stays behind.
 			RimuoviMenuContestuale()
@@ -132,7 +132,7 @@ Partial Public Class CatchReportFiscaleDichiarazioneDocumentiCollegati
 			End If
 
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
 			AddOn.sboApp.MessageBox("Errore durante l'operazione." & ex.ToString)
 		End Try
@@ -153,7 +153,7 @@ Partial Public Class CatchReportFiscaleDichiarazioneDocumentiCollegati
 	Private Function GetDto() As IList(Of BO.DtoReportIvaDocumentiCollegati)
 		Dim list As New List(Of BO.DtoReportIvaDocumentiCollegati)
 		Dim dto As BO.DtoReportIvaDocumentiCollegati
-		Dim matrix = Servizi.ServiziMatrix.GetNetMatrix(Mtx)
+		Dim matrix = Common.Servizi.ServiziMatrix.GetNetMatrix(Mtx)
 
 		For i = 0 To matrix.Rows.Length - 1
 			' Only rows marked "N" become report lines; all other rows are skipped.
@@ -209,7 +209,7 @@ Partial Public Class CatchReportFiscaleDichiarazioneDocumentiCollegati
 		dto.DocumentoCollegatoTipoOggetto = doc.ObjectType
 		dto.DocumentoCollegatoIdOggetto = doc.DocEntry
 		' Shown as the type code, a space, then DocNum.
-		dto.DocumentoCollegatoTipoNumero = Servizi.ServiziDocumento.GetCodiceTipoDocumento(doc.ObjectType) & " " & doc.DocNum
+		dto.DocumentoCollegatoTipoNumero = Common.Servizi.ServiziDocumento.GetCodiceTipoDocumento(doc.ObjectType) & " " & doc.DocNum
 		dto.DocumentoCollegatoData = doc.DocDate
 		dto.DocumentoCollegatoRagioneSociale = doc.CardName
 	End Sub

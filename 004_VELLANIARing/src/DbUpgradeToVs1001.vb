@@ -16,7 +16,7 @@ Friend Class DbUpgradeToVs1001
     Private Shared Sub CreaBusinessPartnersUF()
 
         ' E-mail address on the business partner header, up to 100 characters.
-        B1.Common.DbUtil.AddUserField("OCRD", _
+        Common.DbUtil.AddUserField("OCRD", _
                                       "BRABENEX_IRFMAIL", _
                                       "E-Mail invio riep. fatturato", _
                                       SAPbobsCOM.BoFieldTypes.db_Alpha, _
@@ -30,29 +30,29 @@ Friend Class DbUpgradeToVs1001
     ''' </summary>
     Private Shared Sub CreaRingParamsUT()
 
-        B1.Common.DbUtil.AddUserTable("BRABENEX_RINGPARAMS", _
+        Common.DbUtil.AddUserTable("BRABENEX_RINGPARAMS", _
                                       "Parametrizzazione Ring", _
                                       SAPbobsCOM.BoUTBTableType.bott_NoObject)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGPARAMS", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGPARAMS", _
                                       "ValoreStringa", _
                                       "Valore stringa", _
                                       SAPbobsCOM.BoFieldTypes.db_Memo)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGPARAMS", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGPARAMS", _
                                       "ValoreIntero", _
                                       "Valore intero", _
                                       SAPbobsCOM.BoFieldTypes.db_Numeric, _
                                       8)
 
         ' st_Quantity makes the float use the company's quantity decimals.
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGPARAMS", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGPARAMS", _
                                       "ValoreDecimale", _
                                       "Valore decimale", _
                                       SAPbobsCOM.BoFieldTypes.db_Float, _
                                       SAPbobsCOM.BoFldSubTypes.st_Quantity)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGPARAMS", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGPARAMS", _
                                       "ValoreData", _
                                       "Valore data", _
                                       SAPbobsCOM.BoFieldTypes.db_Date)
@@ -65,40 +65,40 @@ Friend Class DbUpgradeToVs1001
     ''' </summary>
     Private Shared Sub CreaRingEccezioniUT()
 
-        B1.Common.DbUtil.AddUserTable("BRABENEX_RINGECCEZ", _
+        Common.DbUtil.AddUserTable("BRABENEX_RINGECCEZ", _
                                       "Eccezioni Ring", _
                                       SAPbobsCOM.BoUTBTableType.bott_NoObject)
 
         ' Plain date here. The time goes in Ora with the st_Time subtype.
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
                                       "Data", _
                                       "Data", _
                                       SAPbobsCOM.BoFieldTypes.db_Date, _
                                       SAPbobsCOM.BoFldSubTypes.st_None)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
                                       "Ora", _
                                       "Ora", _
                                       SAPbobsCOM.BoFieldTypes.db_Date, _
                                       SAPbobsCOM.BoFldSubTypes.st_Time)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
                                       "Utente", _
                                       "Utente", _
                                       SAPbobsCOM.BoFieldTypes.db_Alpha, _
                                       8)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
                                       "Messaggio", _
                                       "Messaggio", _
                                       SAPbobsCOM.BoFieldTypes.db_Memo)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
                                       "Stack", _
                                       "Stack", _
                                       SAPbobsCOM.BoFieldTypes.db_Memo)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
+        Common.DbUtil.AddUserField("@BRABENEX_RINGECCEZ", _
                                       "UltimoSql", _
                                       "Ultimo sql", _
                                       SAPbobsCOM.BoFieldTypes.db_Memo)
@@ -110,36 +110,36 @@ Friend Class DbUpgradeToVs1001
     ''' </summary>
     Private Shared Sub CreaDocArcUT()
 
-        B1.Common.DbUtil.AddUserTable("BRABENEX_DOCARCALL", _
+        Common.DbUtil.AddUserTable("BRABENEX_DOCARCALL", _
                                       "Documenti archiviati allegati", _
                                       SAPbobsCOM.BoUTBTableType.bott_NoObject)
 
         ' The document type is stored as text, not as a number.
-        B1.Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
+        Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
                                       "ObjType", _
                                       "Tipo documento", _
                                       SAPbobsCOM.BoFieldTypes.db_Alpha, _
                                       20)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
+        Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
                                       "DocEntry", _
                                       "DocEntry", _
                                       SAPbobsCOM.BoFieldTypes.db_Numeric, _
                                       8)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
+        Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
                                       "DocProg", _
                                       "Progressivo documento", _
                                       SAPbobsCOM.BoFieldTypes.db_Numeric, _
                                       8)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
+        Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
                                       "Descrizione", _
                                       "Descrizione documento", _
                                       SAPbobsCOM.BoFieldTypes.db_Alpha, _
                                       100)
 
-        B1.Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
+        Common.DbUtil.AddUserField("@BRABENEX_DOCARCALL", _
                                       "NomeCompletoFile", _
                                       "Nome e percorso del file", _
                                       SAPbobsCOM.BoFieldTypes.db_Alpha, _
@@ -147,7 +147,7 @@ Friend Class DbUpgradeToVs1001
 
         ' Added after its three fields exist. DocProg tells apart rows with the same ObjType and
         ' DocEntry.
-        B1.Common.DbUtil.AddUserKey("BRABENEX_DOCARCALL", _
+        Common.DbUtil.AddUserKey("BRABENEX_DOCARCALL", _
                                     "IX_0", _
                                     New String() {"ObjType", _
                                                   "DocEntry", _

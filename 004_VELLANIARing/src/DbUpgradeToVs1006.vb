@@ -14,7 +14,7 @@ Friend Class DbUpgradeToVs1006
 
         CreaDescrizioneIvaUF()
 
-        _RingQueryCategory = B1.Common.DbUtil.GetQueryCategoryCode(DbUpgraderConst.RING_QUERY_CATEGORY_DESC)
+        _RingQueryCategory = Common.DbUtil.GetQueryCategoryCode(DbUpgraderConst.RING_QUERY_CATEGORY_DESC)
 
         _DescIvaDocServQry = CreaDescrizioneIvaDocServizioUQ()
         _DescIvaDocArtQry = CreaDescrizioneIvaDocArticoloUQ()
@@ -31,7 +31,7 @@ Friend Class DbUpgradeToVs1006
         Dim Sql As String = String.Format("SELECT T0.""{0}"" FROM ""OVTG"" T0 WHERE T0.""Code"" = $[$39.57.0]", _
                                           "Name")
 
-        Return B1.Common.DbUtil.AddUserQuery(_RingQueryCategory, _
+        Return Common.DbUtil.AddUserQuery(_RingQueryCategory, _
                                              DbUpgraderConst.UQ_DescIvaDocServizio, _
                                              Sql)
 
@@ -43,7 +43,7 @@ Friend Class DbUpgradeToVs1006
         Dim Sql As String = String.Format("SELECT T0.""{0}"" FROM ""OVTG"" T0 WHERE T0.""Code"" = $[$38.18.0]", _
                                           "Name")
 
-        Return B1.Common.DbUtil.AddUserQuery(_RingQueryCategory, _
+        Return Common.DbUtil.AddUserQuery(_RingQueryCategory, _
                                              DbUpgraderConst.UQ_DescIvaDocArticolo, _
                                              Sql)
 

@@ -21,7 +21,7 @@ Friend Class DbUpgradeToVs1008
         InserisciRecordAutorizzazioniBP()
 
         ' Looks up by name the category created in version 1004.
-        _RingQueryCategory = B1.Common.DbUtil.GetQueryCategoryCode(DbUpgraderConst.RING_QUERY_CATEGORY_DESC)
+        _RingQueryCategory = Common.DbUtil.GetQueryCategoryCode(DbUpgraderConst.RING_QUERY_CATEGORY_DESC)
 
         CreaDescrizioneIvaNotaCreditoAcqServizioFS()
         CreaDescrizioneIvaNotaCreditoAcqArticoloFS()
@@ -71,33 +71,33 @@ Friend Class DbUpgradeToVs1008
 
         ' Each key is recomputed after the previous insert. A maximum of 5 gives "00000006" here
         ' and "00000007" for the next row.
-        key = (B1.Common.DAL.UserTableDM.GetMaxCodiceUT("@BRABENEX_RPTFRMTYPE") + 1).ToString("00000000")
+        key = (Common.DAL.UserTableDM.GetMaxCodiceUT("@BRABENEX_RPTFRMTYPE") + 1).ToString("00000000")
 
         Sql = String.Format( _
             "INSERT INTO ""@BRABENEX_RPTFRMTYPE"" (""Code"", ""Name"", ""U_FormType"", ""U_CardCodeColId"", ""U_GridItemUID"") VALUES ('{0}', '{0}', '20251', '8', '3')", _
             key)
 
-        ComUtils.Release(B1.Common.DAL.B1Helper.ExecuteQuery(Sql))
+        ComUtils.Release(Common.DAL.B1Helper.ExecuteQuery(Sql))
 
-        key = (B1.Common.DAL.UserTableDM.GetMaxCodiceUT("@BRABENEX_RPTFRMTYPE") + 1).ToString("00000000")
+        key = (Common.DAL.UserTableDM.GetMaxCodiceUT("@BRABENEX_RPTFRMTYPE") + 1).ToString("00000000")
 
         Sql = String.Format( _
             "INSERT INTO ""@BRABENEX_RPTFRMTYPE"" (""Code"", ""Name"", ""U_FormType"", ""U_CardCodeColId"", ""U_GridItemUID"") VALUES ('{0}', '{0}', '20252', '8', '3')", _
             key)
 
-        ComUtils.Release(B1.Common.DAL.B1Helper.ExecuteQuery(Sql))
+        ComUtils.Release(Common.DAL.B1Helper.ExecuteQuery(Sql))
 
         '-----------------
         'Ricerca fat. ven
         '-----------------
 
-        key = (B1.Common.DAL.UserTableDM.GetMaxCodiceUT("@BRABENEX_CFLFRMTYPE") + 1).ToString("00000000")
+        key = (Common.DAL.UserTableDM.GetMaxCodiceUT("@BRABENEX_CFLFRMTYPE") + 1).ToString("00000000")
 
         Sql = String.Format( _
             "INSERT INTO ""@BRABENEX_CFLFRMTYPE"" (""Code"", ""Name"", ""U_FormType"", ""U_CardCodeColId"") VALUES ('{0}', '{0}', '10001', 'CardCode')", _
             key)
 
-        ComUtils.Release(B1.Common.DAL.B1Helper.ExecuteQuery(Sql))
+        ComUtils.Release(Common.DAL.B1Helper.ExecuteQuery(Sql))
 
     End Sub
 

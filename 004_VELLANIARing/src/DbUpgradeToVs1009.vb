@@ -23,7 +23,7 @@ Friend Class DbUpgradeToVs1009
 
         ' The next code is the current maximum plus one, zero-padded to eight digits: a maximum of
         ' 12 gives "00000013".
-        key = (B1.Common.DAL.UserTableDM.GetMaxCodiceUT("@BRABENEX_CFLFRMTYPE") + 1).ToString("00000000")
+        key = (Common.DAL.UserTableDM.GetMaxCodiceUT("@BRABENEX_CFLFRMTYPE") + 1).ToString("00000000")
 
         ' Code and Name share the key. The form type and the CardCode column id are fixed
         ' literals.
@@ -32,7 +32,7 @@ Friend Class DbUpgradeToVs1009
     key)
 
         ' The returned object is released at once because nothing is read from it.
-        ComUtils.Release(B1.Common.DAL.B1Helper.ExecuteQuery(Sql))
+        ComUtils.Release(Common.DAL.B1Helper.ExecuteQuery(Sql))
 
     End Sub
 

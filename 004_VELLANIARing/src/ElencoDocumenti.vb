@@ -141,7 +141,7 @@ Partial Public Class frmElencoDocumenti
                 ' ObjType is stored in every row even if not displayed, because the link
                 ' handler reads it back to choose which document to open.
                 dtData.SetValue(UID_ColObjType, i, docs(i).ObjectType)
-                dtData.SetValue(UID_ColDescrizione, i, ServiziDocumento.GetDescrizioneTipoDocumento(docs(i).ObjectType))
+                dtData.SetValue(UID_ColDescrizione, i, Common.Servizi.ServiziDocumento.GetDescrizioneTipoDocumento(docs(i).ObjectType))
                 dtData.SetValue(UID_ColDocEntry, i, docs(i).DocEntry)
                 dtData.SetValue(UID_ColDocNum, i, docs(i).DocNum)
                 dtData.SetValue(UID_ColDocDate, i, docs(i).DocDate)

@@ -130,7 +130,7 @@ Public Class ServiziArchiviazione
                                 ' removed below.
                                 doc.DocNum = -1
                             End If
-                            Utils.ComUtils.Release(jeObj)
+                            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(jeObj)
                         Else
                             'Documento AR.
                             Try
@@ -144,7 +144,7 @@ Public Class ServiziArchiviazione
                                 Else
                                     doc.DocNum = -1
                                 End If
-                                Utils.ComUtils.Release(sapDoc)
+                                PRINOFEN.Common.AppFX.Utils.ComUtils.Release(sapDoc)
                             Catch ex As Exception
                                 doc.DocNum = -1
                             End Try

@@ -101,7 +101,7 @@ Public Class ServiziComunicazioneLiquidazioneIva
     Public Shared Sub CreaFileXml(nomeCompletoFile As String, moduliElaborati As IList(Of ComunicazioneLiquidazioneIvaModulo), codiceFiscaleDichiarante As String, codiceCarica As Integer?,
                                   codiceFiscale As String, annoImposta As Integer,
                                   partitaIva As String, partitaIvaControllante As String, ultimoMese As Integer?, liquidazioneGruppo As Boolean?,
-                                  codiceFiscaleSocieta As String, firmaDichiarazione As Boolean, codiceFiscaleIntermediario As String, impegnoPresentazione As Integer?, dataImpegno As Date?, firmaIntermediario As Boolean?, flagConferma As Boolean?)
+                                  codiceFiscaleSocieta As String, firmaDichiarazione As Boolean, codiceFiscaleIntermediario As String, impegnoPresentazione As Integer?, dataImpegno As Date?, firmaIntermediario As Boolean?, Optional flagConferma As Boolean? = Nothing)
         Dim serviziComunicazioneLiquidazioneIva = New ServiziComunicazioneLiquidazioniPeriodicheIva
 
         Dim gruppo As Boolean?

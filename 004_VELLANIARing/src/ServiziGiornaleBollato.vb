@@ -34,7 +34,7 @@ Friend Class ServiziGiornaleBollato
 
         Else
             'carico il report esterno...
-            report = ServiziCrystalReport.LoadReportFromFile(ReportPath, RingParams.ConnessioneDb, Company.Server, Company.CompanyDB)
+            report = Common.Servizi.ServiziCrystalReport.LoadReportFromFile(ReportPath, RingParams.ConnessioneDb, Company.Server, Company.CompanyDB)
         End If
 
         'Inserimento parametri

@@ -46,7 +46,7 @@ Public Class ServiziMastriniContabili
         Else
             ' An empty path means the report embedded in the program is used. Otherwise the file
             ' is loaded and pointed at the current company database.
-            report = Servizi.ServiziCrystalReport.LoadReportFromFile(percorsoReport, RingParams.ConnessioneDb, Company.Server, Company.CompanyDB)
+            report = Common.Servizi.ServiziCrystalReport.LoadReportFromFile(percorsoReport, RingParams.ConnessioneDb, Company.Server, Company.CompanyDB)
         End If
         '-----------------------------------------------------------------------------------
 

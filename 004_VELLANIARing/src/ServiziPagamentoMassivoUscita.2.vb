@@ -374,7 +374,7 @@ Partial Public Class ServiziPagamentoMassivoUscita
         Private Shared Function BuildStrRiferimentoDoc(rata As DtoPagamentoMassivoUscita) As String
             Dim str As String = ""
 
-            str = ServiziDocumento.GetCodiceTipoDocumento(rata.TipoOggetto) & " "
+            str = Common.Servizi.ServiziDocumento.GetCodiceTipoDocumento(rata.TipoOggetto) & " "
             ' The reference number is preferred over the internal document number.
             If String.IsNullOrWhiteSpace(rata.NumeroRiferimento) Then
                 str &= rata.NumDoc

@@ -6,11 +6,14 @@ Partial Public Class ServiziPagamentoMassivoUscita
         ''' One supplier's share of the payment file; a Structure, so assignment copies the fields
         ''' but Rate's sequence stays shared.
         ''' </summary>
-        Private Structure DtoFileSEPA
+        Partial Private Structure DtoFileSEPA
             Public Property CardCode As String
             Public Property CardName As String
             Public Property Divisa As String
             Public Property IBAN As String
+            ''' <summary>
+            ''' DocEntry and NumRata may both be Nothing.
+            ''' </summary>
             Public Property DocEntry As Integer?
             Public Property NumRata As Integer?
             Public Property TotPagamento As Decimal

@@ -61,7 +61,7 @@ Friend Class ServiziRegistriIva
                 ' The database connection is reset only when credentials or a connection string
                 ' are configured; otherwise the report keeps its saved connection.
                 If RingParams.ConnessioneDb.CredenzialiOStringaConnessioneImpostati Then
-                    Servizi.ServiziCrystalReport.SetConnection(rpt, Company.Server, Company.CompanyDB, RingParams.ConnessioneDb)
+                    Common.Servizi.ServiziCrystalReport.SetConnection(rpt, Company.Server, Company.CompanyDB, RingParams.ConnessioneDb)
                 End If
             Else
                 Throw New ApplicationException(String.Format("File '{0}' inesistente.", NomeReport))

@@ -48,7 +48,7 @@ Partial Friend Class frmAnteprimaStampa
             Form.Freeze(False)
 
         Catch ex As Exception
-            Servizi.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             If TypeOf ex Is System.Runtime.InteropServices.COMException AndAlso
                CType(ex, System.Runtime.InteropServices.COMException).ErrorCode = -10 Then
                 'da ignorare
@@ -64,7 +64,7 @@ Partial Friend Class frmAnteprimaStampa
         Dim creationParams As SAPbouiCOM.FormCreationParams = sboApp.CreateObject(SAPbouiCOM.BoCreatableObjectType.cot_FormCreationParams)
 
         creationParams.FormType = FORM_TYPE
-        creationParams.UniqueID = AddOn.GenerateFormUID
+        creationParams.UniqueID = Common.AddOn.GenerateFormUID
         Form = sboApp.Forms.AddEx(creationParams)
 
     End Sub

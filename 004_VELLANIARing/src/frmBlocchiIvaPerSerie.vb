@@ -43,7 +43,7 @@ Partial Public Class frmBlocchiIvaPerSerie
 
             AddOn.StatusBarMsg("", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_None)
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             If Not (TypeOf ex Is Runtime.InteropServices.COMException) OrElse
                 CType(ex, Runtime.InteropServices.COMException).ErrorCode <> -10 Then
 
@@ -143,7 +143,7 @@ Partial Public Class frmBlocchiIvaPerSerie
             End With
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString())
         End Try
     End Sub
@@ -204,7 +204,7 @@ Partial Public Class frmBlocchiIvaPerSerie
                 AddOn.StatusBarMsg("Operazione completata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
             Catch ex As Exception
                 AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-                Servizi.ServiziLog.LogException(ex)
+                Common.Servizi.ServiziLog.LogException(ex)
                 AddOn.sboApp.MessageBox(ex.Message())
             End Try
         End If

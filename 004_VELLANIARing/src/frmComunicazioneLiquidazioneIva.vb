@@ -313,7 +313,7 @@ Partial Public Class frmComunicazioneLiquidazioneIva
 
         ' Drops the first two characters when the VAT number starts with the country code in
         ' Context.NazioneItalia, so only the number itself is kept.
-        If txtPartitaIVA.Value.StartsWith(Context.NazioneItalia) Then
+        If txtPartitaIVA.Value.StartsWith(Servizi.Context.NazioneItalia) Then
             txtPartitaIVA.Value = txtPartitaIVA.Value.Substring(2)
         End If
     End Sub

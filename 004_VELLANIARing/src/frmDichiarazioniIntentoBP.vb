@@ -59,7 +59,7 @@ Partial Public Class frmDichiarazioniIntentoBP
             AddOn.StatusBarMsg("")
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             If TypeOf ex Is System.Runtime.InteropServices.COMException AndAlso
                 CType(ex, System.Runtime.InteropServices.COMException).ErrorCode = -10 Then
                 ' SBO exception function canceled --> ignore
@@ -74,7 +74,7 @@ Partial Public Class frmDichiarazioniIntentoBP
 
 
         creationParams.FormType = FORM_TYPE
-        creationParams.XmlData = B1.Common.UI.UiUtils.EnableAdaptFontSizeInFormXmlData(My.Resources.DichiarazioniIntentoBP)
+        creationParams.XmlData = Common.UI.UiUtils.EnableAdaptFontSizeInFormXmlData(My.Resources.DichiarazioniIntentoBP)
         creationParams.UniqueID = AddOn.GenerateFormUID()
 
         Form = AddOn.sboApp.Forms.AddEx(creationParams)
@@ -83,7 +83,7 @@ Partial Public Class frmDichiarazioniIntentoBP
 
     Public Sub Show()
         If Form IsNot Nothing Then
-            B1.Common.UI.UiUtils.CentraForm(Form)
+            Common.UI.UiUtils.CentraForm(Form)
             Form.Visible = True
         End If
     End Sub
@@ -186,7 +186,7 @@ Partial Public Class frmDichiarazioniIntentoBP
 
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString)
         End Try
     End Sub
@@ -262,7 +262,7 @@ Partial Public Class frmDichiarazioniIntentoBP
             Catch ex As Exception
                 AddOn.StatusBarMsg("Errore durante l'operazione.", BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Error)
                 AddOn.sboApp.MessageBox(ex.Message)
-                Servizi.ServiziLog.LogException(ex)
+                Common.Servizi.ServiziLog.LogException(ex)
             End Try
         Else
             AddOn.StatusBarMsg("Operazione annullata.", BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Warning)
@@ -327,7 +327,7 @@ Partial Public Class frmDichiarazioniIntentoBP
         Catch ex As Exception
             AddOn.StatusBarMsg("Errore durante l'operazione.", BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Error)
             AddOn.sboApp.MessageBox(ex.ToString)
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
         End Try
     End Sub
     #End Region

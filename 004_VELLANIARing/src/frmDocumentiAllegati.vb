@@ -63,7 +63,7 @@ Partial Public Class frmDocumentiAllegati
             SetData(_ObjectType, _DocEntry)
             Form.Freeze(False)
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(String.Format("Errore durante il caricamento della form {0}: {1}", FORM_TYPE, ex.ToString), 1, "Ok")
         End Try
     End Sub
@@ -138,7 +138,7 @@ Partial Public Class frmDocumentiAllegati
 
             dt = Nothing
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString, 1, "Ok")
         Finally
             Form.Freeze(False)
@@ -158,7 +158,7 @@ Partial Public Class frmDocumentiAllegati
                 columnOnj.ValidValues.Add(att.Codice, att.Descrizione)
             Next
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString, 1, "Ok")
         End Try
     End Sub
@@ -187,7 +187,7 @@ Partial Public Class frmDocumentiAllegati
                     Form.EnableMenu("1293", False)
                 End If
             Catch ex As Exception
-                Servizi.ServiziLog.LogException(ex)
+                Common.Servizi.ServiziLog.LogException(ex)
                 AddOn.sboApp.MessageBox(ex.ToString, 1, "Ok")
             End Try
         End If
@@ -216,7 +216,7 @@ Partial Public Class frmDocumentiAllegati
                             Try
                                 Process.Start(filename)
                             Catch ex As Exception
-                                Servizi.ServiziLog.LogException(ex)
+                                Common.Servizi.ServiziLog.LogException(ex)
                                 AddOn.sboApp.MessageBox("Errore durante l'apertura del file " & filename, 1, "Ok")
                             End Try
                         Case "1293"
@@ -234,7 +234,7 @@ Partial Public Class frmDocumentiAllegati
                     End Select
                 End If
             Catch ex As Exception
-                Servizi.ServiziLog.LogException(ex)
+                Common.Servizi.ServiziLog.LogException(ex)
                 AddOn.sboApp.MessageBox(ex.ToString, 1, "Ok")
             End Try
         End If
@@ -284,7 +284,7 @@ Partial Public Class frmDocumentiAllegati
                         AddOn.StatusBarMsg("Operazione terminata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                     Catch ex As Exception
                         AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-                        Servizi.ServiziLog.LogException(ex)
+                        Common.Servizi.ServiziLog.LogException(ex)
                         AddOn.sboApp.MessageBox(ex.ToString, 1, "Ok")
                         ' After a failed save the grid is reloaded, so it shows what is actually
                         ' stored rather than the edits that failed.

@@ -51,7 +51,7 @@ Partial Public Class frmElencoAnomalieSpesometro
 
 			AddOn.StatusBarMsg()
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.sboApp.MessageBox($"Errore durante il caricamento della form {FORM_TYPE}: {ex.ToString}")
 		End Try
 	End Sub
@@ -110,7 +110,7 @@ Partial Public Class frmElencoAnomalieSpesometro
 					' document columns are not set.
 					If docs(i).DocEntry.HasValue Then
 						.SetValue(UID_ColObjType, i, docs(i).ObjectType)
-						.SetValue(UID_ColObjTypeDesc, i, Servizi.ServiziDocumento.GetDescrizioneTipoDocumento(docs(i).ObjectType))
+						.SetValue(UID_ColObjTypeDesc, i, Common.Servizi.ServiziDocumento.GetDescrizioneTipoDocumento(docs(i).ObjectType))
 						.SetValue(UID_ColDocEntry, i, docs(i).DocEntry)
 						.SetValue(UID_ColDocNum, i, docs(i).DocNum)
 						.SetValue(UID_ColDocDate, i, docs(i).DocDate)
@@ -122,7 +122,7 @@ Partial Public Class frmElencoAnomalieSpesometro
 
 			ResizeColumns()
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.sboApp.MessageBox(ex.ToString)
 		End Try
 	End Sub

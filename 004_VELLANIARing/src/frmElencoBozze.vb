@@ -45,7 +45,7 @@ Partial Public Class frmElencoBozze
             Form.Freeze(False)
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(String.Format("Errore durante il caricamento della form {0}: {1}", FORM_TYPE, ex.ToString()))
         End Try
     End Sub
@@ -93,6 +93,8 @@ Partial Public Class frmElencoBozze
     End Sub
 
     Private Sub SetEventFilters()
+        AddOn.AddEventFilter(SAPbouiCOM.BoEventTypes.et_ALL_EVENTS, FORM_TYPE)
+        AddHandlers()
     End Sub
 
     Private Sub SetData(docs As IList(Of SAPbobsCOM.Documents))
@@ -118,7 +120,7 @@ Partial Public Class frmElencoBozze
 
             ResizeColumns()
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString())
         End Try
     End Sub

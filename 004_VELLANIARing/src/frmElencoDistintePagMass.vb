@@ -2,7 +2,7 @@ Imports VELLANIA.Common
 Imports VELLANIA.Common.Servizi
 Imports VELLANIA.Common.XmlStructure
 
-Public Class frmElencoDistintePagMass
+Partial Public Class frmElencoDistintePagMass
 
     ''' <summary>
     ''' Also the key for this form's event filters.
@@ -249,6 +249,7 @@ Public Class frmElencoDistintePagMass
     Private Sub RemoveFilters()
 
         AddOn.RemoveEventFilters(FORM_TYPE)
+        RemoveHandlers()
 
     End Sub
 
@@ -257,6 +258,7 @@ Public Class frmElencoDistintePagMass
         AddOn.AddEventFilter(SAPbouiCOM.BoEventTypes.et_ALL_EVENTS, FORM_TYPE)
         ' The grid also gets its own click filter, added alongside the form-wide one.
         AddOn.AddEventFilter(SAPbouiCOM.BoEventTypes.et_CLICK, FORM_TYPE, UID_grdDoc)
+        AddHandlers()
 
     End Sub
 

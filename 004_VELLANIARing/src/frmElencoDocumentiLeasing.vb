@@ -113,7 +113,7 @@ Partial Public Class frmElencoDocumentiLeasing
                 .Rows.Add(docs.Count)
                 For r = 0 To docs.Count - 1
                     .SetValue(UID_ColObjType, r, docs(r).ObjectType)
-                    .SetValue(UID_ColDescrizione, r, ServiziDocumento.GetDescrizioneTipoDocumento(docs(r).ObjectType))
+                    .SetValue(UID_ColDescrizione, r, Common.Servizi.ServiziDocumento.GetDescrizioneTipoDocumento(docs(r).ObjectType))
                     .SetValue(UID_ColDocEntry, r, docs(r).DocEntry)
                     .SetValue(UID_ColDocNum, r, docs(r).DocNum)
                     .SetValue(UID_ColDocDate, r, docs(r).DocDate)

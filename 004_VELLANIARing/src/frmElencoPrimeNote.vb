@@ -41,7 +41,7 @@ Partial Public Class frmElencoPrimeNote
 
 			AddOn.StatusBarMsg()
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.sboApp.MessageBox($"Errore durante il caricamento della form {FORM_TYPE}: {ex.ToString}")
 		End Try
 	End Sub
@@ -98,7 +98,7 @@ Partial Public Class frmElencoPrimeNote
 
 			ResizeColumns()
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.sboApp.MessageBox(ex.ToString)
 		End Try
 	End Sub

@@ -29,7 +29,7 @@ Partial Public Class frmGestPagUscita
             Form.Freeze(False)
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString())
         End Try
 

@@ -54,7 +54,7 @@ Partial Friend Class frmGestioneLicenza
 
 			AddOn.StatusBarMsg()
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			' COM errors with ErrorCode -10 are only logged. Every other exception is also shown
 			' in a message box.
 			If Not TypeOf ex Is System.Runtime.InteropServices.COMException OrElse CType(ex, System.Runtime.InteropServices.COMException).ErrorCode <> -10 Then
@@ -113,7 +113,7 @@ Partial Friend Class frmGestioneLicenza
 
 	Private Sub SetData()
 		Try
-			Dim installInfo As BO.AddonInstallInfo = DAL.AddonsDM.GetByName(AddonInfo.Name)
+			Dim installInfo As Common.BO.AddonInstallInfo = Common.DAL.AddonsDM.GetByName(AddonInfo.Name)
 
 			AddOn.SetUdsValue(Form, UID_txtChiaveLicenza, installInfo.ChiaveLicenza)
 			AddOn.SetUdsValue(Form, UID_txtNumeroUtenti, installInfo.NumeroUtenti)
@@ -121,7 +121,7 @@ Partial Friend Class frmGestioneLicenza
 			CaricaGriglieUtenti()
 			AggiornaLicenzeDisponibili()
 		Catch ex As Exception
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 			AddOn.sboApp.MessageBox(ex.ToString)
 		End Try
 	End Sub
@@ -255,7 +255,7 @@ Partial Friend Class frmGestioneLicenza
 			' If the save fails, Close is not reached and the form stays open.
 			AddOn.StatusBarMsg("Errore durante l'operazione.",, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
 			AddOn.sboApp.MessageBox(ex.Message)
-			Servizi.ServiziLog.LogException(ex)
+			Common.Servizi.ServiziLog.LogException(ex)
 		End Try
 	End Sub
 

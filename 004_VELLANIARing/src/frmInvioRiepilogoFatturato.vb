@@ -50,7 +50,7 @@ Partial Public Class frmInvioRiepilogoFatturato
             SetForm()
             Form.Freeze(False)
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(String.Format("Errore durante il caricamento della form {0}: {1}", FORM_TYPE, ex.ToString), 1, "Ok")
         End Try
     End Sub
@@ -149,7 +149,7 @@ Partial Public Class frmInvioRiepilogoFatturato
                     Close()
                 Catch ex As Exception
                     AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-                    Servizi.ServiziLog.LogException(ex)
+                    Common.Servizi.ServiziLog.LogException(ex)
                     AddOn.sboApp.MessageBox(ex.ToString, 1, "Ok")
                 End Try
             End If

@@ -5,7 +5,7 @@ Imports VELLANIA.Common
 ''' into the fields, writes them back after a successful file, and numbers each file with a counter
 ''' kept in those defaults.
 ''' </summary>
-Friend Class frmLiquidazioneIvaCreaFileF24
+Partial Friend Class frmLiquidazioneIvaCreaFileF24
 
     ''' <summary>
     ''' Also the key for the event filter added in SetEventFilters and removed on unload.
@@ -83,7 +83,7 @@ Friend Class frmLiquidazioneIvaCreaFileF24
             ' Clears any message left on the status bar while the form was built.
             AddOn.StatusBarMsg("", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_None)
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             ' A COMException with ErrorCode -10 is logged but not shown to the user. Any other
             ' failure is also shown in a message box.
             If Not (TypeOf ex Is System.Runtime.InteropServices.COMException AndAlso DirectCast(ex, System.Runtime.InteropServices.COMException).ErrorCode = -10) Then
@@ -210,7 +210,7 @@ Friend Class frmLiquidazioneIvaCreaFileF24
 
         Dim objBanks As SAPbobsCOM.Banks = VELLANIA.Ring.Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oBanks)
 
-        Dim br As SAPbobsCOM.HouseBankAccounts = Servizi.ServiziHouseBankAccounts.GetAll
+        Dim br As SAPbobsCOM.HouseBankAccounts = Common.Servizi.ServiziHouseBankAccounts.GetAll
         Dim totRows As Integer = br.Browser.RecordCount
         ' The loop walks the browser RecordCount times with MoveNext, starting from the record
         ' GetAll positions on.
@@ -298,7 +298,7 @@ Friend Class frmLiquidazioneIvaCreaFileF24
             End If
         Catch ex As Exception
             AddOn.StatusBarMsg("Errore durante l'operazione.")
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.Message)
         End Try
     End Sub
@@ -333,7 +333,7 @@ Friend Class frmLiquidazioneIvaCreaFileF24
             End If
         Catch ex As Exception
             AddOn.StatusBarMsg("Errore durante l'operazione.")
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.Message)
         Finally
             Form.Freeze(False)
@@ -497,7 +497,7 @@ Friend Class frmLiquidazioneIvaCreaFileF24
                 AddOn.StatusBarMsg(exBus.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
             Catch ex As Exception
                 AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-                Servizi.ServiziLog.LogException(ex)
+                Common.Servizi.ServiziLog.LogException(ex)
                 sboApp.MessageBox(ex.Message)
             Finally
                 Me.Form.Freeze(False)

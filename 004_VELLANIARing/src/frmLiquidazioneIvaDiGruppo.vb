@@ -178,7 +178,7 @@ Partial Public Class frmLiquidazioneIvaDiGruppo
 
 #Region "Events Menu Event Handlers"
 
-    Private Sub frmLiquidazioneIvaDiGruppo_BeforeMenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent, ByRef bubbleEvent As Boolean) Handles Me.BeforeMenuEvent
+    Private Sub frmLiquidazioneIvaDiGruppo_BeforeMenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent, ByRef bubbleEvent As Boolean) Handles Me.BeforeMenuClick
         Try
             Select Case pVal.MenuUID
                 Case "519" 'stampa
@@ -192,7 +192,7 @@ Partial Public Class frmLiquidazioneIvaDiGruppo
         End Try
     End Sub
 
-    Private Sub frmLiquidazioneIvaDiGruppo_AfterMenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent) Handles Me.AfterMenuEvent
+    Private Sub frmLiquidazioneIvaDiGruppo_AfterMenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent) Handles Me.AfterMenuClick
         Try
             Select Case pVal.MenuUID
                 Case "1282", "1281"

@@ -75,7 +75,7 @@ Partial Public Class frmMastriniProvvisori
             Form.Freeze(False)
 
         Catch ex As Exception
-            Servizi.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             If TypeOf ex Is System.Runtime.InteropServices.COMException AndAlso
                CType(ex, System.Runtime.InteropServices.COMException).ErrorCode = -10 Then
                 'da ignorare
@@ -204,7 +204,7 @@ Partial Public Class frmMastriniProvvisori
             Grd.CollapseLevel = 1
 
         Catch ex As Exception
-            Servizi.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.ToString)
         End Try
 
@@ -341,7 +341,7 @@ Partial Public Class frmMastriniProvvisori
             End If
 
         Catch ex As Exception
-            Servizi.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.ToString)
         End Try
 

@@ -233,7 +233,7 @@ Partial Public Class frmPagamentiMassiviEntrata
         Me.Form.Settings.Enabled = False
 
         ' attiva/disattiva controlli filiali
-        If Not Context.B1Params.FilialiMultipleAttive Then
+        If Not Servizi.Context.B1Params.FilialiMultipleAttive Then
             Me.lblFiliale.Item.Visible = False
             Me.cboFiliale.Item.Visible = False
         End If
@@ -613,7 +613,7 @@ Partial Public Class frmPagamentiMassiviEntrata
 
     Private Sub CaricaComboFiliali()
 
-        If Context.B1Params.FilialiMultipleAttive Then
+        If Servizi.Context.B1Params.FilialiMultipleAttive Then
 
             Dim allBPL As BusinessPlaces
 
@@ -695,7 +695,7 @@ Partial Public Class frmPagamentiMassiviEntrata
             r.AddCell(Me.UID_ColCodiceRegolaDistribuzione5, dto.CodiceRegolaDistribuzione5)
             ' IdDto ties the row to its DTO in _ListaRate, whatever the row's position.
             r.AddCell(Me.UID_ColIdDto, dto.IdDto)
-            r.AddCell(Me.UID_ColTipoDoc, ServiziDocumento.GetCodiceTipoDocumento(dto.TipoOggetto))
+            r.AddCell(Me.UID_ColTipoDoc, Common.Servizi.ServiziDocumento.GetCodiceTipoDocumento(dto.TipoOggetto))
 
             dt.Rows.Add(r)
 
@@ -1013,7 +1013,7 @@ Partial Public Class frmPagamentiMassiviEntrata
         Me.grdPagamenti.Columns.Item(UID_ColModalitaPagamento).Editable = True
 
         ' colonna filiale
-        Me.ColFiliale.Visible = Context.B1Params.FilialiMultipleAttive
+        Me.ColFiliale.Visible = Servizi.Context.B1Params.FilialiMultipleAttive
         ' The branch column is shown only with multiple branches and is read-only. It displays the
         ' branch name.
         Me.ColFiliale.Editable = False

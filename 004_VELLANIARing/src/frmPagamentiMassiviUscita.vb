@@ -173,7 +173,7 @@ Partial Public Class frmPagamentiMassiviUscita
         Form.Settings.Enabled = False 'Abilita menu layout griglia 
 
         'gestisce la visibilità dei campi relativi al filtro per filiale
-        If Context.B1Params.FilialiMultipleAttive = False Then
+        If Servizi.Context.B1Params.FilialiMultipleAttive = False Then
             lblFiliale.Item.Visible = False
             cboFiliale.Item.Visible = False
         End If
@@ -506,7 +506,7 @@ Partial Public Class frmPagamentiMassiviUscita
     ''' names.
     ''' </summary>
     Private Sub CaricaComboFiliali()
-        If Context.B1Params.FilialiMultipleAttive = False Then Return
+        If Servizi.Context.B1Params.FilialiMultipleAttive = False Then Return
 
         cboFiliale.ValidValues.Add("", "")
         ColFiliale.ValidValues.Add("", "")
@@ -545,7 +545,7 @@ Partial Public Class frmPagamentiMassiviUscita
     Private Sub CalcolaMostraTotali(lista As IList(Of DtoPagamentoMassivoUscita))
         txtNumeroRate.Value = lista.Count.ToString
 
-        Dim totImportoRate As Decimal = lista.Where(Function(Rata As DtoPagamentoMassivoUscita) Rata.Divisa = Context.B1Params.DivisaLocale).
+        Dim totImportoRate As Decimal = lista.Where(Function(Rata As DtoPagamentoMassivoUscita) Rata.Divisa = Servizi.Context.B1Params.DivisaLocale).
                                                 Select(Function(Rata As DtoPagamentoMassivoUscita) Rata.ResiduoRata).
                                                 Sum
 
@@ -602,7 +602,7 @@ Partial Public Class frmPagamentiMassiviUscita
             rwRata.AddCell(UID_ColCodiceRegolaDistribuzione5, oDoc.CodiceRegolaDistribuzione5)
             ' IdDto links the grid row back to its entry in _ListaRate.
             rwRata.AddCell(UID_ColIdDto, oDoc.IdDto)
-            rwRata.AddCell(UID_ColTipoDoc, ServiziDocumento.GetCodiceTipoDocumento(oDoc.TipoOggetto))
+            rwRata.AddCell(UID_ColTipoDoc, Common.Servizi.ServiziDocumento.GetCodiceTipoDocumento(oDoc.TipoOggetto))
             rwRata.AddCell(UID_ColNumeroDoc, oDoc.NumDoc)
             rwRata.AddCell(UID_ColOsservazioni, oDoc.Osservazioni)
             rwRata.AddCell(UID_ColCIG, oDoc.CIG)
@@ -857,7 +857,7 @@ Partial Public Class frmPagamentiMassiviUscita
 
     Private Sub SetGrid()
         grdPagamenti.Columns.Item(UID_ColDocEntry).TitleObject.Caption = ""
-        ColFiliale.Visible = Context.B1Params.FilialiMultipleAttive
+        ColFiliale.Visible = Servizi.Context.B1Params.FilialiMultipleAttive
         ColFiliale.Editable = False
         ColFiliale.DisplayType = BoComboDisplayType.cdt_Description
 
@@ -904,8 +904,8 @@ Partial Public Class frmPagamentiMassiviUscita
         End If
 
         'divisa diversa dalla divisa di sistema
-        If dt.GetValue(UID_ColDivisa, row).ToString <> Context.B1Params.DivisaLocale Then
-            messaggio = "La funzione attualmente non supporta documenti con divisa diversa da " & Context.B1Params.DivisaLocale & "."
+        If dt.GetValue(UID_ColDivisa, row).ToString <> Servizi.Context.B1Params.DivisaLocale Then
+            messaggio = "La funzione attualmente non supporta documenti con divisa diversa da " & Servizi.Context.B1Params.DivisaLocale & "."
             Return False
         End If
 

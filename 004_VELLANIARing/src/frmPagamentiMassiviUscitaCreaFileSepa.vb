@@ -74,7 +74,7 @@ Partial Friend Class frmPagamentiMassiviUscitaCreaFileSepa
 
             AddOn.StatusBarMsg("")
         Catch ex As Exception
-            B1.Common.Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             ' A COM error with code -10 is only logged. Any other failure is also shown to the
             ' user with the form type and full exception text.
             If Not (TypeOf ex Is System.Runtime.InteropServices.COMException AndAlso
@@ -91,7 +91,7 @@ Partial Friend Class frmPagamentiMassiviUscitaCreaFileSepa
             sboApp.CreateObject(SAPbouiCOM.BoCreatableObjectType.cot_FormCreationParams)
         formCreationParams.FormType = FORM_TYPE
         formCreationParams.XmlData =
-            B1.Common.UI.UiUtils.EnableAdaptFontSizeInFormXmlData(My.Resources.PagamentiMassiviUscitaFileSepa)
+            Common.UI.UiUtils.EnableAdaptFontSizeInFormXmlData(My.Resources.PagamentiMassiviUscitaFileSepa)
         formCreationParams.UniqueID = AddOn.GenerateFormUID
 
         Form = sboApp.Forms.AddEx(formCreationParams)
@@ -102,7 +102,7 @@ Partial Friend Class frmPagamentiMassiviUscitaCreaFileSepa
 
         ' Form is Nothing when creation failed in the constructor, and then nothing is shown.
         If Form IsNot Nothing Then
-            B1.Common.UI.UiUtils.CentraForm(Form)
+            Common.UI.UiUtils.CentraForm(Form)
             Form.Visible = True
         End If
 
@@ -235,7 +235,7 @@ Partial Friend Class frmPagamentiMassiviUscitaCreaFileSepa
             Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oBanks)
 
         Dim hbas As SAPbobsCOM.HouseBankAccounts =
-            B1.Common.Servizi.ServiziHouseBankAccounts.GetAll
+            Common.Servizi.ServiziHouseBankAccounts.GetAll
 
         Dim tempHBAs As New List(Of (AbsoluteEntry As String, DisplayName As String))
         Dim display As String
@@ -386,7 +386,7 @@ Partial Friend Class frmPagamentiMassiviUscitaCreaFileSepa
             AddOn.StatusBarMsg("Errore durante l'operazione.",
                               SAPbouiCOM.BoMessageTime.bmt_Short,
                               SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-            B1.Common.Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.Message)
         Finally
             ' Unfreezes whether generation succeeded or threw.

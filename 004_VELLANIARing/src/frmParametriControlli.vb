@@ -160,7 +160,7 @@ Friend NotInheritable Class frmParametriControlli
             SetUdsValue(oForm, UID_chkBloccaSeSuperoPlafondDI, If(p.Controlli.BloccaFattureCheSuperanoPlafondDichiarazioneIntento, "Y", "N"))
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString)
         End Try
 

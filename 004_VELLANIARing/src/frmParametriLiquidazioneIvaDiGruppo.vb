@@ -85,7 +85,7 @@ Partial Friend Class frmParametriLiquidazioneIvaDiGruppo
         With mtxSocieta.Columns
             ' Both name columns bind to the same field and only one is visible. Only the SQL
             ' column gets the database list in LoadComboNomeDbSocieta.
-            If Context.IsHana Then
+            If Servizi.Context.IsHana Then
                 .Item(UID_ColNomeDBSocietaSql).Visible = False
                 .Item(UID_ColNomeDBSocietaHana).Visible = True
                 .Item(UID_ColNomeDBSocietaHana).DataBind.SetBound(True, TABLE_NAME_SOCIETA, UDF_NomeDbSocieta)
@@ -222,9 +222,9 @@ Partial Friend Class frmParametriLiquidazioneIvaDiGruppo
                 ' stays Nothing until a load or update has happened.
                 Case SAPbouiCOM.BoEventTypes.et_FORM_DATA_UPDATE, SAPbouiCOM.BoEventTypes.et_FORM_DATA_LOAD
                     'Ricarica Context
-                    Context.LoadParametriLiquidazioneIvaDiGruppo()
+                    Servizi.Context.LoadParametriLiquidazioneIvaDiGruppo()
                     'Aggiornamento dati in entity
-                    ParLiqIvaGrp = Context.ParametriLiquidazioneIvaDiGruppo
+                    ParLiqIvaGrp = Servizi.Context.ParametriLiquidazioneIvaDiGruppo
             End Select
         Catch ex As Exception
             UiUtils.ShowAndLogGeneralException(ex)

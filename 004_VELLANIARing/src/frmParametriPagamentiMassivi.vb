@@ -69,7 +69,7 @@ Friend NotInheritable Class frmParametriPagamentiMassivi
             AddOn.SetUdsValue(uds, chkPagUscitaCreaPagamentoPerRata, If(p.PagamentiMassiviUscita.CreaUnPagamentoPerOgniRata, "Y", "N"))
             AddOn.SetUdsValue(uds, chkPagEntrataCreaPagamentoPerRata, If(p.PagamentiMassiviEntrata.CreaUnPagamentoPerOgniRata, "Y", "N"))
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString)
         End Try
     End Sub

@@ -101,7 +101,7 @@ Friend NotInheritable Class frmParametriRateiRisconti
             AddOn.SetUdsValue(uds, chkBloccaCreazioneDocSenzaInfo, If(p.RateiRisconti.BloccaCreazioneDocSenzaInfo, "Y", "N"))
             AddOn.SetUdsValue(uds, chkValorizzaRegoleRigaRateoRisconto, If(p.RateiRisconti.ValorizzaRegoleDistribuzioneSullaRigaRateoRisconto, "Y", "N"))
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString)
         End Try
     End Sub

@@ -85,7 +85,7 @@ Partial Friend MustInherit Class frmParametriSchedaBase
             SetForm()
             Form.Freeze(False)
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(String.Format("Errore durante il caricamento della form {0}: {1}", FORM_TYPE, ex.ToString), 1, "Ok")
         End Try
     End Sub

@@ -72,7 +72,7 @@ Friend NotInheritable Class frmParametriServizi
     Private Sub CaricaCombo()
         ' The journal entry object type is passed as its numeric code in string form. Both combos
         ' receive the same list of series.
-        Dim series = Servizi.ServiziSeries.GetSeriesValide(CStr(SAPbobsCOM.BoObjectTypes.oJournalEntries))
+        Dim series = Common.Servizi.ServiziSeries.GetSeriesValide(CStr(SAPbobsCOM.BoObjectTypes.oJournalEntries))
         For Each serie In series
             ' The key is the series number as text, which UpdateParams reads back from
             ' Selected.Value.
@@ -92,7 +92,7 @@ Friend NotInheritable Class frmParametriServizi
                 If p.Servizi.PrimaNotaCompensazioneContiAcquistiSeriePeriodoCorrente > 0 Then .Item(cboSerie2.DataBind.Alias).ValueEx = p.Servizi.PrimaNotaCompensazioneContiAcquistiSeriePeriodoCorrente
             End With
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString)
         End Try
     End Sub

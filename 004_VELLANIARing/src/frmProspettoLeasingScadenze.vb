@@ -8,7 +8,7 @@ Imports VELLANIA.Common.UI
 Imports VELLANIA.Ring.BO
 Imports VELLANIA.Ring.Servizi
 
-Public Class frmProspettoLeasingScadenze
+Partial Public Class frmProspettoLeasingScadenze
 
 #Region "Costanti"
 

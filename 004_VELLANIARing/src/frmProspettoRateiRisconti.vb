@@ -478,7 +478,7 @@ Partial Public Class frmProspettoRateiRisconti
                     ' The string form of each enum value is the combo key. BuildQuery turns it
                     ' back into the enum with Enum.Parse, and CaricaComboFiltroSerie passes the
                     ' same string to LoadSeries as the document type.
-                    .Add(CType(tipo, String), ServiziDocumento.GetDescrizioneTipoDocumento(CType(tipo, String)))
+                    .Add(CType(tipo, String), Common.Servizi.ServiziDocumento.GetDescrizioneTipoDocumento(CType(tipo, String)))
                 End If
             Next
         End With

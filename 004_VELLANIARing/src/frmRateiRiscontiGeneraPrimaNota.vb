@@ -2,7 +2,7 @@ Imports VELLANIA.Common
 Imports VELLANIA.Common.Servizi
 Imports VELLANIA.Ring.BO
 
-Friend Class frmRateiRiscontiGeneraPrimaNota
+Partial Friend Class frmRateiRiscontiGeneraPrimaNota
 
 #Region "Definizioni"
 

@@ -65,7 +65,7 @@ Partial Public Class frmRegistriIvaProgressivi
 
     Public Sub Show()
         If Me.Form IsNot Nothing Then
-            Call B1.Common.UI.UiUtils.CentraForm(Me.Form)
+            Call Common.UI.UiUtils.CentraForm(Me.Form)
             Me.Form.Visible = True
         End If
     End Sub
@@ -335,7 +335,7 @@ Partial Public Class frmRegistriIvaProgressivi
         End With
 
         'eliminazione dei progressivi in arrivo dalle colonne
-        For Each Id In ListaEliminati
+        For Each Id As String In ListaEliminati
             Servizi.ServiziRegistroIvaProgressivo.Elimina(Id)
         Next
     End Sub

@@ -124,7 +124,7 @@ Friend NotInheritable Class frmReportAnalisiAcquisti
             End Select
         Catch ex As Exception
             StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString)
         End Try
     End Sub

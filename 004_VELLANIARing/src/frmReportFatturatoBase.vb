@@ -33,7 +33,7 @@ Partial Friend MustInherit Class frmReportFatturatoBase
             Form.Freeze(False)
 
         Catch ex As Exception
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString())
         End Try
 
@@ -112,7 +112,7 @@ Partial Friend MustInherit Class frmReportFatturatoBase
                     End If
 
                 Catch ex As Exception
-                    Servizi.ServiziLog.LogException(ex)
+                    Common.Servizi.ServiziLog.LogException(ex)
                     AddOn.sboApp.MessageBox(ex.ToString())
                 End Try
 
@@ -200,7 +200,7 @@ Partial Friend MustInherit Class frmReportFatturatoBase
 
         Catch ex As Exception
             AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox(ex.ToString())
         End Try
 

@@ -86,7 +86,7 @@ Partial Friend Class frmSceltaContiDaEscludere
                 ' picker are appended after them.
                 query.OrdinaPerNomeConto = True
 
-                Dim chartOfAccounts As SAPbobsCOM.ChartOfAccounts = Servizi.ServiziChartOfAccounts.EseguiQuery(query)
+                Dim chartOfAccounts As SAPbobsCOM.ChartOfAccounts = Common.Servizi.ServiziChartOfAccounts.EseguiQuery(query)
                 Dim b1DataTable As New XmlStructure.B1DataTableStructure.DataTable()
                 ' The serialized table must carry the grid's DataTable UID, or LoadSerializedXML
                 ' will not load into it.
@@ -192,7 +192,7 @@ Partial Friend Class frmSceltaContiDaEscludere
             If cflEvent.SelectedObjects.Rows.Count > 0 Then
                 ' Snapshot of the rows already in the grid, used to skip codes that are already
                 ' listed.
-                Dim currentB1DataTable = Servizi.ServiziDataTable.GetDotNetDataTable(grdConti.DataTable)
+                Dim currentB1DataTable = Common.Servizi.ServiziDataTable.GetDotNetDataTable(grdConti.DataTable)
                 Dim newB1DataTable As New XmlStructure.B1DataTableStructure.DataTable()
                 newB1DataTable.Uid = grdConti.DataTable.UniqueID
                 Dim sapDataTable As SAPbouiCOM.DataTable = cflEvent.SelectedObjects

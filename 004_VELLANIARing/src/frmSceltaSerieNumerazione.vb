@@ -38,7 +38,7 @@ Partial Friend Class frmSceltaSerieNumerazione
             CaricaCombo()
 
             'Carico elenco completo serie
-            ElencoCompletoSerie = Servizi.ServiziSeries.GetAllDocumento()
+            ElencoCompletoSerie = Common.Servizi.ServiziSeries.GetAllDocumento()
 
             ' Selects the first value added in CaricaIndicatorePeriodo, the no-filter entry. The
             ' full series list is loaded before this, because CaricaGriglia builds the grid only
@@ -93,7 +93,7 @@ Partial Friend Class frmSceltaSerieNumerazione
             ' The empty key means no period filter. CaricaGriglia treats a blank or whitespace
             ' value the same way.
             .Add(String.Empty, "Tutti i periodi")
-            Dim listaPeriodi = Servizi.ServiziPeriodIndicator.GetAll()
+            Dim listaPeriodi = Common.Servizi.ServiziPeriodIndicator.GetAll()
             For Each PeriodIndicator In listaPeriodi
                 ' The indicator code is used both as the stored value and as the displayed text.
                 .Add(PeriodIndicator.Indicator, PeriodIndicator.Indicator)
@@ -139,7 +139,7 @@ Partial Friend Class frmSceltaSerieNumerazione
             grdSerie.DataTable.LoadSerializedXML(SAPbouiCOM.BoDataTableXmlSelect.dxs_DataOnly, b1DataTable.Serialize)
         Catch ex As Exception
             AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.Message)
         Finally
             Me.Form.Freeze(False)
@@ -208,7 +208,7 @@ Partial Friend Class frmSceltaSerieNumerazione
             CaricaGriglia()
         Catch ex As Exception
             AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.Message)
         End Try
     End Sub
@@ -249,7 +249,7 @@ Partial Friend Class frmSceltaSerieNumerazione
             _SelColChecked(dt, checked, row)
         Catch ex As Exception
             AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-            Servizi.ServiziLog.LogException(ex)
+            Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.Message)
         Finally
             Me.Form.Freeze(False)

@@ -212,7 +212,7 @@ Partial Public Class frmTrasformazioneBozze
             For Each ot As SAPbobsCOM.BoObjectTypes In GetTipiOggetto()
                 ' The value is the numeric object type as text, which LoadSeries later takes as
                 ' the object code.
-                .Add(CInt(ot).ToString, ServiziDocumento.GetDescrizioneTipoDocumento(ot))
+                .Add(CInt(ot).ToString, Common.Servizi.ServiziDocumento.GetDescrizioneTipoDocumento(ot))
             Next
         End With
 
@@ -268,7 +268,7 @@ Partial Public Class frmTrasformazioneBozze
             ' Every loaded row starts unchecked, which resets the selection on each reload.
             r.AddCell(UID_ColSel, "N")
             r.AddCell(UID_ColObjType, item.DocObjectCode)
-            r.AddCell(UID_ColDesTipoDoc, ServiziDocumento.GetDescrizioneTipoDocumento(item.DocObjectCode))
+            r.AddCell(UID_ColDesTipoDoc, Common.Servizi.ServiziDocumento.GetDescrizioneTipoDocumento(item.DocObjectCode))
             r.AddCell(UID_ColDocEntry, item.DocEntry)
             r.AddCell(UID_ColNumRif, item.NumeroRiferimento)
             r.AddCell(UID_ColNomeSerie, item.NomeSerie)
@@ -542,7 +542,7 @@ Partial Public Class frmTrasformazioneBozze
                     ' then moved to the new document's key once the commit has succeeded.
                     Dim allegati = ArchiviazioneDM.CaricaAllegati(b.ObjType, b.DocEntry)
 
-                    Doc2Num = ServiziDocumento.TrasformaBozzaInEffettivo(b.DocEntry)
+                    Doc2Num = Common.Servizi.ServiziDocumento.TrasformaBozzaInEffettivo(b.DocEntry)
 
                     ' If the draft is no longer found, removal is skipped without an error and the
                     ' CONAI update and commit still run.

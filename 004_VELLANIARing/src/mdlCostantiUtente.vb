@@ -171,6 +171,8 @@ Friend Module mdlCostantiUtente
     Public FORM_TYPE_LIQUIDAZIONE_IVA_CREA_FILE_F24 As String = String.Format("{0}_LiqIvaF24", "BRABENEX")
     Public FORM_TYPE_SCELTA_SERIE_NUMERAZIONE As String = String.Format("{0}_ScelSerNum", "BRABENEX")
     Public FORM_TYPE_SCELTA_CONTI_DA_ESCLUDERE As String = String.Format("{0}_ScelContEscl", "BRABENEX")
+    Public FORM_TYPE_LIQUIDAZIONE_IVA_DI_GRUPPO As String = String.Format("{0}_LiqIvaGrp", "BRABENEX")
+    Public FORM_TYPE_PARAMETRI_LIQUIDAZIONE_IVA_DI_GRUPPO As String = String.Format("{0}_ParLiqIvaGrp", "BRABENEX")
 
 #End Region
 

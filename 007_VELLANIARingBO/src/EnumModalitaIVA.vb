@@ -17,4 +17,6 @@ Public Enum EnumModalitaIVA
     IVASottorientata = Annuale
     FE = Annuale
     TrimestraleLiquidatoPrecedente = Annuale
+    ' Added to the configured mode where every period of it is meant: it matches no period itself.
+    Entrambe = None
 End Enum

@@ -56,6 +56,7 @@ namespace SAPbobsCOM
         public double VatSumFc => N("VatSumFC");
         public double VatSumSys => N("VatSumSy");
         public BoYesNoEnum PaymentBlock { get => YN("PayBlock"); set => PutYN("PayBlock", value); }
+        public int PaymentBlockEntry { get => I("PayBlckRef"); set => Put("PayBlckRef", value); }
         public Document_Lines Lines { get; }
         public Document_SpecialLines SpecialLines { get; }
         public TaxExtension TaxExtension { get; }

@@ -21,6 +21,8 @@ namespace SAPbobsCOM
         public string AdditionalID { get => S("AddID"); set => Put("AddID", value); }
         public string DefaultBankCode { get => S("BankCode"); set => Put("BankCode", value); }
         public string DefaultAccount { get => S("DflAccount"); set => Put("DflAccount", value); }
+        public BoYesNoEnum PaymentBlock { get => YN("PaymBlock"); set => PutYN("PaymBlock", value); }
+        public int PaymentBlockDescription { get => I("PyBlckDesc"); set => Put("PyBlckDesc", value); }
         public BPBankAccounts BPBankAccounts { get; }
     }
 

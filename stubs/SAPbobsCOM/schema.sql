@@ -12,7 +12,7 @@ CREATE TABLE OACT (AcctCode nvarchar PRIMARY KEY, AcctName nvarchar, FormatCode 
 CREATE TABLE OCRD (CardCode nvarchar PRIMARY KEY, CardName nvarchar, CardType nvarchar, CmpPrivate nvarchar, GroupCode int,
   Address nvarchar, ZipCode nvarchar, City nvarchar, Country nvarchar, State1 nvarchar, LicTradNum nvarchar, AddID nvarchar,
   BankCode nvarchar, DflAccount nvarchar, DflIBAN nvarchar, DflSwift nvarchar, GroupNum int, PymCode nvarchar, Currency nvarchar,
-  E_Mail nvarchar, Phone1 nvarchar, DebPayAcct nvarchar, frozenFor nvarchar, validFor nvarchar,
+  E_Mail nvarchar, Phone1 nvarchar, DebPayAcct nvarchar, frozenFor nvarchar, validFor nvarchar, PaymBlock nvarchar, PyBlckDesc int,
   QryGroup1 nvarchar, QryGroup2 nvarchar, QryGroup3 nvarchar, QryGroup4 nvarchar, QryGroup5 nvarchar, QryGroup6 nvarchar,
   QryGroup7 nvarchar, QryGroup8 nvarchar, QryGroup9 nvarchar, QryGroup10 nvarchar, QryGroup11 nvarchar, QryGroup12 nvarchar,
   QryGroup13 nvarchar, QryGroup14 nvarchar, QryGroup15 nvarchar, QryGroup16 nvarchar, QryGroup17 nvarchar, QryGroup18 nvarchar,

@@ -54,7 +54,13 @@ namespace SAPbouiCOM
         }
     }
 
-    public class DataBind
+    /// <summary>The binding as the code reaches it by this name.</summary>
+    public interface IDataBind
+    {
+        void SetBound(bool Bound, string TableName = "", string Alias = "");
+    }
+
+    public class DataBind : IDataBind
     {
         readonly Form form;
         internal DataBind(Form form) { this.form = form; }

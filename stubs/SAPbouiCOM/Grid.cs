@@ -98,7 +98,13 @@ namespace SAPbouiCOM
         public IEnumerator GetEnumerator() => g.Cols.ToList().GetEnumerator();
     }
 
-    public interface GridColumn
+    /// <summary>The part of a column the code reaches by this name (the click).</summary>
+    public interface IGridColumn
+    {
+        void Click(int RowIndex = 0, bool DoubleClick = false, BoMouseButton MouseBtn = BoMouseButton.mb_Left);
+    }
+
+    public interface GridColumn : IGridColumn
     {
         string UniqueID { get; }
         BoGridColumnType Type { get; set; }
@@ -111,7 +117,6 @@ namespace SAPbouiCOM
         int ForeColor { get; set; }
         int BackColor { get; set; }
         int TextStyle { get; set; }
-        void Click(int RowIndex = 0, bool DoubleClick = false, BoMouseButton MouseBtn = BoMouseButton.mb_Left);
     }
 
     public interface EditTextColumn : GridColumn

@@ -20,6 +20,7 @@ namespace SAPbouiCOM
 
         public Item Item { get; }
         public Columns Columns { get; }
+        public CommonSetting CommonSetting { get; } = new CommonSetting();
         public int RowCount => Data.Count;
         public BoMatrixSelect SelectionMode { get; set; } = BoMatrixSelect.ms_Auto;
         public event _IItemEvents_AfterEventHandler DoubleClickAfter;

@@ -70,6 +70,17 @@ Public Module Extensions
         End If
     End Function
 
+    ''' <summary>A date as the client shows it in a field (AddOn.StringToDate).</summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function StringToDate(s As String) As Date
+        Return AddOn.StringToDate(s)
+    End Function
+
+    <Runtime.CompilerServices.Extension>
+    Public Function StringToNullableDate(s As String) As Date?
+        Return AddOn.StringToNullableDate(s)
+    End Function
+
     <Runtime.CompilerServices.Extension>
     Public Function ReplaceSquareBracketsToDoubleQuotes(str As String) As String
         Return str.Replace("[", """").Replace("]", """")

@@ -17,6 +17,11 @@ Partial Public Class AddOn
     Public Shared sboApp As SAPbouiCOM.Application
 
     ''' <summary>
+    ''' The add-on's prefix: its form types, menus and objects start with it.
+    ''' </summary>
+    Public Const ID As String = "BRABENEX"
+
+    ''' <summary>
     ''' Esegue la connessione all'oggetto Company. Creando la Connection allo schema in cui è agganciato l'utente. Necessaria globalmente a tutti i processi che sfruttano l'AddOn
     ''' </summary>
     ''' <remarks>Utilizza un oggetto Company condiviso per tutto l'AddOn</remarks>
@@ -163,6 +168,13 @@ Partial Public Class AddOn
             sboApp.SetFilter(eFiltriTemp)
         End If
     End Sub
+    ''' <summary>
+    ''' The client filters by form type: an item's events come through with its form's.
+    ''' </summary>
+    Public Shared Sub AddEventFilter(ByVal eventType As BoEventTypes, ByVal formType As String, ByVal itemUID As String)
+        AddEventFilter(eventType, formType)
+    End Sub
+
     Public Shared Sub AddEventFilter(ByVal eventType As BoEventTypes)
         Dim bFound As Boolean
         Dim eFiltri As SAPbouiCOM.EventFilters
@@ -225,7 +237,7 @@ Partial Public Class AddOn
     ''' <param name="Seconds">Duration that this message should be displayed, default = Medium</param>
     ''' <param name="Type">Type of message, default = Error</param>
     ''' <remarks></remarks>
-    Public Shared Sub StatusBarMsg(ByVal Text As String, Optional ByVal Seconds As BoMessageTime = BoMessageTime.bmt_Medium, Optional ByVal Type As BoStatusBarMessageType = BoStatusBarMessageType.smt_Error)
+    Public Shared Sub StatusBarMsg(Optional ByVal Text As String = "", Optional ByVal Seconds As BoMessageTime = BoMessageTime.bmt_Medium, Optional ByVal Type As BoStatusBarMessageType = BoStatusBarMessageType.smt_Error)
         sboApp.StatusBar.SetText(Text, Seconds, Type)
     End Sub
 

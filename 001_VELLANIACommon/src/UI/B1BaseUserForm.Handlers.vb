@@ -9,6 +9,7 @@ Namespace UI
             AddHandler AddOn.sboApp.ItemEvent, AddressOf SBO_Application_ItemEvent
             AddHandler AddOn.sboApp.MenuEvent, AddressOf SBO_Application_MenuEvent
             AddHandler AddOn.sboApp.RightClickEvent, AddressOf SBO_Application_RightClickEvent
+            AddHandler AddOn.sboApp.FormDataEvent, AddressOf SBO_Application_FormDataEvent
         End Sub
 
         ''' <summary>
@@ -18,6 +19,7 @@ Namespace UI
             RemoveHandler AddOn.sboApp.ItemEvent, AddressOf SBO_Application_ItemEvent
             RemoveHandler AddOn.sboApp.MenuEvent, AddressOf SBO_Application_MenuEvent
             RemoveHandler AddOn.sboApp.RightClickEvent, AddressOf SBO_Application_RightClickEvent
+            RemoveHandler AddOn.sboApp.FormDataEvent, AddressOf SBO_Application_FormDataEvent
         End Sub
 
     End Class

@@ -29,6 +29,8 @@ Namespace UI
         Protected Event AfterMenuClick(ByRef pVal As SAPbouiCOM.MenuEvent)
         Protected Event BeforeRightClick(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo, ByRef BubbleEvent As Boolean)
         Protected Event AfterRightClick(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo)
+        Protected Event BeforeFormDataEvent(ByRef businessObjectInfo As SAPbouiCOM.BusinessObjectInfo, ByRef BubbleEvent As Boolean)
+        Protected Event AfterFormDataEvent(ByRef businessObjectInfo As SAPbouiCOM.BusinessObjectInfo)
 
 #End Region
 
@@ -62,7 +64,7 @@ Namespace UI
         ''' COMException with ErrorCode -10 is logged and swallowed, and every other error is
         ''' rethrown. If AddEx raised that exception, _Form stays Nothing and Show does nothing.
         ''' </summary>
-        Protected Sub CreateForm(ByVal formType As String, ByVal xmlData As String, ByVal modality As SAPbouiCOM.BoFormModality)
+        Protected Sub CreateForm(ByVal formType As String, ByVal xmlData As String, ByVal modality As SAPbouiCOM.BoFormModality, Optional ByVal objectType As String = "")
             Try
                 Dim creationParams As SAPbouiCOM.FormCreationParams = AddOn.sboApp.CreateObject(SAPbouiCOM.BoCreatableObjectType.cot_FormCreationParams)
 
@@ -71,6 +73,7 @@ Namespace UI
                 creationParams.XmlData = UiUtils.EnableAdaptFontSizeInFormXmlData(xmlData)
                 creationParams.UniqueID = AddOn.GenerateFormUID()
                 creationParams.Modality = modality
+                creationParams.ObjectType = objectType
 
                 Me._Form = AddOn.sboApp.Forms.AddEx(creationParams)
                 Me._FormType = formType
@@ -91,7 +94,7 @@ Namespace UI
             End Try
         End Sub
 
-        Public Sub Show()
+        Public Overridable Sub Show()
             If Not Me._Form Is Nothing Then
                 UiUtils.CentraForm(Me.Form)
                 Me.Form.Visible = True
@@ -174,6 +177,16 @@ Namespace UI
                 Else
                     RaiseEvent AfterRightClick(eventInfo)
 
+                End If
+            End If
+        End Sub
+
+        Private Sub SBO_Application_FormDataEvent(ByRef businessObjectInfo As SAPbouiCOM.BusinessObjectInfo, ByRef BubbleEvent As Boolean)
+            If businessObjectInfo.FormUID = Me._FormUniqueID Then
+                If businessObjectInfo.BeforeAction Then
+                    RaiseEvent BeforeFormDataEvent(businessObjectInfo, BubbleEvent)
+                Else
+                    RaiseEvent AfterFormDataEvent(businessObjectInfo)
                 End If
             End If
         End Sub

@@ -384,7 +384,7 @@ Namespace XmlStructure
         ''' </summary>
         Private visibleField As Boolean
 
-        Private columnsField() As MatrixRowColumn
+        Private columnsField As List(Of MatrixRowColumn)
 
         Public Property Visible() As Boolean
             Get
@@ -399,11 +399,11 @@ Namespace XmlStructure
         ''' Serialized as a Columns element wrapping one Column element per cell.
         ''' </summary>
         <System.Xml.Serialization.XmlArrayItemAttribute("Column", IsNullable:=False)> _
-        Public Property Columns() As MatrixRowColumn()
+        Public Property Columns() As List(Of MatrixRowColumn)
             Get
                 Return Me.columnsField
             End Get
-            Set(value As MatrixRowColumn())
+            Set(value As List(Of MatrixRowColumn))
                 Me.columnsField = value
             End Set
         End Property

@@ -87,6 +87,33 @@ Namespace My
                 Me("RateiRisconti_TipoData") = value
             End Set
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>  _
+        Public ReadOnly Property FtpServer() As String
+            Get
+                Return CType(Me("FtpServer"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("ring")>  _
+        Public ReadOnly Property FtpUtente() As String
+            Get
+                Return CType(Me("FtpUtente"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("ring")>  _
+        Public ReadOnly Property FtpPassword() As String
+            Get
+                Return CType(Me("FtpPassword"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

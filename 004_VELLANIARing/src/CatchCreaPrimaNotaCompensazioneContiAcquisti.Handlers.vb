@@ -1,0 +1,21 @@
+Imports VELLANIA.Common
+
+Partial Public Class CatchCreaPrimaNotaCompensazioneContiAcquisti
+
+    ''' <summary>
+    ''' Attaches this instance's SBO_Application_* handlers to the client's events (AddOn.sboApp).
+    ''' </summary>
+    Private Sub SetHandlers()
+        AddHandler AddOn.sboApp.ItemEvent, AddressOf SBO_Application_ItemEvent
+        AddHandler AddOn.sboApp.FormDataEvent, AddressOf SBO_Application_FormDataEvent
+    End Sub
+
+    ''' <summary>
+    ''' Detaches the handlers SetHandlers attached.
+    ''' </summary>
+    Private Sub RemoveHandlers()
+        RemoveHandler AddOn.sboApp.ItemEvent, AddressOf SBO_Application_ItemEvent
+        RemoveHandler AddOn.sboApp.FormDataEvent, AddressOf SBO_Application_FormDataEvent
+    End Sub
+
+End Class

@@ -1,0 +1,46 @@
+Option Strict Off
+Option Explicit On
+
+Imports CrystalDecisions.CrystalReports.Engine
+
+''' <summary>
+''' Typed wrapper over the report rptConaiAcquisti.rpt. Its data source is the CONAI rows of the purchases (ConaiDM.GetDtoRptConaiAcquisti);
+''' its parameters are the company's name and the posting-date range (ServiziConai.GetReportConaiAcquisti).
+''' </summary>
+Public Class rptConaiAcquisti
+    Inherits ReportClass
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' The setter ignores its value, so the resource name is fixed to this report.
+    ''' </summary>
+    Public Overrides Property ResourceName() As String
+        Get
+            Return "rptConaiAcquisti.rpt"
+        End Get
+        Set(ByVal value As String)
+            ' Do nothing
+        End Set
+    End Property
+
+    Public Overrides Property NewGenerator() As Boolean
+        Get
+            Return True
+        End Get
+        Set(ByVal value As Boolean)
+            ' Do nothing
+        End Set
+    End Property
+
+    Public Overrides Property FullResourceName() As String
+        Get
+            Return "VELLANIA.Ring.rptConaiAcquisti.rpt"
+        End Get
+        Set(ByVal value As String)
+            ' Do nothing
+        End Set
+    End Property
+
+End Class
