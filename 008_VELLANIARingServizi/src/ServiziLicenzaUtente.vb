@@ -15,10 +15,12 @@ Public Class ServiziLicenzaUtente
     End Property
 
     ''' <summary>
-    ''' True when the logged-in user has a seat and no more seats are assigned than bought.
+    ''' True when the logged-in user has a seat and no more seats are assigned than bought. The seats come with the
+    ''' licence key: in the demo period the installation's check (ServiziLicenza, run before this one) is the only one.
     ''' </summary>
     Public Shared Function ControllaLicenza() As Boolean
         _ErroreLicenza = ""
+        If ServiziLicenza.Demo Then Return True
         Dim licenze As IList(Of LicenzaUtente) = GetAll()
         Dim numeroUtenti As Integer = Common.DAL.AddonsDM.GetByName(ServiziInstallInfo.NOME_ADDON).NumeroUtenti
         If licenze.Count > numeroUtenti Then
