@@ -32,6 +32,26 @@ Public Class AvvioTests
         Assert.DoesNotContain("Aggiornamento database", Azienda.Uscita.ToString().Substring(prima))
     End Sub
 
+    ''' <summary>
+    ''' With an upgrade pending (SQL Server), the start goes on only after a backup of the company in the last 60 minutes;
+    ''' without one it tells the user to make one and stops (mdlMain.CanUpgradeDb).
+    ''' </summary>
+    <Theory>
+    <InlineData(Nothing, False)>
+    <InlineData(30, True)>
+    <InlineData(61, False)>
+    Public Sub AggiornamentoDb_SoloDopoBackupRecente(minutiFa As Integer?, consentito As Boolean)
+        Avvio.NuovaAzienda("manager")
+        If minutiFa.HasValue Then
+            Azienda.Esegui($"INSERT INTO SBO_MSDB_BACKUPSET VALUES ('{SAPbobsCOM.StandIn.CompanyDB}', {Date.Now.AddMinutes(-minutiFa.Value):yyyyMMddHHmmss})")
+        End If
+
+        Assert.Equal(consentito, CBool(Avvio.Passo("CanUpgradeDb")))
+
+        Assert.Equal(Not consentito, Azienda.Uscita.ToString().Contains("Prima di effettuare l'aggiornamento del DB è necessario effettuare un backup"))
+        Assert.Equal(minutiFa Is Nothing, Azienda.Uscita.ToString().Contains("(backup mai eseguito)"))
+    End Sub
+
     ''' <summary>/DbRepair on a new company: the same versions without a transaction, with its own messages.</summary>
     <Fact>
     Public Sub RiparazioneDb_AziendaVuota_Fino1073()
