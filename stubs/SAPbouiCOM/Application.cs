@@ -142,10 +142,10 @@ namespace SAPbouiCOM
                 (h, b) => { ((_IApplicationEvents_RightClickEventEventHandler)h)(ref e, ref b); return b; });
         }
 
-        internal bool RaiseFormData(Form f, BoEventTypes type, bool before, string objectKey)
+        internal bool RaiseFormData(Form f, BoEventTypes type, bool before, string objectKey, bool success = true)
         {
             if (!Passes(type, f.TypeEx) || FormDataEvent == null) return true;
-            var e = new BusinessObjectInfo { EventType = type, FormUID = f.UniqueID, FormTypeEx = f.TypeEx, BeforeAction = before, ActionSuccess = !before, Type = f.ObjectType, ObjectKey = objectKey };
+            var e = new BusinessObjectInfo { EventType = type, FormUID = f.UniqueID, FormTypeEx = f.TypeEx, BeforeAction = before, ActionSuccess = !before && success, Type = f.ObjectType, ObjectKey = objectKey };
             return Deliver("FormDataEvent " + type + " " + Where(f) + " key " + objectKey, before, FormDataEvent,
                 (h, b) => { ((_IApplicationEvents_FormDataEventEventHandler)h)(ref e, ref b); return b; });
         }

@@ -156,6 +156,14 @@ namespace SAPbouiCOM
         /// <summary>One record with every field empty (a form in find mode).</summary>
         internal void Blank() { Clear(); rows.Add(names.Select(n => "").ToArray()); }
 
+        /// <summary>A record's values as the company database takes them (an empty date: NULL).</summary>
+        internal SAPbobsCOM.Row Record(int r)
+        {
+            var row = new SAPbobsCOM.Row();
+            for (int i = 0; i < names.Length; i++) row[names[i]] = kinds[i] == 'D' && rows[r][i] == "" ? null : SAPbobsCOM.Db.Typed(rows[r][i], kinds[i]);
+            return row;
+        }
+
         public void RemoveRecord(int RecordNumber) => rows.RemoveAt(RecordNumber);
         public void Clear() { rows.Clear(); Offset = 0; }
 

@@ -8,7 +8,9 @@
 //       linkto= description= AffectsFormMode=><specific caption= val_on= val_off= pane= ChooseFromListUID= ChooseFromListAlias=
 //       DataTable= linkedObject= IsPassword=><databind databound= table= alias=/><ValidValues><action type="add"><ValidValue
 //       value= description=/>; matrices: <columns><action type="add"><column uid= type= title= editable= visible= width=>
-//       <databind/><ValidValues/></column>
+//       <databind/><ValidValues/></column>; grids: <GridColumns>[<action type="add">]<GridColumn UniqueID= Type= (16, 113, 121 or
+//       gct_EditText, ...) Title= Editable= Visible= Width= ChooseFromListUID= ChooseFromListAlias= LinkedObjectType= ValOn= ValOff=>
+//       <ValidValues/></GridColumn>: the settings of the DataTable's column of that UniqueID, whenever the table is set or filled
 //     <DataBrowser BrowseBy=/> <Settings Enabled= MatrixUID=/>
 //   The stand-in also reads value= on an unbound specific or a matrix column: its value before anything is written.
 //   The client's own forms (forms/*.xml) also say where the key of their record sits in the ObjectKey of their
@@ -36,6 +38,10 @@ namespace SAPbouiCOM
         static IEnumerable<XElement> Actions(XElement parent, string collection, string type) =>
             parent?.Elements().Where(e => string.Equals(e.Name.LocalName, collection, StringComparison.OrdinalIgnoreCase))
                 .SelectMany(c => c.Elements("action")).Where(a => (A(a, "type") ?? "add") == type).SelectMany(a => a.Elements()) ?? Enumerable.Empty<XElement>();
+
+        /// <summary>The elements of a collection, those inside its &lt;action type="add"&gt; wrapper or without one.</summary>
+        static IEnumerable<XElement> Flat(XElement coll) =>
+            coll?.Elements().SelectMany(e => e.Name.LocalName != "action" ? new[] { e } : (A(e, "type") ?? "add") == "add" ? e.Elements() : Enumerable.Empty<XElement>()) ?? Enumerable.Empty<XElement>();
 
         static XElement Child(XElement e, string name) => e?.Elements().FirstOrDefault(c => string.Equals(c.Name.LocalName, name, StringComparison.OrdinalIgnoreCase));
 
@@ -137,7 +143,21 @@ namespace SAPbouiCOM
                 case ButtonCombo bc: bc.Caption = caption ?? bc.Caption; break;
                 case StaticText st: st.Caption = caption ?? st.Caption; break;
                 case LinkedButton lb: if (N(s, "linkedObject") is int lo) lb.LinkedObject = (BoLinkedObject)lo; lb.LinkedObjectType = A(s, "LinkedObjectType") ?? lb.LinkedObjectType; break;
-                case Grid g: if (A(s, "DataTable") is string dt && dt != "") g.DataTable = f.DataSources.DataTables.Item(dt); break;
+                case Grid g:
+                    if (A(s, "DataTable") is string dt && dt != "") g.DataTable = f.DataSources.DataTables.Item(dt);
+                    foreach (var c in Flat(Child(s, "GridColumns")))
+                    {
+                        var col = new GridColumnObject(g, A(c, "UniqueID"));
+                        if (Enum.TryParse<BoGridColumnType>(A(c, "Type") ?? "", true, out var gt)) col.Type = gt;
+                        col.TitleObject.Caption = A(c, "Title") ?? col.TitleObject.Caption; col.Description = A(c, "Description") ?? "";
+                        col.Editable = B(c, "Editable") ?? true; col.Visible = B(c, "Visible") ?? true; col.Width = N(c, "Width") ?? col.Width;
+                        col.ChooseFromListUID = A(c, "ChooseFromListUID") ?? ""; col.ChooseFromListAlias = A(c, "ChooseFromListAlias") ?? "";
+                        col.LinkedObjectType = A(c, "LinkedObjectType") ?? ""; col.ValOn = A(c, "ValOn") ?? "Y"; col.ValOff = A(c, "ValOff") ?? "N";
+                        foreach (var v in Flat(Child(c, "ValidValues"))) col.ValidValues.Add(A(v, "value") ?? A(v, "Value"), A(v, "description") ?? A(v, "Description") ?? "");
+                        g.Preset[col.UniqueID] = col;
+                    }
+                    g.Rebuild();
+                    break;
                 case Matrix m:
                     foreach (var c in Actions(s, "columns", "add"))
                     {

@@ -13,6 +13,8 @@ namespace SAPbouiCOM
         DataTable table;
         internal readonly List<GridColumnObject> Cols = new List<GridColumnObject>();
         internal readonly List<int> Selected = new List<int>();
+        /// <summary>The form XML's column settings (GridColumns): a column of the DataTable by that name takes them.</summary>
+        internal readonly Dictionary<string, GridColumnObject> Preset = new Dictionary<string, GridColumnObject>(StringComparer.OrdinalIgnoreCase);
         internal int FocusRow = -1, FocusCol = -1;
 
         internal Grid(Item item)
@@ -45,14 +47,14 @@ namespace SAPbouiCOM
             }
         }
 
-        void Rebuild()
+        internal void Rebuild()
         {
             Selected.Clear();
             if (table == null) { Cols.Clear(); return; }
             var keep = Cols.ToDictionary(c => c.UniqueID, StringComparer.OrdinalIgnoreCase);
             Cols.Clear();
             foreach (var c in table.Cols)
-                Cols.Add(keep.TryGetValue(c.Name, out var old) ? old : new GridColumnObject(this, c.Name));
+                Cols.Add(Preset.TryGetValue(c.Name, out var set) ? set : keep.TryGetValue(c.Name, out var old) ? old : new GridColumnObject(this, c.Name));
         }
 
         public void AutoResizeColumns() { }

@@ -150,10 +150,24 @@ namespace SAPbouiCOM
                     case CheckBox c: if (col == "") { c.Checked = !c.Checked; } break;
                     case OptionBtn o: o.Selected = true; break;
                     case LinkedButton l: FollowLink(f, it, l); break;
+                    case Grid g when col != "" && g.Columns.Item(col) is GridColumnObject gc && gc.Type == BoGridColumnType.gct_CheckBox:
+                        int k = g.DataTable.Col(col);
+                        g.DataTable.SetValue(k, row, Values.Text(g.DataTable.Data[row][k]) == gc.ValOn ? gc.ValOff : gc.ValOn);
+                        break;
                 }
                 after = true;
             }, col, row);
             if (after && !f.Closed && it.Specific is Button && (it.UniqueID == "1" || it.UniqueID == "2")) FormButton(f, it.UniqueID);
+        }
+
+        /// <summary>A click on a cell (item/column/row): on a grid column's link arrow (its LinkedObjectType) MATRIX_LINK_PRESSED
+        /// around opening the object of the cell's key; else a click as on the item, with the cell (a check box cell toggles).</summary>
+        internal static void PressCell(Form f, string target)
+        {
+            var (it, col, row) = Target(f, target);
+            if (it.Specific is Grid g && g.Columns.Item(col) is GridColumnObject gc && gc.LinkedObjectType != "")
+                f.App.RaiseItemPair(f, BoEventTypes.et_MATRIX_LINK_PRESSED, it.UniqueID, () => OpenObject(f.App, gc.LinkedObjectType, Values.Text(g.DataTable.GetValue(col, row))), col, row);
+            else Press(f, it, false, col, row);
         }
 
         /// <summary>What the client does after its buttons 1 (find, add, update, OK) and 2 (cancel) were pressed.</summary>
@@ -187,11 +201,105 @@ namespace SAPbouiCOM
                     if (f.ObjectType == "") { if (f.Mode == BoFormMode.fm_UPDATE_MODE) f.Mode = BoFormMode.fm_OK_MODE; break; }
                     var t = f.Mode == BoFormMode.fm_ADD_MODE ? BoEventTypes.et_FORM_DATA_ADD : BoEventTypes.et_FORM_DATA_UPDATE;
                     if (!app.RaiseFormData(f, t, true, ObjectKey(f))) break;
-                    StandIn.Print("  (the client's own saving of the record is not rebuilt by the stand-in)");
-                    app.RaiseFormData(f, t, false, ObjectKey(f));
+                    var udo = Udo(f);
+                    if (udo == null) StandIn.Print("  (the client's own saving of the record is not rebuilt by the stand-in)");
+                    bool saved = udo == null || SaveUdo(f, udo.Value, t == BoEventTypes.et_FORM_DATA_ADD);
+                    app.RaiseFormData(f, t, false, ObjectKey(f), saved);
+                    if (!saved) break;
                     if (t == BoEventTypes.et_FORM_DATA_UPDATE) f.Mode = BoFormMode.fm_OK_MODE;
+                    else if (udo != null) NewRecord(f, udo.Value.Head);
                     break;
             }
+        }
+
+        /// <summary>The user-defined object (OUDO, UDO1) of a form: its table, its key (DocEntry for a document, else Code) and
+        /// its child tables; null when the form's object is none.</summary>
+        static (string Head, string Key, string[] Children)? Udo(Form f)
+        {
+            var o = f.ObjectType == "" ? null : StandIn.Db.Query("SELECT TableName, TYPE FROM OUDO WHERE Code = @p0", f.ObjectType);
+            if (o == null || o.Rows.Count == 0) return null;
+            var children = StandIn.Db.Query("SELECT TableName FROM UDO1 WHERE Code = @p0 ORDER BY SonNum", f.ObjectType).Rows.Select(r => "@" + r[0]).ToArray();
+            return ("@" + o.Rows[0][0], Convert.ToInt32(o.Rows[0][1]) == (int)SAPbobsCOM.BoUDOObjType.boud_Document ? "DocEntry" : "Code", children);
+        }
+
+        /// <summary>The client's saving of a user-defined object's record: the head DB data source's current record to the
+        /// object's table (added: a new DocEntry, and DocNum, numbered; a master data record keyed by its Code as typed), then
+        /// each child table's rows (its bound matrices flushed first) in place of the key's old ones, numbered LineId 1, 2, ...
+        /// A failure goes to the status bar, nothing written.</summary>
+        static bool SaveUdo(Form f, (string Head, string Key, string[] Children) udo, bool add)
+        {
+            var db = StandIn.Db;
+            var head = f.DataSources.DBDataSources.Item(udo.Head);
+            foreach (var m in Matrices(f))
+                if (m.Cols.Any(c => c.DataBind.DataBound && udo.Children.Contains(c.DataBind.TableName, StringComparer.OrdinalIgnoreCase))) m.FlushToDataSource();
+            var row = head.Record(head.Offset);
+            var q = "\"" + udo.Head + "\"";
+            bool own = !db.InTransaction;
+            if (own) db.Begin();
+            try
+            {
+                if (add)
+                {
+                    foreach (var n in new[] { "DocEntry", "DocNum" })
+                        if (db.ColumnExists(udo.Head, n)) head.SetValue(n, head.Offset, Convert.ToString(row[n] = db.NextNumber(udo.Head, n)));
+                    if (row.TryGetValue("Object", out _)) row["Object"] = f.ObjectType;
+                    if (Convert.ToString(row[udo.Key]) == "") throw new COMException("Enter a value in the field " + udo.Key, -5002);
+                    if (Convert.ToInt32(db.Scalar("SELECT COUNT(*) FROM " + q + " WHERE \"" + udo.Key + "\" = @p0", row[udo.Key])) > 0)
+                        throw new COMException("This entry already exists in the following tables (" + udo.Head + ") (ODBC -2035)", -2035);
+                    SAPbobsCOM.BusinessObject.Insert(db, udo.Head, row);
+                }
+                else
+                {
+                    var cols = row.Keys.Where(c => !string.Equals(c, udo.Key, StringComparison.OrdinalIgnoreCase)).ToList();
+                    if (db.Exec("UPDATE " + q + " SET " + string.Join(", ", cols.Select((c, i) => "\"" + c + "\" = @p" + (i + 1))) + " WHERE \"" + udo.Key + "\" = @p0",
+                                new[] { row[udo.Key] }.Concat(cols.Select(c => row[c])).ToArray()) == 0)
+                        throw new COMException("No matching records found (ODBC -2028)", -2028);
+                }
+                foreach (var child in udo.Children.Where(c => f.DataSources.DBDataSources.Cast<DBDataSource>().Any(d => string.Equals(d.TableName, c, StringComparison.OrdinalIgnoreCase))))
+                {
+                    var d = f.DataSources.DBDataSources.Item(child);
+                    db.Exec("DELETE FROM \"" + child + "\" WHERE \"" + udo.Key + "\" = @p0", row[udo.Key]);
+                    for (int i = 0; i < d.Size; i++)
+                    {
+                        var line = d.Record(i);
+                        line[udo.Key] = row[udo.Key];
+                        if (line.ContainsKey("LineId")) line["LineId"] = i + 1;
+                        if (line.ContainsKey("Object")) line["Object"] = f.ObjectType;
+                        SAPbobsCOM.BusinessObject.Insert(db, child, line);
+                    }
+                }
+                if (own) db.End(true);
+                return true;
+            }
+            catch (Exception ex) when (!(ex is OutOfMemoryException))
+            {
+                if (own) db.End(false);
+                f.App.StatusBar.SetText(ex.Message);
+                return false;
+            }
+        }
+
+        /// <summary>After an add or a removal the form shows a new, empty record in add mode.</summary>
+        static void NewRecord(Form f, string head)
+        {
+            foreach (DBDataSource d in f.DataSources.DBDataSources) d.Clear();
+            f.DataSources.DBDataSources.Item(head).InsertRecord(0);
+            foreach (var m in Matrices(f)) m.LoadFromDataSource();
+            f.Mode = BoFormMode.fm_ADD_MODE;
+        }
+
+        /// <summary>Menu 1283 on a user-defined object's record (OK mode): the client asks, raises FORM_DATA_DELETE (the add-on may
+        /// cancel it), removes the record and its child rows, and shows a new record.</summary>
+        static void RemoveUdo(Form f, (string Head, string Key, string[] Children) udo)
+        {
+            bool yes = MessageBox(f.App, "Removing the record cannot be undone. Continue?", 1, new[] { "Yes", "No", "" }) == 1;
+            f.Select();
+            if (!yes) return;
+            var key = f.DataSources.DBDataSources.Item(udo.Head).Record(f.DataSources.DBDataSources.Item(udo.Head).Offset)[udo.Key];
+            if (!f.App.RaiseFormData(f, BoEventTypes.et_FORM_DATA_DELETE, true, ObjectKey(f))) return;
+            foreach (var t in udo.Children.Concat(new[] { udo.Head })) StandIn.Db.Exec("DELETE FROM \"" + t + "\" WHERE \"" + udo.Key + "\" = @p0", key);
+            f.App.RaiseFormData(f, BoEventTypes.et_FORM_DATA_DELETE, false, ObjectKey(f));
+            NewRecord(f, udo.Head);
         }
 
         /// <summary>Find mode: the record of the key data source whose bound items' values (those filled in) all match.</summary>
@@ -237,6 +345,12 @@ namespace SAPbouiCOM
                 case OptionBtn _: case Folder _: Press(f, it, false); return;
                 case Grid g:
                     int c = g.DataTable.Col(col);
+                    if (g.Cols[c].Type == BoGridColumnType.gct_CheckBox)
+                    {
+                        bool on = value == g.Cols[c].ValOn || value.Equals("checked", StringComparison.OrdinalIgnoreCase) || value == "1";
+                        if (on != (Values.Text(g.DataTable.Data[row][c]) == g.Cols[c].ValOn)) Press(f, it, false, g.Cols[c].UniqueID, row);
+                        return;
+                    }
                     bool combo = g.Cols[c].Type == BoGridColumnType.gct_ComboBox;
                     app.RaiseItemPair(f, combo ? BoEventTypes.et_COMBO_SELECT : BoEventTypes.et_VALIDATE, it.UniqueID, () => g.DataTable.SetValue(c, row, value), g.Cols[c].UniqueID, row, true);
                     return;
@@ -354,6 +468,7 @@ namespace SAPbouiCOM
                 active.Mode = BoFormMode.fm_FIND_MODE;
             }
             else if (active != null && uid == "1282") active.Mode = BoFormMode.fm_ADD_MODE;
+            else if (active != null && uid == "1283" && active.Mode == BoFormMode.fm_OK_MODE && Udo(active) is var udo && udo != null) RemoveUdo(active, udo.Value);
             app.RaiseMenu(uid, false);
         }
 

@@ -11,7 +11,8 @@
 //   menu <MenuUID>            click a menu (after rclick: an entry of the context menu)
 //   form <FormType>           open the client's own form (stubs/SAPbouiCOM/forms/<FormType>.xml), raising FORM_LOAD
 //   set <form> <item> <value> type a value (rest of the line; a combo box's value, Y/N for a check box)
-//   press <form> <item>       click an item (a button, folder, option button, check box, linked button)
+//   press <form> <item>       click an item (a button, folder, option button, check box, linked button) or a cell
+//                             (a grid's check box cell toggles, a grid link column's arrow opens the object)
 //   select <form> <item> <row>  select a row of a grid (0 the first) or matrix (1 the first)
 //   choose <form> <item>      open the item's choose-from-list (then select @last 7 <row>, press @last 1)
 //   rclick <form> [<item>]    right-click an item (or cell), or the form itself
@@ -109,7 +110,10 @@ namespace SAPbouiCOM
                         try { Host.Type(app.Forms.Find(Arg(1)), Arg(2), p.Length > 3 ? p[3] : ""); }
                         finally { UserInput = false; }
                         break;
-                    case "press": var f = app.Forms.Find(Arg(1)); Host.Press(f, f.Items.Item(Arg(2)), false); break;
+                    case "press":
+                        var f = app.Forms.Find(Arg(1));
+                        if (Arg(2).Contains("/")) Host.PressCell(f, Arg(2)); else Host.Press(f, f.Items.Item(Arg(2)), false);
+                        break;
                     case "select": Host.SelectRow(app.Forms.Find(Arg(1)), Arg(2), int.Parse(Arg(3), CultureInfo.InvariantCulture)); break;
                     case "choose": Host.Choose(app.Forms.Find(Arg(1)), Arg(2)); break;
                     case "rclick": Host.RightClick(app.Forms.Find(Arg(1)), p.Length > 2 ? p[2] : ""); break;
