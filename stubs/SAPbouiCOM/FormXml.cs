@@ -137,7 +137,11 @@ namespace SAPbouiCOM
                 case ButtonCombo bc: bc.Caption = caption ?? bc.Caption; break;
                 case StaticText st: st.Caption = caption ?? st.Caption; break;
                 case LinkedButton lb: if (N(s, "linkedObject") is int lo) lb.LinkedObject = (BoLinkedObject)lo; lb.LinkedObjectType = A(s, "LinkedObjectType") ?? lb.LinkedObjectType; break;
-                case Grid g: if (A(s, "DataTable") is string dt && dt != "") g.DataTable = f.DataSources.DataTables.Item(dt); break;
+                case Grid g:
+                    if (A(s, "DataTable") is string dt && dt != "") g.DataTable = f.DataSources.DataTables.Item(dt);
+                    foreach (var c in Child(s, "GridColumns")?.Descendants("GridColumn") ?? Enumerable.Empty<XElement>())
+                        if (N(c, "Type") is int gt && g.Cols.FirstOrDefault(k => k.UniqueID == A(c, "UniqueID")) is GridColumnObject k) k.Type = (BoGridColumnType)gt;
+                    break;
                 case Matrix m:
                     foreach (var c in Actions(s, "columns", "add"))
                     {

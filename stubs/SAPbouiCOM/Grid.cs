@@ -64,6 +64,13 @@ namespace SAPbouiCOM
 
         public void SetCellFocus(int RowIndex, int ColumnIndex) { FocusRow = RowIndex; FocusCol = ColumnIndex; }
 
+        /// <summary>A click on a cell: a check box column's cell turns Y to N and back.</summary>
+        internal void PressCell(string col, int row)
+        {
+            int c = table.Col(col);
+            if (Cols[c].Type == BoGridColumnType.gct_CheckBox) table.SetValue(c, row, Equals(table.GetValue(c, row), "Y") ? "N" : "Y");
+        }
+
         internal void Select(int row, bool add)
         {
             if (table == null || row < 0 || row >= table.Data.Count) throw new COMException("Grid - Row out of range (" + row + ")", -7007);

@@ -148,6 +148,7 @@ namespace SAPbouiCOM
                 {
                     case Folder d: d.Choose(); break;
                     case CheckBox c: if (col == "") { c.Checked = !c.Checked; } break;
+                    case Grid g when col != "": g.PressCell(col, row); break;
                     case OptionBtn o: o.Selected = true; break;
                     case LinkedButton l: FollowLink(f, it, l); break;
                 }
@@ -238,7 +239,11 @@ namespace SAPbouiCOM
                 case Grid g:
                     int c = g.DataTable.Col(col);
                     bool combo = g.Cols[c].Type == BoGridColumnType.gct_ComboBox;
-                    app.RaiseItemPair(f, combo ? BoEventTypes.et_COMBO_SELECT : BoEventTypes.et_VALIDATE, it.UniqueID, () => g.DataTable.SetValue(c, row, value), g.Cols[c].UniqueID, row, true);
+                    app.RaiseItemPair(f, combo ? BoEventTypes.et_COMBO_SELECT : BoEventTypes.et_VALIDATE, it.UniqueID, () =>
+                    {
+                        g.DataTable.SetValue(c, row, value);
+                        if (it.AffectsFormMode && f.Mode == BoFormMode.fm_OK_MODE) f.Mode = BoFormMode.fm_UPDATE_MODE;
+                    }, g.Cols[c].UniqueID, row, true);
                     return;
                 case Matrix m:
                     var spec = (ValueControl)m.Columns.Item(col).Cells.Item(row).Specific;
@@ -270,18 +275,23 @@ namespace SAPbouiCOM
             if (!f.Closed) f.App.RaiseItemPair(f, BoEventTypes.et_ITEM_PRESSED, it.UniqueID, null, col, row);
         }
 
+        /// <summary>The entries of the context menu the last right click showed: they stay on screen, to be chosen, even when
+        /// the add-on takes them away again when the right click ends.</summary>
+        static List<MenuItem> shownContext = new List<MenuItem>();
+
         /// <summary>A right click on an item or cell, or (no target) on the form itself.</summary>
         internal static void RightClick(Form f, string target)
         {
             var (it, col, row) = target == "" ? (null, "", -1) : Target(f, target);
             var uid = it?.UniqueID ?? "";
             f.Select();
-            if (f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, BeforeAction = true }))
-                f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
+            if (!f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, BeforeAction = true })) return;
+            shownContext = f.App.Menus.Item("1280").SubMenus.All().ToList();
+            f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
         }
 
         /// <summary>An item, or a cell of a grid or matrix written item/column/row.</summary>
-        static (Item, string, int) Target(Form f, string target)
+        internal static (Item, string, int) Target(Form f, string target)
         {
             var p = target.Split('/');
             var it = f.Items.Item(p[0]);
@@ -341,8 +351,8 @@ namespace SAPbouiCOM
         /// <summary>A menu: MenuEvent before, the client's action (its form, or its command on the active form), MenuEvent after.</summary>
         internal static void Menu(Application app, string uid, bool byCode)
         {
-            if (!app.Menus.Exists(uid)) throw new COMException("Menu - Not found (" + uid + ")", -7030);
-            var m = app.Menus.Item(uid);
+            var m = app.Menus.Exists(uid) ? app.Menus.Item(uid) : shownContext.FirstOrDefault(c => c.UID == uid)
+                ?? throw new COMException("Menu - Not found (" + uid + ")", -7030);
             var active = app.Forms.ActiveForm;
             if (!m.Enabled || active != null && active.DisabledMenus.Contains(uid)) { StandIn.Print("  menu " + uid + " is disabled"); return; }
             if (!app.RaiseMenu(uid, true)) return;

@@ -109,7 +109,7 @@ namespace SAPbouiCOM
                         try { Host.Type(app.Forms.Find(Arg(1)), Arg(2), p.Length > 3 ? p[3] : ""); }
                         finally { UserInput = false; }
                         break;
-                    case "press": var f = app.Forms.Find(Arg(1)); Host.Press(f, f.Items.Item(Arg(2)), false); break;
+                    case "press": var f = app.Forms.Find(Arg(1)); var (pi, pc, pr) = Host.Target(f, Arg(2)); Host.Press(f, pi, false, pc, pr); break;
                     case "select": Host.SelectRow(app.Forms.Find(Arg(1)), Arg(2), int.Parse(Arg(3), CultureInfo.InvariantCulture)); break;
                     case "choose": Host.Choose(app.Forms.Find(Arg(1)), Arg(2)); break;
                     case "rclick": Host.RightClick(app.Forms.Find(Arg(1)), p.Length > 2 ? p[2] : ""); break;
