@@ -11,6 +11,7 @@
 //   CREATE / DROP PROCEDURE        -> the text is kept in / removed from SBO_PROCEDURES
 //   ALTER PROCEDURE                -> as CREATE, for a procedure that exists (SQL Server's way to replace one)
 //   EXEC name a, b / CALL name(a, b) -> the procedure's plain statements run with @p / :p bound to the arguments
+//   SELECT .. UNION .. ORDER BY x  -> SELECT * FROM (SELECT .. UNION ..) ORDER BY x, x naming the union's columns
 // It also splits a script into its statements and tells the kind of a computed column from its expression.
 using System;
 using System.Collections.Generic;
@@ -126,7 +127,24 @@ namespace SAPbobsCOM
                 }
                 o.Add(k);
             }
-            return Join(o);
+            return UnionOrder(o);
+        }
+
+        /// <summary>SELECT .. UNION .. ORDER BY x: the union becomes a subquery, so that x names its columns as in SQL Server
+        /// (SQLite would look x up in the first SELECT's tables, where it may be ambiguous).</summary>
+        static string UnionOrder(List<Tok> o)
+        {
+            int depth = 0, union = -1, order = -1;
+            for (int i = 0; i < o.Count; i++)
+            {
+                if (o[i].Text == "(") depth++;
+                else if (o[i].Text == ")") depth--;
+                else if (depth == 0 && o[i].Is("UNION")) union = i;
+                else if (depth == 0 && union >= 0 && o[i].Is("ORDER") && Word(o, Next(o, i), "BY")) order = i;
+            }
+            var first = o.FirstOrDefault(x => x.Type != 'b');
+            if (order < 0 || !first.Is("SELECT")) return Join(o);
+            return "SELECT * FROM (" + Join(o.Take(order)) + ") " + Join(o.Skip(order));
         }
 
         static bool Word(List<Tok> t, int i, string w) => i < t.Count && (t[i].Is(w) || (t[i].Type == 'q' && string.Equals(t[i].Text, w, StringComparison.OrdinalIgnoreCase)));
