@@ -32,6 +32,8 @@ Public Class Context
     ''' </summary>
     Public Shared Shadows Sub Load()
         Common.Context.Load()
+        ' Errors are logged in the add-on's exceptions table (DB upgrade 1001) once it exists.
+        Common.Servizi.ServiziLog.SetTabellaEccezioni("@BRABENEX_RINGECCEZ")
     End Sub
 
     ''' <summary>
