@@ -442,12 +442,12 @@ Partial Public Class frmGiornaleBollatoStampa
          ' rows gives a last row of 150.
          Dim rigaFinale As Integer = rpt.Rows.Count + rigaIniziale - 1
          ' The debit total carries forward the opening debit balance and adds every non-null
-         ' Query.Debit of this print. Null amounts are skipped because CDec cannot convert
+         ' GiornaleBollato.Debit of this print. Null amounts are skipped because CDec cannot convert
          ' DBNull.
-         Dim debitTot As Decimal = saldoDareIniziale + (From row In CType(rpt.Rows.DataView, IEnumerable).Cast(Of Object)() Where Not IsDBNull(CType(row, DataRowView)("Query.Debit")) Select CDec(CType(row, DataRowView)("Query.Debit"))).Sum
+         Dim debitTot As Decimal = saldoDareIniziale + (From row In CType(rpt.Rows.DataView, IEnumerable).Cast(Of Object)() Where Not IsDBNull(CType(row, DataRowView)("GiornaleBollato.Debit")) Select CDec(CType(row, DataRowView)("GiornaleBollato.Debit"))).Sum
          ' The credit total is built the same way from the opening credit balance and
-         ' Query.Credit.
-         Dim creditTot As Decimal = saldoAvereIniziale + (From row In CType(rpt.Rows.DataView, IEnumerable).Cast(Of Object)() Where Not IsDBNull(CType(row, DataRowView)("Query.Credit")) Select CDec(CType(row, DataRowView)("Query.Credit"))).Sum
+         ' GiornaleBollato.Credit.
+         Dim creditTot As Decimal = saldoAvereIniziale + (From row In CType(rpt.Rows.DataView, IEnumerable).Cast(Of Object)() Where Not IsDBNull(CType(row, DataRowView)("GiornaleBollato.Credit")) Select CDec(CType(row, DataRowView)("GiornaleBollato.Credit"))).Sum
 
          ' The page count is read from the preview, so this must stay after MostraReport;
          ' moving it earlier would record the wrong final page.
