@@ -29,7 +29,7 @@ namespace SAPbobsCOM
             return new[] { table };
         }
 
-        readonly BoObjectTypes type;
+        internal readonly BoObjectTypes type;
         readonly string b;
 
         internal Documents(Company c, BoObjectTypes type, string b) : base(c, "O" + b, "DocEntry")

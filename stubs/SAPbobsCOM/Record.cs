@@ -52,7 +52,7 @@ namespace SAPbobsCOM
     }
 
     /// <summary>A business object: a row of Table with Keys, and its line collections.</summary>
-    public abstract class BusinessObject : RowAccess
+    public abstract partial class BusinessObject : RowAccess
     {
         internal Row row = new Row();
         internal string[] Keys;
@@ -110,9 +110,11 @@ namespace SAPbobsCOM
         public virtual int Add() => Try(() =>
         {
             Numbering();
+            Stamp();
             Insert(Db, Table, row);
             foreach (var c in Children) c.Save(this);
             Company.NewObjectKey = string.Join("\t", KeyValues.Select(Convert.ToString));
+            Notify("A");
         });
 
         public virtual int Update() => Try(() =>
@@ -122,6 +124,7 @@ namespace SAPbobsCOM
                 Db.Exec("UPDATE \"" + Table + "\" SET " + string.Join(", ", cols.Select((c, i) => "\"" + c + "\" = @p" + (i + Keys.Length))) + " WHERE " + Where(),
                         KeyValues.Concat(cols.Select(c => row[c])).ToArray());
             foreach (var c in Children) c.Save(this);
+            Notify("U");
         });
 
         public virtual int Remove() => Try(() =>
