@@ -168,13 +168,16 @@ namespace SAPbouiCOM
         public void Clear() { rows.Clear(); Offset = 0; }
 
         /// <summary>Loads the rows of the table that meet the conditions (all of them without).</summary>
-        public void Query(Conditions pConditions = null)
+        public void Query(Conditions pConditions = null) => QueryFrom(TableName, pConditions);
+
+        /// <summary>Loads the rows of another table with the same fields (a draft's, for its document's form).</summary>
+        internal void QueryFrom(string table, Conditions pConditions)
         {
             var args = new List<object>();
             var where = pConditions == null ? "" : pConditions.Where(args);
-            var t = StandIn.Db.Query("SELECT * FROM \"" + TableName.Replace("\"", "") + "\"" + (where == "" ? "" : " WHERE " + where), args.ToArray());
+            var t = StandIn.Db.Query("SELECT * FROM \"" + table.Replace("\"", "") + "\"" + (where == "" ? "" : " WHERE " + where), args.ToArray());
             rows.Clear(); Offset = 0;
-            foreach (var r in t.Rows) rows.Add(names.Select((n, i) => Values.Text(SAPbobsCOM.Db.Typed(r[t.Index(n)], kinds[i]))).ToArray());
+            foreach (var r in t.Rows) rows.Add(names.Select((n, i) => t.Index(n) < 0 ? "" : Values.Text(SAPbobsCOM.Db.Typed(r[t.Index(n)], kinds[i]))).ToArray());
         }
     }
 

@@ -11,7 +11,7 @@ using System.Xml.Linq;
 
 namespace SAPbouiCOM
 {
-    internal static class Host
+    internal static partial class Host
     {
         /// <summary>The choose-from-list a client list form was opened for.</summary>
         internal sealed class Cfl { public Form Source; public string Item, Col; public int Row; public ChooseFromList List; public char[] Kinds; }
@@ -20,8 +20,9 @@ namespace SAPbouiCOM
 
         // ---- the client's own forms ----
 
-        /// <summary>Opens the client's form of that type (FORM_LOAD before, when the add-on may extend it, and after).</summary>
-        internal static Form OpenHostForm(Application app, string formType)
+        /// <summary>Opens the client's form of that type (FORM_LOAD before, when the add-on may extend it, and after); what it
+        /// shows may be set before FORM_LOAD (prepare).</summary>
+        internal static Form OpenHostForm(Application app, string formType, Action<Form> prepare = null)
         {
             var xml = StandIn.Resource(formType + ".xml") ?? throw new InvalidOperationException("the stand-in defines no form " + formType + " (stubs/SAPbouiCOM/forms)");
             var el = XDocument.Parse(xml).Root.Descendants("form").First();
@@ -39,6 +40,7 @@ namespace SAPbouiCOM
                 foreach (DBDataSource d in f.DataSources.DBDataSources) if (d.Size == 0) d.InsertRecord(0);
                 foreach (var m in Matrices(f)) if (m.RowCount == 0) m.AddRow();
             }
+            prepare?.Invoke(f);
             StandIn.Print("  form " + f.UniqueID + " (" + formType + ") opened: " + f.Title);
             if (!app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_FORM_LOAD, BeforeAction = true }))
             {
@@ -56,6 +58,7 @@ namespace SAPbouiCOM
         /// <summary>The client's form of a business object, showing the record of that key (as a linked button opens it).</summary>
         internal static Form OpenObject(Application app, string objectType, string key)
         {
+            if (objectType == "112") return OpenDraft(app, key);
             var type = StandIn.HostFormOf(objectType) ?? throw new COMException("The stand-in defines no form for object " + objectType, -7050);
             var f = OpenHostForm(app, type);
             if (f != null && !string.IsNullOrEmpty(key))
@@ -199,6 +202,7 @@ namespace SAPbouiCOM
                 case BoFormMode.fm_ADD_MODE:
                 case BoFormMode.fm_UPDATE_MODE:
                     if (f.ObjectType == "") { if (f.Mode == BoFormMode.fm_UPDATE_MODE) f.Mode = BoFormMode.fm_OK_MODE; break; }
+                    if (DocumentType(f) != null) { SaveDocument(f, false); break; }
                     var t = f.Mode == BoFormMode.fm_ADD_MODE ? BoEventTypes.et_FORM_DATA_ADD : BoEventTypes.et_FORM_DATA_UPDATE;
                     if (!app.RaiseFormData(f, t, true, ObjectKey(f))) break;
                     var udo = Udo(f);
@@ -475,6 +479,10 @@ namespace SAPbouiCOM
                 active.Mode = BoFormMode.fm_FIND_MODE;
             }
             else if (active != null && uid == "1282") active.Mode = BoFormMode.fm_ADD_MODE;
+            else if (active != null && uid == "5907" && active.Mode == BoFormMode.fm_ADD_MODE && DocumentType(active) != null) SaveDocument(active, true);
+            else if (active != null && uid == "1304" && active.Mode == BoFormMode.fm_OK_MODE && active.ObjectType != "") Reload(active);
+            // Deleting a row changes the record shown.
+            else if (active != null && uid == "1293" && active.Mode == BoFormMode.fm_OK_MODE) active.Mode = BoFormMode.fm_UPDATE_MODE;
             else if (active != null && uid == "1283" && active.Mode == BoFormMode.fm_OK_MODE && Udo(active) is var udo && udo != null) RemoveUdo(active, udo.Value);
             app.RaiseMenu(uid, false);
         }
