@@ -76,6 +76,9 @@ namespace SAPbobsCOM
             if (S("ObjType") == "") Put("ObjType", ((int)type).ToString());
             if (S("DocStatus") == "") Put("DocStatus", "O");
             if (S("CANCELED") == "") Put("CANCELED", "N");
+            // The posting period of its date, as the ERP gives it.
+            if (I("FinncPriod") == 0 && Raw("DocDate") != null && Db.Scalar("SELECT AbsEntry FROM OFPR WHERE F_RefDate <= @p0 AND T_RefDate >= @p0", DocDate) is object p)
+                Put("FinncPriod", Convert.ToInt32(p));
         }
 
         /// <summary>Turns the loaded draft into the document of its type: the new document takes its rows, the draft goes.</summary>
