@@ -107,6 +107,7 @@ namespace SAPbouiCOM
     {
         string[] names;
         char[] kinds;
+        string[] defaults;
         readonly List<string[]> rows = new List<string[]>();
 
         internal DBDataSource(string table)
@@ -116,6 +117,10 @@ namespace SAPbouiCOM
             names = t.Names; kinds = t.Kinds;
             for (int i = 0; i < names.Length; i++)
                 if (kinds[i] == '?' || kinds[i] == 'S') kinds[i] = StandIn.Db.ColumnKind(table, names[i]) == '?' ? 'S' : StandIn.Db.ColumnKind(table, names[i]);
+            // A new record takes the text fields' default values (a user field's default), as the client's does.
+            var info = StandIn.Db.Query("PRAGMA table_info(\"" + table.Replace("\"", "") + "\")");
+            defaults = names.Select(n => info.Rows.Where(r => string.Equals(Convert.ToString(r[1]), n, StringComparison.OrdinalIgnoreCase))
+                .Select(r => Convert.ToString(r[4])).FirstOrDefault(d => d != null && d.Length > 1 && d.StartsWith("'") && d.EndsWith("'"))?.Trim('\'')).ToArray();
         }
 
         public string TableName { get; }
@@ -149,7 +154,7 @@ namespace SAPbouiCOM
 
         public void InsertRecord(int RecordNumber)
         {
-            var r = names.Select((n, i) => kinds[i] == 'D' ? "" : kinds[i] == 'S' ? "" : "0").ToArray();
+            var r = names.Select((n, i) => kinds[i] == 'D' ? "" : kinds[i] == 'S' ? defaults[i] ?? "" : "0").ToArray();
             rows.Insert(Math.Max(0, Math.Min(RecordNumber, rows.Count)), r);
         }
 
