@@ -54,7 +54,7 @@ Public Class CatchValidazioneDocumento
             Select Case BusinessObjectInfo.EventType
                 Case BoEventTypes.et_FORM_DATA_ADD, BoEventTypes.et_FORM_DATA_UPDATE
                     Try
-                        Dim messaggio = Valida(CType(CInt(BusinessObjectInfo.Type), SAPbobsCOM.BoObjectTypes), BusinessObjectInfo.EventType = BoEventTypes.et_FORM_DATA_ADD)
+                        Dim messaggio = Valida(TipoDocumento(BusinessObjectInfo.Type), BusinessObjectInfo.EventType = BoEventTypes.et_FORM_DATA_ADD)
                         If messaggio <> "" Then
                             StatusBarMsg(messaggio, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Error)
                             BubbleEvent = False
@@ -67,6 +67,19 @@ Public Class CatchValidazioneDocumento
             End Select
         End If
     End Sub
+
+    ''' <summary>
+    ''' The type of the document saved: a draft (112) is saved from the form of its document and is checked as that document.
+    ''' </summary>
+    Private Function TipoDocumento(tipo As String) As SAPbobsCOM.BoObjectTypes
+        If CInt(tipo) <> SAPbobsCOM.BoObjectTypes.oDrafts Then Return CType(CInt(tipo), SAPbobsCOM.BoObjectTypes)
+        Select Case Form.TypeEx
+            Case "141" : Return SAPbobsCOM.BoObjectTypes.oPurchaseInvoices
+            Case "181" : Return SAPbobsCOM.BoObjectTypes.oPurchaseCreditNotes
+            Case "133" : Return SAPbobsCOM.BoObjectTypes.oInvoices
+            Case Else : Return SAPbobsCOM.BoObjectTypes.oCreditNotes
+        End Select
+    End Function
 
     ''' <summary>
     ''' The message of the first row that fails, "" when every row passes.
