@@ -152,11 +152,12 @@ namespace SAPbouiCOM
             rows[RecordNumber][c] = Values.Normalize(NewVal, kinds[c] == 'D' ? BoDataType.dt_DATE : BoDataType.dt_SHORT_TEXT);
         }
 
-        public void InsertRecord(int RecordNumber)
-        {
-            var r = names.Select((n, i) => kinds[i] == 'D' ? "" : kinds[i] == 'S' ? defaults[i] ?? "" : "0").ToArray();
-            rows.Insert(Math.Max(0, Math.Min(RecordNumber, rows.Count)), r);
-        }
+        public void InsertRecord(int RecordNumber) => rows.Insert(Math.Max(0, Math.Min(RecordNumber, rows.Count)), NewRecord().ToArray());
+
+        IEnumerable<string> NewRecord() => names.Select((n, i) => kinds[i] == 'D' ? "" : kinds[i] == 'S' ? defaults[i] ?? "" : "0");
+
+        /// <summary>Whether a record still holds a new record's values (a line left empty).</summary>
+        internal bool IsNew(int r) => NewRecord().SequenceEqual(rows[r]);
 
         /// <summary>One record with every field empty (a form in find mode).</summary>
         internal void Blank() { Clear(); rows.Add(names.Select(n => "").ToArray()); }

@@ -123,7 +123,7 @@ namespace SAPbouiCOM
                 if (s == head || !s.TableName.StartsWith(b, StringComparison.OrdinalIgnoreCase)) continue;
                 var lines = doc.Children.FirstOrDefault(c => c.Table.Equals((asDraft ? "DRF" : b) + s.TableName.Substring(b.Length), StringComparison.OrdinalIgnoreCase));
                 if (lines == null) continue;
-                lines.rows = Enumerable.Range(0, s.Size).Select(i => Given(new SAPbobsCOM.Row(), s.Record(i))).ToList();
+                lines.rows = Enumerable.Range(0, s.Size).Where(i => !s.IsNew(i)).Select(i => Given(new SAPbobsCOM.Row(), s.Record(i))).ToList();
                 if (lines.rows.Count == 0) lines.rows.Add(new SAPbobsCOM.Row());
             }
             bool own = !company.InTransaction;
