@@ -106,6 +106,22 @@ Public Class DocumentiTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' J46 (CatchServiziDocumenti): with "read the payment block from the partner" on, an A/P invoice added for F001, whose
+    ''' payments are blocked for reason 3, takes that block.
+    ''' </summary>
+    <Fact>
+    Public Sub ServiziDocumenti_BloccoPagamentoDalFornitore()
+        Dim catcher = Documenti.Avvia("UPDATE OCRD SET PaymBlock = 'Y', PyBlckDesc = 3 WHERE CardCode = 'F001'",
+                                      "INSERT INTO [@BRABENEX_RINGPARAMS] (Code, Name, U_ValoreStringa) VALUES ('SEBLPGFA', 'SEBLPGFA', 'S')")
+        Try
+            Azienda.Sessione(Fattura(0, "A22", 100))
+            Assert.Equal("Y 3", Documenti.Valore("SELECT PayBlock || ' ' || PayBlckRef FROM OPCH"))
+        Finally
+            Documenti.Chiudi(catcher)
+        End Try
+    End Sub
+
     ''' <summary>A/P series 10 (FF, group 2) and 12 (FF2, group 1), A/R series 20 (group 2).</summary>
     Private Shared ReadOnly Serie As String() = {
         "INSERT INTO NNM1 (Series, ObjectCode, SeriesName, GroupCode) VALUES (10, '18', 'FF', '2'), (12, '18', 'FF2', '1'), (20, '13', 'FV', '2')",
