@@ -21,7 +21,15 @@ namespace SAPbobsCOM
 
         internal static string TableOf(BoObjectTypes t) => Bases.TryGetValue(t, out var b) ? b : null;
 
-        readonly BoObjectTypes type;
+        /// <summary>The tables sharing a table's user fields: every document's header (O&lt;T&gt;) or lines (&lt;T&gt;1), as in the ERP; else the table.</summary>
+        internal static IEnumerable<string> Kin(string table)
+        {
+            foreach (var (pre, suf) in new[] { ("O", ""), ("", "1") })
+                if (Bases.Values.Any(b => string.Equals(table, pre + b + suf, StringComparison.OrdinalIgnoreCase))) return Bases.Values.Select(b => pre + b + suf);
+            return new[] { table };
+        }
+
+        internal readonly BoObjectTypes type;
         readonly string b;
 
         internal Documents(Company c, BoObjectTypes type, string b) : base(c, "O" + b, "DocEntry")
@@ -68,6 +76,9 @@ namespace SAPbobsCOM
             if (S("ObjType") == "") Put("ObjType", ((int)type).ToString());
             if (S("DocStatus") == "") Put("DocStatus", "O");
             if (S("CANCELED") == "") Put("CANCELED", "N");
+            // The posting period of its date, as the ERP gives it.
+            if (I("FinncPriod") == 0 && Raw("DocDate") != null && Db.Scalar("SELECT AbsEntry FROM OFPR WHERE F_RefDate <= @p0 AND T_RefDate >= @p0", DocDate) is object p)
+                Put("FinncPriod", Convert.ToInt32(p));
         }
 
         /// <summary>Turns the loaded draft into the document of its type: the new document takes its rows, the draft goes.</summary>

@@ -107,6 +107,7 @@ namespace SAPbouiCOM
     {
         string[] names;
         char[] kinds;
+        string[] defaults;
         readonly List<string[]> rows = new List<string[]>();
 
         internal DBDataSource(string table)
@@ -116,6 +117,10 @@ namespace SAPbouiCOM
             names = t.Names; kinds = t.Kinds;
             for (int i = 0; i < names.Length; i++)
                 if (kinds[i] == '?' || kinds[i] == 'S') kinds[i] = StandIn.Db.ColumnKind(table, names[i]) == '?' ? 'S' : StandIn.Db.ColumnKind(table, names[i]);
+            // A new record takes the text fields' default values (a user field's default), as the client's does.
+            var info = StandIn.Db.Query("PRAGMA table_info(\"" + table.Replace("\"", "") + "\")");
+            defaults = names.Select(n => info.Rows.Where(r => string.Equals(Convert.ToString(r[1]), n, StringComparison.OrdinalIgnoreCase))
+                .Select(r => Convert.ToString(r[4])).FirstOrDefault(d => d != null && d.Length > 1 && d.StartsWith("'") && d.EndsWith("'"))?.Trim('\'')).ToArray();
         }
 
         public string TableName { get; }
@@ -147,11 +152,12 @@ namespace SAPbouiCOM
             rows[RecordNumber][c] = Values.Normalize(NewVal, kinds[c] == 'D' ? BoDataType.dt_DATE : BoDataType.dt_SHORT_TEXT);
         }
 
-        public void InsertRecord(int RecordNumber)
-        {
-            var r = names.Select((n, i) => kinds[i] == 'D' ? "" : kinds[i] == 'S' ? "" : "0").ToArray();
-            rows.Insert(Math.Max(0, Math.Min(RecordNumber, rows.Count)), r);
-        }
+        public void InsertRecord(int RecordNumber) => rows.Insert(Math.Max(0, Math.Min(RecordNumber, rows.Count)), NewRecord().ToArray());
+
+        IEnumerable<string> NewRecord() => names.Select((n, i) => kinds[i] == 'D' ? "" : kinds[i] == 'S' ? defaults[i] ?? "" : "0");
+
+        /// <summary>Whether a record still holds a new record's values (a line left empty).</summary>
+        internal bool IsNew(int r) => NewRecord().SequenceEqual(rows[r]);
 
         /// <summary>One record with every field empty (a form in find mode).</summary>
         internal void Blank() { Clear(); rows.Add(names.Select(n => "").ToArray()); }
@@ -168,13 +174,16 @@ namespace SAPbouiCOM
         public void Clear() { rows.Clear(); Offset = 0; }
 
         /// <summary>Loads the rows of the table that meet the conditions (all of them without).</summary>
-        public void Query(Conditions pConditions = null)
+        public void Query(Conditions pConditions = null) => QueryFrom(TableName, pConditions);
+
+        /// <summary>Loads the rows of another table with the same fields (a draft's, for its document's form).</summary>
+        internal void QueryFrom(string table, Conditions pConditions)
         {
             var args = new List<object>();
             var where = pConditions == null ? "" : pConditions.Where(args);
-            var t = StandIn.Db.Query("SELECT * FROM \"" + TableName.Replace("\"", "") + "\"" + (where == "" ? "" : " WHERE " + where), args.ToArray());
+            var t = StandIn.Db.Query("SELECT * FROM \"" + table.Replace("\"", "") + "\"" + (where == "" ? "" : " WHERE " + where), args.ToArray());
             rows.Clear(); Offset = 0;
-            foreach (var r in t.Rows) rows.Add(names.Select((n, i) => Values.Text(SAPbobsCOM.Db.Typed(r[t.Index(n)], kinds[i]))).ToArray());
+            foreach (var r in t.Rows) rows.Add(names.Select((n, i) => t.Index(n) < 0 ? "" : Values.Text(SAPbobsCOM.Db.Typed(r[t.Index(n)], kinds[i]))).ToArray());
         }
     }
 
