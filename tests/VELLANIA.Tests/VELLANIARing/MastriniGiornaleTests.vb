@@ -41,6 +41,7 @@ Public Class MastriniGiornaleTests
         Registrazione(5, 20260210, 10, "1000", "1000", "C001", 300)
         Registrazione(6, 20260212, 10, "5000", "5000", "F001", 250, 0, 250)
         Registrazione(101, 20260220, 10, "C001", "1100", "4000", 150, 0, 0, True)
+        Avvio.Passo("SetEventFilters")
     End Sub
 
     ''' <summary>
