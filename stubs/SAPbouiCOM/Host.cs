@@ -352,7 +352,12 @@ namespace SAPbouiCOM
                         return;
                     }
                     bool combo = g.Cols[c].Type == BoGridColumnType.gct_ComboBox;
-                    app.RaiseItemPair(f, combo ? BoEventTypes.et_COMBO_SELECT : BoEventTypes.et_VALIDATE, it.UniqueID, () => g.DataTable.SetValue(c, row, value), g.Cols[c].UniqueID, row, true);
+                    // Typing in a cell of a form in OK mode puts it in update mode, as for any other item.
+                    app.RaiseItemPair(f, combo ? BoEventTypes.et_COMBO_SELECT : BoEventTypes.et_VALIDATE, it.UniqueID, () =>
+                    {
+                        g.DataTable.SetValue(c, row, value);
+                        if (it.AffectsFormMode && f.Mode == BoFormMode.fm_OK_MODE) f.Mode = BoFormMode.fm_UPDATE_MODE;
+                    }, g.Cols[c].UniqueID, row, true);
                     return;
                 case Matrix m:
                     var spec = (ValueControl)m.Columns.Item(col).Cells.Item(row).Specific;
@@ -390,8 +395,10 @@ namespace SAPbouiCOM
             var (it, col, row) = target == "" ? (null, "", -1) : Target(f, target);
             var uid = it?.UniqueID ?? "";
             f.Select();
+            // The after event comes when the context menu closes: after the entry chosen from it (the next `menu` line), or
+            // before the next action when none is chosen.
             if (f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, BeforeAction = true }))
-                f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
+                StandIn.ContextMenuClosed = () => f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
         }
 
         /// <summary>An item, or a cell of a grid or matrix written item/column/row.</summary>
