@@ -249,6 +249,8 @@ Module mdlMain
 
     Private Sub CaricaContext()
         Servizi.Context.Load()
+        ' The table DB upgrade 1001 makes for the add-on's exceptions; nothing is logged while it does not exist.
+        Common.Servizi.ServiziLog.SetTabellaEccezioni("@BRABENEX_RINGECCEZ")
         UIContext.Initialize()
     End Sub
 
