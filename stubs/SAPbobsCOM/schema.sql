@@ -48,7 +48,8 @@ CREATE TABLE NNM1 (Series int PRIMARY KEY, ObjectCode nvarchar, SeriesName nvarc
 CREATE TABLE NNM3 (Series int, ObjectCode nvarchar);
 CREATE TABLE ONNM (ObjectCode nvarchar PRIMARY KEY, DfltSeries int, AutoKey int);
 CREATE TABLE OVTG (Code nvarchar PRIMARY KEY, Name nvarchar, Rate numeric, Category nvarchar, Inactive nvarchar, IsEC nvarchar,
-  AcqstnRvrs nvarchar, SplitPaymt nvarchar, TaxCtGr nvarchar, NonDedct numeric, Account nvarchar, EqPercent numeric);
+  AcqstnRvrs nvarchar, SplitPaymt nvarchar, TaxCtGr nvarchar, NonDedct numeric, Account nvarchar, EqPercent numeric, AcqsTax nvarchar,
+  SplitPayAc nvarchar);
 CREATE TABLE VTG1 (Code nvarchar, LineNum int, EffecDate datetime, Rate numeric);
 CREATE TABLE ODSC (BankCode nvarchar PRIMARY KEY, BankName nvarchar, CountryCod nvarchar, SwiftNum nvarchar);
 CREATE TABLE DSC1 (AbsEntry int PRIMARY KEY, BankCode nvarchar, Account nvarchar, Branch nvarchar, IBAN nvarchar, ControlKey nvarchar,
