@@ -17,6 +17,7 @@
 //   choose <form> <item>      open the item's choose-from-list (then select @last 7 <row>, press @last 1)
 //   rclick <form> [<item>]    right-click an item (or cell), or the form itself
 //   answer <button>           the button (1, 2, 3) the next message box is answered with
+//   file [<path>]             the file the next file dialog (open or save) is answered with; none: cancelled
 //   dump <form>               print every item's value and the rows of grids and matrices
 //   close <form>              close a form as the user does
 //   shutdown                  the client shuts down (AppEvent aet_ShutDown)
@@ -77,6 +78,39 @@ namespace SAPbouiCOM
             CloseContextMenu();
         }
 
+        /// <summary>
+        /// The user answers the next file dialog the add-on shows on the client's desktop (a WinForms open or save dialog, on
+        /// whichever thread): the path typed in its file name box and Open/Save pressed, or Cancel when the path is empty.
+        /// </summary>
+        static void AnswerFileDialog(string path)
+        {
+            System.Threading.Timer timer = null;
+            timer = new System.Threading.Timer(_ =>
+            {
+                var dialog = System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>()
+                    .FirstOrDefault(f => f.GetType().DeclaringType == typeof(System.Windows.Forms.CommonDialog) && f.Visible);
+                if (dialog == null) return;
+                timer.Dispose();
+                dialog.BeginInvoke((Action)(() =>
+                {
+                    var controls = Controls(dialog).ToList();
+                    var name = controls.OfType<System.Windows.Forms.ComboBox>().First(c => c.GetType() == typeof(System.Windows.Forms.ComboBox) && c.DropDownStyle != System.Windows.Forms.ComboBoxStyle.DropDownList);
+                    name.Text = path;
+                    Print("  file dialog \"" + dialog.Text + "\" answered " + (path == "" ? "Cancel" : path));
+                    controls.OfType<System.Windows.Forms.Button>().First(b => path == "" ? b.Text == "Cancel" : b.Text == "Save" || b.Text == "Open").PerformClick();
+                }));
+            }, null, 100, 100);
+        }
+
+        static IEnumerable<System.Windows.Forms.Control> Controls(System.Windows.Forms.Control c)
+        {
+            foreach (System.Windows.Forms.Control x in c.Controls)
+            {
+                yield return x;
+                foreach (var y in Controls(x)) yield return y;
+            }
+        }
+
         /// <summary>The after event of the last right click, raised when its context menu closes.</summary>
         internal static Action ContextMenuClosed;
 
@@ -130,6 +164,7 @@ namespace SAPbouiCOM
                     case "choose": Host.Choose(app.Forms.Find(Arg(1)), Arg(2)); break;
                     case "rclick": Host.RightClick(app.Forms.Find(Arg(1)), p.Length > 2 ? p[2] : ""); break;
                     case "answer": answer = int.Parse(Arg(1), CultureInfo.InvariantCulture); break;
+                    case "file": AnswerFileDialog(line.Substring(4).Trim()); break;
                     case "dump": Host.Dump(app.Forms.Find(Arg(1))); break;
                     case "close": Host.CloseForm(app, app.Forms.Find(Arg(1)), true); break;
                     case "shutdown":
