@@ -158,7 +158,9 @@ namespace SAPbouiCOM
                         break;
                     case "press":
                         var f = app.Forms.Find(Arg(1));
-                        if (Arg(2).Contains("/")) Host.PressCell(f, Arg(2)); else Host.Press(f, f.Items.Item(Arg(2)), false);
+                        if (Arg(2).Contains("/")) Host.PressCell(f, Arg(2));
+                        else if (!f.Items.Item(Arg(2)).Enabled) Print("  item " + Arg(2) + " is disabled");
+                        else Host.Press(f, f.Items.Item(Arg(2)), false);
                         break;
                     case "select": Host.SelectRow(app.Forms.Find(Arg(1)), Arg(2), int.Parse(Arg(3), CultureInfo.InvariantCulture)); break;
                     case "choose": Host.Choose(app.Forms.Find(Arg(1)), Arg(2)); break;
