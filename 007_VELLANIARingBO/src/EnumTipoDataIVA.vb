@@ -4,9 +4,10 @@
 ''' other member is an alias of one of them.
 ''' </summary>
 Public Enum EnumTipoDataIVA
-    Sconosciuto = 0
-    DataRegistrazione = 1
-    DataAllocazioneIVA = 2
+    ' The posting date is the default: a caller that passes Nothing (the VAT communication's taxable amounts) means it.
+    Sconosciuto = -1
+    DataRegistrazione = 0
+    DataAllocazioneIVA = 1
 
     Registrazione = DataRegistrazione
     PerFattura = DataRegistrazione
