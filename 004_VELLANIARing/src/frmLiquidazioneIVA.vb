@@ -901,7 +901,7 @@ Partial Public Class frmLiquidazioneIVA
 
             End If
 
-        Catch ex As ValidationException
+        Catch ex As Servizi.ValidationException
             AddOn.StatusBarMsg(ex.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
             Exit Sub
         Catch ex As Exception

@@ -493,7 +493,7 @@ Partial Friend Class frmLiquidazioneIvaCreaFileF24
 
                 AddOn.StatusBarMsg("Operazione completata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                 success = True
-            Catch exBus As ValidationException
+            Catch exBus As Servizi.ValidationException
                 AddOn.StatusBarMsg(exBus.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
             Catch ex As Exception
                 AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)

@@ -240,7 +240,7 @@ Partial Public Class frmRegistriIvaStampa
                 Stampa()
                 StatusBarMsg("Operazione completata.", BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Success)
             End If
-        Catch ex2 As ValidationException
+        Catch ex2 As Servizi.ValidationException
             StatusBarMsg(ex2.Message, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Error)
         Catch ex3 As Exception
             StatusBarMsg("Errore durante l'operazione.", BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Error)
