@@ -17,8 +17,7 @@ Friend Module Avvio
         For Each riga In IO.File.ReadAllLines(IO.Path.Combine(Radice(), "scripts", "azienda.sql"))
             If riga.Trim() <> "" AndAlso Not riga.StartsWith("--") Then Azienda.Esegui(riga)
         Next
-        Ring.Servizi.Context.Load()
-        Ring.UIContext.Initialize()
+        Passo("CaricaContext")
         Return app
     End Function
 
