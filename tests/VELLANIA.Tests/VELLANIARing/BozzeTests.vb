@@ -30,7 +30,8 @@ Public Class BozzeTests
             Assert.Contains("FormDataEvent et_FORM_DATA_UPDATE", uscita)
             Assert.Equal("A-99", Documenti.Valore("SELECT NumAtCard FROM ODRF"))
 
-            Azienda.Sessione("press @last 1", "answer 2")
+            ' The save leaves both buttons disabled: the draft is opened again to be added.
+            Azienda.Sessione("close @last", "form 141", "set 141 4 F001", "press 141 lnkBozze", "press @last 1", "answer 2")
             Assert.Equal(0, CInt(Documenti.Valore("SELECT COUNT(*) FROM OPCH")))
             Azienda.Sessione("press @last 1", "answer 1")
             Assert.Contains("ATTENZIONE: si sta per creare un nuovo documento effettivo e non un bozza!", Azienda.Uscita.ToString())
