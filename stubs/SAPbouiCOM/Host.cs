@@ -276,9 +276,15 @@ namespace SAPbouiCOM
             var (it, col, row) = target == "" ? (null, "", -1) : Target(f, target);
             var uid = it?.UniqueID ?? "";
             f.Select();
-            if (f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, BeforeAction = true }))
-                f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
+            contextMenu.Clear();
+            if (!f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, BeforeAction = true })) return;
+            // The menu shown is what 1280 holds now: the add-on may take its entries away in the after notification.
+            contextMenu.UnionWith(f.App.Menus.Item("1280").SubMenus.All().Select(m => m.UID));
+            f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
         }
+
+        /// <summary>The entries of the context menu the last right click showed (until one is clicked).</summary>
+        static readonly HashSet<string> contextMenu = new HashSet<string>();
 
         /// <summary>An item, or a cell of a grid or matrix written item/column/row.</summary>
         static (Item, string, int) Target(Form f, string target)
@@ -341,8 +347,10 @@ namespace SAPbouiCOM
         /// <summary>A menu: MenuEvent before, the client's action (its form, or its command on the active form), MenuEvent after.</summary>
         internal static void Menu(Application app, string uid, bool byCode)
         {
-            if (!app.Menus.Exists(uid)) throw new COMException("Menu - Not found (" + uid + ")", -7030);
-            var m = app.Menus.Item(uid);
+            bool shown = !byCode && contextMenu.Contains(uid);
+            contextMenu.Clear();
+            if (!app.Menus.Exists(uid) && !shown) throw new COMException("Menu - Not found (" + uid + ")", -7030);
+            var m = app.Menus.Exists(uid) ? app.Menus.Item(uid) : new MenuItem(uid, "", BoMenuType.mt_STRING);
             var active = app.Forms.ActiveForm;
             if (!m.Enabled || active != null && active.DisabledMenus.Contains(uid)) { StandIn.Print("  menu " + uid + " is disabled"); return; }
             if (!app.RaiseMenu(uid, true)) return;
