@@ -6,7 +6,7 @@
 //     <ChooseFromListCollection><action type="add"><ChooseFromList UniqueID= ObjectType= MultiSelection=/>
 //     <items><action type="add|update"><item uid= type= left= top= width= height= visible= enabled= from_pane= to_pane=
 //       linkto= description= AffectsFormMode=><specific caption= val_on= val_off= pane= ChooseFromListUID= ChooseFromListAlias=
-//       DataTable= linkedObject= IsPassword=><databind databound= table= alias=/><ValidValues><action type="add"><ValidValue
+//       DataTable= (a grid's table; a client's report matrix: the rows it shows) linkedObject= IsPassword=><databind databound= table= alias=/><ValidValues><action type="add"><ValidValue
 //       value= description=/>; matrices: <columns><action type="add"><column uid= type= title= editable= visible= width=>
 //       <databind/><ValidValues/></column>
 //     <DataBrowser BrowseBy=/> <Settings Enabled= MatrixUID=/>
@@ -139,6 +139,7 @@ namespace SAPbouiCOM
                 case LinkedButton lb: if (N(s, "linkedObject") is int lo) lb.LinkedObject = (BoLinkedObject)lo; lb.LinkedObjectType = A(s, "LinkedObjectType") ?? lb.LinkedObjectType; break;
                 case Grid g: if (A(s, "DataTable") is string dt && dt != "") g.DataTable = f.DataSources.DataTables.Item(dt); break;
                 case Matrix m:
+                    if (A(s, "DataTable") is string mdt && mdt != "") m.Source = f.DataSources.DataTables.Item(mdt);
                     foreach (var c in Actions(s, "columns", "add"))
                     {
                         var col = m.Columns.Add(A(c, "uid"), (BoFormItemTypes)(N(c, "type") ?? 16));
