@@ -130,6 +130,12 @@ namespace SAPbouiCOM
             f.Closed = true;
             StandIn.Print("  form " + f.UniqueID + " (" + f.TypeEx + ") closed");
             app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_FORM_UNLOAD, ActionSuccess = true });
+            // The active form closed: the one below it becomes active.
+            if (f.Selected && app.Forms.List.LastOrDefault(x => x.Visible) is Form below && !below.Selected)
+            {
+                below.Select();
+                app.RaiseItem(below, new ItemEvent { EventType = BoEventTypes.et_FORM_ACTIVATE, ActionSuccess = true });
+            }
             return true;
         }
 
@@ -242,6 +248,13 @@ namespace SAPbouiCOM
                     return;
                 case Matrix m:
                     var spec = (ValueControl)m.Columns.Item(col).Cells.Item(row).Specific;
+                    if (m.Columns.Item(col).Type == BoFormItemTypes.it_CHECK_BOX)
+                    {
+                        // A check box cell is clicked if the value differs.
+                        if (spec.Raw != value && app.RaiseItemPair(f, BoEventTypes.et_CLICK, it.UniqueID, null, col, row))
+                            app.RaiseItemPair(f, BoEventTypes.et_ITEM_PRESSED, it.UniqueID, () => spec.Raw = value, col, row, true);
+                        return;
+                    }
                     spec.Raw = value;
                     app.RaiseItemPair(f, m.Columns.Item(col).Type == BoFormItemTypes.it_COMBO_BOX ? BoEventTypes.et_COMBO_SELECT : BoEventTypes.et_VALIDATE, it.UniqueID, null, col, row, true);
                     return;
