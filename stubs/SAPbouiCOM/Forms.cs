@@ -94,7 +94,14 @@ namespace SAPbouiCOM
         public int Height { get; set; } = 300;
         public int ClientWidth { get => Width - 16; set => Width = value + 16; }
         public int ClientHeight { get => Height - 39; set => Height = value + 39; }
-        public bool Visible { get; set; }
+        bool visible;
+
+        /// <summary>Whether the form is shown; a form shown becomes the active one.</summary>
+        public bool Visible
+        {
+            get => visible;
+            set { bool shown = value && !visible; visible = value; if (shown && !Closed) Select(); }
+        }
         public bool Selected { get; internal set; }
         internal bool Modal;
         public string DefButton { get; set; } = "";
