@@ -131,7 +131,9 @@ namespace SAPbouiCOM
             StandIn.Print("  form " + f.UniqueID + " (" + f.TypeEx + ") closed");
             app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_FORM_UNLOAD, ActionSuccess = true });
             // The active form closed: the one below it becomes active.
-            if (f.Selected && app.Forms.List.LastOrDefault(x => x.Visible) is Form below && !below.Selected)
+            bool active = f.Selected;
+            f.Selected = false;
+            if (active && app.Forms.List.LastOrDefault(x => x.Visible) is Form below && !below.Selected)
             {
                 below.Select();
                 app.RaiseItem(below, new ItemEvent { EventType = BoEventTypes.et_FORM_ACTIVATE, ActionSuccess = true });
