@@ -250,7 +250,6 @@ Module mdlMain
     Private Sub CaricaContext()
         Servizi.Context.Load()
         UIContext.Initialize()
-        Common.Servizi.ServiziLog.SetTabellaEccezioni("@BRABENEX_RINGECCEZ")
     End Sub
 
     Private Sub LoadBpAuthorizationDatas()
