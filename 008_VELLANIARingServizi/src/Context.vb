@@ -28,10 +28,12 @@ Public Class Context
     End Property
 
     ''' <summary>
-    ''' Reads the ERP's own parameters only, so it may run before the add-on's tables are checked.
+    ''' Reads the ERP's own parameters only, so it may run before the add-on's tables are checked; names the add-on's
+    ''' exceptions table for the log (DB upgrade 1001), which writes there once the table exists.
     ''' </summary>
     Public Shared Shadows Sub Load()
         Common.Context.Load()
+        Common.Servizi.ServiziLog.SetTabellaEccezioni("@BRABENEX_RINGECCEZ")
     End Sub
 
     ''' <summary>

@@ -100,6 +100,8 @@ Namespace AppFX.Mail
 
         Public Sub Send()
             Try
+                ' Mono guesses the transfer encoding from the body's, which a message without a body lacks.
+                If _MailDoc.Body Is Nothing Then _MailDoc.Body = ""
                 _Client.Send(_MailDoc)
             Catch ex As Exception
                 ' The new message is the full ex.ToString, stack trace included, and the original
