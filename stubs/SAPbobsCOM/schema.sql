@@ -57,9 +57,10 @@ CREATE TABLE OPYM (PayMethCod nvarchar PRIMARY KEY, Descript nvarchar, Type nvar
   PayMeans nvarchar, Active nvarchar);
 CREATE TABLE OBNK (AcctCode nvarchar, Sequence int, CardCode nvarchar, DueDate datetime, DebAmount numeric, CredAmnt numeric,
   Memo nvarchar, PRIMARY KEY (AcctCode, Sequence));
--- PASSWORD: the user's password, which the Service Layer stand-in checks at login (kept in clear by the stand-in).
+-- PASSWORD: the user's password, which the Service Layer stand-in checks at login (kept in clear by the stand-in);
+-- INTERNAL_K: the internal key, which the stand-in keeps equal to USERID.
 CREATE TABLE OUSR (USERID int PRIMARY KEY, USER_CODE nvarchar, U_NAME nvarchar, E_Mail nvarchar, SUPERUSER nvarchar, GROUPS int,
-  Locked nvarchar, Branch int, Department int, PASSWORD nvarchar);
+  Locked nvarchar, Branch int, Department int, PASSWORD nvarchar, INTERNAL_K int GENERATED ALWAYS AS (USERID));
 CREATE TABLE USR3 (UserLink int, PermId nvarchar, Permission nvarchar, PRIMARY KEY (UserLink, PermId));
 CREATE TABLE OUDG (Code nvarchar PRIMARY KEY, Name nvarchar, PaymentBP nvarchar);
 CREATE TABLE OCLT (Code int PRIMARY KEY, Name nvarchar);
