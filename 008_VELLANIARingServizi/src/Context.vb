@@ -28,11 +28,11 @@ Public Class Context
     End Property
 
     ''' <summary>
-    ''' Reads the ERP's own parameters only, so it may run before the add-on's tables are checked; names the add-on's
-    ''' exceptions table for the log (DB upgrade 1001), which writes there once the table exists.
+    ''' Reads the ERP's own parameters only, so it may run before the add-on's tables are checked.
     ''' </summary>
     Public Shared Shadows Sub Load()
         Common.Context.Load()
+        ' Errors are logged in the add-on's exceptions table (DB upgrade 1001) once it exists.
         Common.Servizi.ServiziLog.SetTabellaEccezioni("@BRABENEX_RINGECCEZ")
     End Sub
 
