@@ -400,7 +400,9 @@ namespace SAPbouiCOM
             f.Select();
             if (!f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, BeforeAction = true })) return;
             shownContext = f.App.Menus.Item("1280").SubMenus.All().ToList();
-            f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
+            // The after event comes when the context menu closes: after the entry chosen from it (the next `menu` line), or
+            // before the next action when none is chosen.
+            StandIn.ContextMenuClosed = () => f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
         }
 
         /// <summary>An item, or a cell of a grid or matrix written item/column/row.</summary>

@@ -74,6 +74,17 @@ namespace SAPbouiCOM
             stopped = false;
             foreach (var l in script) lines.Enqueue(l);
             RunWhile(() => true);
+            CloseContextMenu();
+        }
+
+        /// <summary>The after event of the last right click, raised when its context menu closes.</summary>
+        internal static Action ContextMenuClosed;
+
+        static void CloseContextMenu()
+        {
+            var closed = ContextMenuClosed;
+            ContextMenuClosed = null;
+            closed?.Invoke();
         }
 
         /// <summary>Runs script lines while the condition holds (a modal dialog runs them until it closes).</summary>
@@ -101,9 +112,10 @@ namespace SAPbouiCOM
             string Arg(int i) => i < p.Length ? p[i] : throw new InvalidOperationException("missing argument " + i);
             try
             {
+                if (!p[0].Equals("menu", StringComparison.OrdinalIgnoreCase)) CloseContextMenu();
                 switch (p[0].ToLowerInvariant())
                 {
-                    case "menu": Host.Menu(app, Arg(1), false); break;
+                    case "menu": Host.Menu(app, Arg(1), false); CloseContextMenu(); break;
                     case "form": Host.OpenHostForm(app, Arg(1)); break;
                     case "set":
                         UserInput = true;
