@@ -6,7 +6,7 @@
 //     <ChooseFromListCollection><action type="add"><ChooseFromList UniqueID= ObjectType= MultiSelection=/>
 //     <items><action type="add|update"><item uid= type= left= top= width= height= visible= enabled= from_pane= to_pane=
 //       linkto= description= AffectsFormMode=><specific caption= val_on= val_off= pane= ChooseFromListUID= ChooseFromListAlias=
-//       DataTable= linkedObject= IsPassword=><databind databound= table= alias=/><ValidValues><action type="add"><ValidValue
+//       DataTable= (a grid's table; a client's report matrix: the rows it shows) linkedObject= IsPassword=><databind databound= table= alias=/><ValidValues><action type="add"><ValidValue
 //       value= description=/>; matrices: <columns><action type="add"><column uid= type= title= editable= visible= width=>
 //       <databind/><ValidValues/></column>; grids: <GridColumns>[<action type="add">]<GridColumn UniqueID= Type= (16, 113, 121 or
 //       gct_EditText, ...) Title= Editable= Visible= Width= ChooseFromListUID= ChooseFromListAlias= LinkedObjectType= ValOn= ValOff=>
@@ -159,6 +159,7 @@ namespace SAPbouiCOM
                     g.Rebuild();
                     break;
                 case Matrix m:
+                    if (A(s, "DataTable") is string mdt && mdt != "") m.Source = f.DataSources.DataTables.Item(mdt);
                     foreach (var c in Actions(s, "columns", "add"))
                     {
                         var col = m.Columns.Add(A(c, "uid"), (BoFormItemTypes)(N(c, "type") ?? 16));

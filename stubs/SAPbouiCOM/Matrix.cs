@@ -67,9 +67,20 @@ namespace SAPbouiCOM
 
         public object GetCellSpecific(object ColumnUID, int RowIndex) => Columns.Item(ColumnUID).Cells.Item(RowIndex).Specific;
 
-        /// <summary>Fills the matrix from the DB data sources its columns are bound to (one row per record).</summary>
+        /// <summary>The DataTable a client's report form shows in this matrix (its form XML: &lt;specific DataTable=..&gt;).</summary>
+        internal DataTable Source;
+
+        /// <summary>Fills the matrix from the DB data sources its columns are bound to (one row per record); a report's
+        /// matrix from its DataTable (a column takes the table's column of the same name).</summary>
         public void LoadFromDataSource()
         {
+            if (Source != null)
+            {
+                Data.Clear();
+                foreach (var r in Source.Data)
+                    Data.Add(Cols.ToDictionary(c => c.UniqueID, c => Source.Cols.FindIndex(x => x.Name == c.UniqueID) is int i && i >= 0 ? Values.Text(r[i]) : c.Default));
+                return;
+            }
             var bound = Cols.Where(c => c.DataBind.DataBound && c.DataBind.TableName != "").ToList();
             var form = Item.Form;
             int n = bound.Count == 0 ? 0 : bound.Max(c => form.DataSources.DBDataSources.Item(c.DataBind.TableName).Size);

@@ -17,6 +17,7 @@
 //   choose <form> <item>      open the item's choose-from-list (then select @last 7 <row>, press @last 1)
 //   rclick <form> [<item>]    right-click an item (or cell), or the form itself
 //   answer <button>           the button (1, 2, 3) the next message box is answered with
+//   file <path>               the path the next file dialog (a WinForms open or save dialog) is answered with
 //   dump <form>               print every item's value and the rows of grids and matrices
 //   close <form>              close a form as the user does
 //   shutdown                  the client shuts down (AppEvent aet_ShutDown)
@@ -130,6 +131,7 @@ namespace SAPbouiCOM
                     case "choose": Host.Choose(app.Forms.Find(Arg(1)), Arg(2)); break;
                     case "rclick": Host.RightClick(app.Forms.Find(Arg(1)), p.Length > 2 ? p[2] : ""); break;
                     case "answer": answer = int.Parse(Arg(1), CultureInfo.InvariantCulture); break;
+                    case "file": AnswerFileDialog(line.Substring(p[0].Length).Trim()); break;
                     case "dump": Host.Dump(app.Forms.Find(Arg(1))); break;
                     case "close": Host.CloseForm(app, app.Forms.Find(Arg(1)), true); break;
                     case "shutdown":
@@ -145,6 +147,29 @@ namespace SAPbouiCOM
             {
                 Print("  error: " + ex.Message);
             }
+        }
+
+        /// <summary>The user answers the next file dialog the add-on shows (a WinForms dialog, on whatever thread it runs):
+        /// types the path into its file name box and presses its open or save button (Mono's dialog form).</summary>
+        static void AnswerFileDialog(string path)
+        {
+            var flags = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+            new System.Threading.Thread(() =>
+            {
+                for (int i = 0; i < 6000; i++)
+                {
+                    System.Threading.Thread.Sleep(50);
+                    System.Windows.Forms.Form f;
+                    try { f = System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().FirstOrDefault(x => x.Visible && x.GetType().FullName == "System.Windows.Forms.CommonDialog+DialogForm"); }
+                    catch (InvalidOperationException) { continue; }
+                    if (f == null) continue;
+                    var dialog = (System.Windows.Forms.FileDialog)f.GetType().GetField("owner", flags).GetValue(f);
+                    var name = (System.Windows.Forms.ComboBox)typeof(System.Windows.Forms.FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog);
+                    var ok = (System.Windows.Forms.Button)typeof(System.Windows.Forms.FileDialog).GetField("openSaveButton", flags).GetValue(dialog);
+                    f.BeginInvoke((Action)(() => { Print("  file dialog \"" + dialog.Title + "\" answered " + path); name.Text = path; ok.PerformClick(); }));
+                    return;
+                }
+            }) { IsBackground = true }.Start();
         }
 
         // ---- the company database and the client's own forms ----
