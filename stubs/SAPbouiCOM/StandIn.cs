@@ -19,6 +19,7 @@
 //   answer <button>           the button (1, 2, 3) the next message box is answered with
 //   file <path>               the path the next file dialog (a WinForms open or save dialog) is answered with
 //   dump <form>               print every item's value and the rows of grids and matrices
+//   wait <milliseconds>       the user waits (what the add-on does meanwhile on its own timers' threads goes on)
 //   close <form>              close a form as the user does
 //   shutdown                  the client shuts down (AppEvent aet_ShutDown)
 using System;
@@ -133,6 +134,7 @@ namespace SAPbouiCOM
                     case "answer": answer = int.Parse(Arg(1), CultureInfo.InvariantCulture); break;
                     case "file": AnswerFileDialog(line.Substring(p[0].Length).Trim()); break;
                     case "dump": Host.Dump(app.Forms.Find(Arg(1))); break;
+                    case "wait": System.Threading.Thread.Sleep(int.Parse(Arg(1), CultureInfo.InvariantCulture)); break;
                     case "close": Host.CloseForm(app, app.Forms.Find(Arg(1)), true); break;
                     case "shutdown":
                         stopped = true;
