@@ -32,8 +32,11 @@ Public Class Utente
         End Get
     End Property
 
+    ''' <summary>
+    ''' Every partner when the user's restrictions are off (or a superuser), else only those the settings give.
+    ''' </summary>
     Public Function IsBpAutorizzato(codiceBp As String) As Boolean
-        Return BpConsentiti.Contains(codiceBp)
+        Return Not RestrizioniBpAttive OrElse BpConsentiti.Contains(codiceBp)
     End Function
 
     ''' <summary>
