@@ -263,6 +263,8 @@ Public Class MastriniGiornaleTests
     <Fact>
     Public Sub SaldoContabile_MastriniProvvisori()
         Dim catcher As New Ring.CatchEvents()
+        ' The start's event filters let the form's right click through when its context menu closes, after the new window.
+        Avvio.Passo("SetEventFilters")
         Try
             Azienda.Sessione("form 10000809", "set 10000809 7 C001", "set 10000809 15 Y", "set 10000809 17 20260101",
                              "rclick 10000809", "menu mnuBRABENEX_RptMastriniProvvisori")
@@ -286,6 +288,7 @@ Public Class MastriniGiornaleTests
     <InlineData("480000165", "C900", "")>
     Public Sub MastriniCriteriSelezione_SaldoApertura(opzione As String, da As String, saldi As String)
         Dim catcher As New Ring.CatchEvents()
+        Avvio.Passo("SetEventFilters")
         Try
             Azienda.Sessione("form 604", "set 604 3 Y", "set 604 6 " & da, "set 604 7 " & If(da = "C001", "C002", "C999"), "set 604 60 Y",
                              "set 604 32 20260201", "set 604 33 20260215", "set 604 68 Y", "press 604 " & opzione)
