@@ -21,6 +21,14 @@ namespace SAPbobsCOM
 
         internal static string TableOf(BoObjectTypes t) => Bases.TryGetValue(t, out var b) ? b : null;
 
+        /// <summary>The tables sharing a table's user fields: every document's header (O&lt;T&gt;) or lines (&lt;T&gt;1), as in the ERP; else the table.</summary>
+        internal static IEnumerable<string> Kin(string table)
+        {
+            foreach (var (pre, suf) in new[] { ("O", ""), ("", "1") })
+                if (Bases.Values.Any(b => string.Equals(table, pre + b + suf, StringComparison.OrdinalIgnoreCase))) return Bases.Values.Select(b => pre + b + suf);
+            return new[] { table };
+        }
+
         readonly BoObjectTypes type;
         readonly string b;
 

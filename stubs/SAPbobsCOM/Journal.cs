@@ -46,7 +46,7 @@ namespace SAPbobsCOM
         public string Reference { get => S("Ref1"); set => Put("Ref1", value); }
         public BoYesNoEnum AutoVAT { get => YN("AutoVAT"); set => PutYN("AutoVAT", value); }
         public TransTypesEnum OriginalJournal => Origins.TryGetValue(S("TransType"), out var t) ? t : TransTypesEnum.ttAllTransactions;
-        public int Original => I("BaseRef");
+        public int Original => I("CreatedBy");
         public JournalEntries_Lines Lines { get; }
 
         internal override void Numbering()

@@ -73,14 +73,16 @@ namespace SAPbobsCOM
             if (!Db.TableExists(TableName)) throw new DataApiException(-10, "Invalid table name (" + TableName + ")");
             if (Db.ColumnExists(TableName, "U_" + Name)) throw new DataApiException(-2035, "This entry already exists in the following tables (" + TableName + ".U_" + Name + ")");
             var dflt = string.IsNullOrEmpty(DefaultValue) ? "" : " DEFAULT '" + DefaultValue.Replace("'", "''") + "'";
-            Db.Exec("ALTER TABLE \"" + TableName + "\" ADD COLUMN \"U_" + Name + "\" " + SqlType() + dflt);
+            foreach (var t in Documents.Kin(TableName))
+                if (Db.TableExists(t) && !Db.ColumnExists(t, "U_" + Name)) Db.Exec("ALTER TABLE \"" + t + "\" ADD COLUMN \"U_" + Name + "\" " + SqlType() + dflt);
             Put("FieldID", Convert.ToInt32(Db.Scalar("SELECT IFNULL(MAX(FieldID) + 1, 0) FROM CUFD WHERE TableID = @p0", TableName)));
             if (!row.ContainsKey("TypeID")) Type = BoFieldTypes.db_Alpha;
         }
 
         public override int Remove() => Try(() =>
         {
-            Db.Exec("ALTER TABLE \"" + TableName + "\" DROP COLUMN \"U_" + Name + "\"");
+            foreach (var t in Documents.Kin(TableName))
+                if (Db.ColumnExists(t, "U_" + Name)) Db.Exec("ALTER TABLE \"" + t + "\" DROP COLUMN \"U_" + Name + "\"");
             ValidValues.Delete(this);
             Db.Exec("DELETE FROM CUFD WHERE TableID = @p0 AND FieldID = @p1", TableName, FieldID);
         });

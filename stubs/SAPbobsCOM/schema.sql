@@ -93,6 +93,10 @@ CREATE TABLE CSHS (IndexID int PRIMARY KEY, FormID nvarchar, ItemID nvarchar, Co
   Refresh nvarchar, FrceRfrsh nvarchar, FieldID nvarchar, ByField nvarchar);
 CREATE TABLE OUPT (AbsId nvarchar PRIMARY KEY, Name nvarchar, ParentID nvarchar, Options int);
 CREATE TABLE UPT1 (PermId nvarchar, LineNum int, FormType nvarchar);
+-- The lines of an exchange rate differences run: the journal entry of each open item revalued, its balance, the balance in
+-- foreign currency, the rate applied and the difference posted.
+CREATE TABLE RTM1 (AbsEntry int, LineNum int, TransId int, Balance numeric, FrnBlnc numeric, RevalRate numeric, Delta numeric,
+  PRIMARY KEY (AbsEntry, LineNum));
 
 -- The host's views of all marketing documents and of all payments (made before their tables, which SQLite allows).
 CREATE VIEW B1_MarketingDocumentsView AS SELECT DocEntry, ObjType, DocNum, CardCode, CardName, NumAtCard, CANCELED FROM OINV
