@@ -90,6 +90,9 @@ namespace SAPbobsCOM
     /// <summary>A batch of journal entries kept for posting later: each JournalEntries.Add joins it, Add stores them.</summary>
     public class JournalVouchers
     {
+        /// <summary>The tables of a voucher's entries and lines, by the journal entry table whose user fields they share.</summary>
+        internal static readonly Dictionary<string, string> Twins = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase) { { "OJDT", "OBTF" }, { "JDT1", "BTF1" } };
+
         readonly Company company;
         readonly List<JournalEntries> entries = new List<JournalEntries>();
         internal JournalVouchers(Company c) { company = c; JournalEntries = NewEntry(); }

@@ -77,6 +77,9 @@ namespace SAPbobsCOM
                 if (Db.TableExists(t) && !Db.ColumnExists(t, "U_" + Name)) Db.Exec("ALTER TABLE \"" + t + "\" ADD COLUMN \"U_" + Name + "\" " + SqlType() + dflt);
             Put("FieldID", Convert.ToInt32(Db.Scalar("SELECT IFNULL(MAX(FieldID) + 1, 0) FROM CUFD WHERE TableID = @p0", TableName)));
             if (!row.ContainsKey("TypeID")) Type = BoFieldTypes.db_Alpha;
+            // A journal entry's user field is its voucher's too (OJDT/OBTF, JDT1/BTF1), as in the ERP.
+            if (JournalVouchers.Twins.TryGetValue(TableName, out var twin) && !Db.ColumnExists(twin, "U_" + Name))
+                Db.Exec("ALTER TABLE \"" + twin + "\" ADD COLUMN \"U_" + Name + "\" " + SqlType() + dflt);
         }
 
         public override int Remove() => Try(() =>
