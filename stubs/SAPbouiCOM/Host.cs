@@ -317,6 +317,16 @@ namespace SAPbouiCOM
             Loaded(f);
         }
 
+        /// <summary>Menu 1304 (refresh): the record shown is read again by its key, as it now stands in the database.</summary>
+        static void Refresh(Form f)
+        {
+            var db = KeySource(f, out var alias);
+            var c = new Conditions();
+            var k = c.Add(); k.Alias = alias; k.CondVal = db.GetValue(alias, 0).Trim();
+            db.Query(c);
+            if (db.Size > 0) Loaded(f);
+        }
+
         static void FollowLink(Form f, Item it, LinkedButton l)
         {
             var target = f.Items.List.FirstOrDefault(i => i.UniqueID == it.LinkTo)?.Specific;
@@ -478,6 +488,7 @@ namespace SAPbouiCOM
             }
             else if (active != null && uid == "1282") active.Mode = BoFormMode.fm_ADD_MODE;
             else if (active != null && uid == "1283" && active.Mode == BoFormMode.fm_OK_MODE && Udo(active) is var udo && udo != null) RemoveUdo(active, udo.Value);
+            else if (active != null && uid == "1304" && active.Mode == BoFormMode.fm_OK_MODE && active.DataSources.DBDataSources.Count > 0) Refresh(active);
             app.RaiseMenu(uid, false);
         }
 
