@@ -113,6 +113,16 @@ namespace SAPbouiCOM
                 + string.Concat(path.Reverse().Select(p => "</" + p + ">"));
         }
 
+        /// <summary>The client has added the form's record under that key (its saving of its own objects is not rebuilt: the
+        /// record is seeded as the client writes it): the key goes to the key field, FORM_DATA_ADD after is raised.</summary>
+        internal static void Added(Form f, string key)
+        {
+            var db = KeySource(f, out var alias);
+            if (db.Size == 0) db.InsertRecord(0);
+            db.SetValue(alias, db.Offset, key);
+            f.App.RaiseFormData(f, BoEventTypes.et_FORM_DATA_ADD, false, ObjectKey(f));
+        }
+
         // ---- closing ----
 
         /// <summary>Closes a form: by the user FORM_CLOSE first (which the add-on may cancel); then FORM_UNLOAD before and, the form gone, after.</summary>

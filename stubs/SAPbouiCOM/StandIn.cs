@@ -19,6 +19,8 @@
 //   answer <button>           the button (1, 2, 3) the next message box is answered with
 //   dump <form>               print every item's value and the rows of grids and matrices
 //   close <form>              close a form as the user does
+//   added <form> <key>        the client has added the record of its own form (its saving not rebuilt; the record seeded
+//                             as it writes it) under that key: FORM_DATA_ADD after
 //   shutdown                  the client shuts down (AppEvent aet_ShutDown)
 using System;
 using System.Collections.Generic;
@@ -120,6 +122,7 @@ namespace SAPbouiCOM
                     case "answer": answer = int.Parse(Arg(1), CultureInfo.InvariantCulture); break;
                     case "dump": Host.Dump(app.Forms.Find(Arg(1))); break;
                     case "close": Host.CloseForm(app, app.Forms.Find(Arg(1)), true); break;
+                    case "added": Host.Added(app.Forms.Find(Arg(1)), Arg(2)); break;
                     case "shutdown":
                         stopped = true;
                         lines.Clear();
