@@ -116,6 +116,16 @@ namespace SAPbouiCOM
                 + string.Concat(path.Reverse().Select(p => "</" + p + ">"));
         }
 
+        /// <summary>The client has added the form's record under that key (its saving of its own objects is not rebuilt: the
+        /// record is seeded as the client writes it): the key goes to the key field, FORM_DATA_ADD after is raised.</summary>
+        internal static void Added(Form f, string key)
+        {
+            var db = KeySource(f, out var alias);
+            if (db.Size == 0) db.InsertRecord(0);
+            db.SetValue(alias, db.Offset, key);
+            f.App.RaiseFormData(f, BoEventTypes.et_FORM_DATA_ADD, false, ObjectKey(f));
+        }
+
         // ---- closing ----
 
         /// <summary>Closes a form: by the user FORM_CLOSE first (which the add-on may cancel); then FORM_UNLOAD before and, the form gone, after.</summary>
@@ -494,7 +504,7 @@ namespace SAPbouiCOM
             }
             else if (active != null && uid == "1282") active.Mode = BoFormMode.fm_ADD_MODE;
             else if (active != null && uid == "5907" && active.Mode == BoFormMode.fm_ADD_MODE && DocumentType(active) != null) SaveDocument(active, true);
-            else if (active != null && uid == "1304" && active.Mode == BoFormMode.fm_OK_MODE && active.ObjectType != "") Reload(active);
+            else if (active != null && uid == "1304" && active.Mode == BoFormMode.fm_OK_MODE && active.DataSources.DBDataSources.Count > 0) Reload(active);
             // Deleting a row changes the record shown.
             else if (active != null && uid == "1293" && active.Mode == BoFormMode.fm_OK_MODE) active.Mode = BoFormMode.fm_UPDATE_MODE;
             else if (active != null && uid == "1283" && active.Mode == BoFormMode.fm_OK_MODE && Udo(active) is var udo && udo != null) RemoveUdo(active, udo.Value);

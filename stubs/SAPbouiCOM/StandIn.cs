@@ -21,6 +21,8 @@
 //   dump <form>               print every item's value and the rows of grids and matrices
 //   wait <milliseconds>       the user waits (what the add-on does meanwhile on its own timers' threads goes on)
 //   close <form>              close a form as the user does
+//   added <form> <key>        the client has added the record of its own form (its saving not rebuilt; the record seeded
+//                             as it writes it) under that key: FORM_DATA_ADD after
 //   shutdown                  the client shuts down (AppEvent aet_ShutDown)
 using System;
 using System.Collections.Generic;
@@ -171,6 +173,7 @@ namespace SAPbouiCOM
                     case "dump": Host.Dump(app.Forms.Find(Arg(1))); break;
                     case "wait": System.Threading.Thread.Sleep(int.Parse(Arg(1), CultureInfo.InvariantCulture)); break;
                     case "close": Host.CloseForm(app, app.Forms.Find(Arg(1)), true); break;
+                    case "added": Host.Added(app.Forms.Find(Arg(1)), Arg(2)); break;
                     case "shutdown":
                         stopped = true;
                         lines.Clear();
