@@ -4,6 +4,7 @@
 //   "name"                         -> [name], so that an unknown name is an error and not a string
 //   SELECT TOP n / TOP (n)         -> LIMIT n at the end of that SELECT
 //   CONVERT(VARCHAR, x, 120)       -> SBO_CONVERT120(x), giving 'yyyy-mm-dd hh:mi:ss'
+//   JOIN a JOIN b ON x ON y        -> JOIN (a JOIN b ON x) ON y (SQL Server's nested join, which SQLite lacks)
 //   [dbo].x                        -> x
 //   msdb.dbo.backupset             -> SBO_MSDB_BACKUPSET, a table of schema.sql (tests and runs seed it)
 //   sys.objects, OBJECT_ID(N'x')   -> SBO_OBJECTS, a view of schema.sql over sqlite_master and SBO_PROCEDURES; 'x'
@@ -80,7 +81,7 @@ namespace SAPbobsCOM
 
         internal static string Translate(string sql)
         {
-            var t = Lex(sql);
+            var t = NestedJoins(Lex(sql));
             var o = new List<Tok>();
             for (int i = 0; i < t.Count; i++)
             {
@@ -127,6 +128,30 @@ namespace SAPbobsCOM
                 o.Add(k);
             }
             return Join(o);
+        }
+
+        /// <summary>Wraps the joined tables of a JOIN that another JOIN follows before its own ON in parentheses.</summary>
+        static List<Tok> NestedJoins(List<Tok> t)
+        {
+            for (int i = 0; i < t.Count; i++)
+            {
+                if (!t[i].Is("JOIN") || (i > 1 && t[i - 2].Is("CROSS"))) continue;
+                int pending = 0, close = -1;
+                bool nested = false;
+                for (int j = i + 1, depth = 0; j < t.Count && close < 0; j++)
+                {
+                    if (t[j].Text == "(") depth++;
+                    else if (t[j].Text == ")") { if (depth-- == 0) break; }
+                    else if (depth > 0) continue;
+                    else if (t[j].Is("JOIN")) { pending++; nested = true; }
+                    else if (t[j].Is("ON")) { if (pending > 0) pending--; else if (nested) close = j; else break; }
+                    else if (t[j].Is("WHERE") || t[j].Is("GROUP") || t[j].Is("ORDER") || t[j].Is("UNION")) break;
+                }
+                if (close < 0) continue;
+                t.Insert(close, new Tok { Text = ")", Type = 'p' });
+                t.Insert(i + 1, new Tok { Text = "(", Type = 'p' });
+            }
+            return t;
         }
 
         static bool Word(List<Tok> t, int i, string w) => i < t.Count && (t[i].Is(w) || (t[i].Type == 'q' && string.Equals(t[i].Text, w, StringComparison.OrdinalIgnoreCase)));

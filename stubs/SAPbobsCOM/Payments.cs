@@ -1,6 +1,8 @@
 // Stand-in for the ERP's data API (SAPbobsCOM): incoming (ORCT/RCT2) and outgoing (OVPM/VPM2) payments, with
-// the documents each pays.
+// the documents each pays; adding one adds what it applies (and its discount) to the paid amount of each document's
+// instalment (<T>6) and of the document, closing what is paid in full.
 using System;
+using System.Linq;
 
 namespace SAPbobsCOM
 {
@@ -26,6 +28,21 @@ namespace SAPbobsCOM
         public BoYesNoEnum HandWritten { get => YN("Handwrtten"); set => PutYN("Handwrtten", value); }
         public int BPLID { get => I("BPLId"); set => Put("BPLId", value); }
         public Payments_Invoices Invoices { get; }
+
+        public override int Add() => Try(() =>
+        {
+            if (base.Add() != 0) throw new DataApiException(Company.GetLastErrorCode(), Company.GetLastErrorDescription());
+            foreach (var l in Invoices.rows.Where(r => r.ContainsKey("DocEntry")))
+            {
+                var b = Documents.TableOf((BoObjectTypes)int.Parse(l.TryGetValue("InvType", out var t) ? Convert.ToString(t) : "13")) ?? throw new DataApiException(-5002, "Invalid document type");
+                double sum = Convert.ToDouble(l.TryGetValue("SumApplied", out var a) ? a ?? 0 : 0) + Convert.ToDouble(l.TryGetValue("DcntSum", out var d) ? d ?? 0 : 0);
+                object doc = l["DocEntry"], inst = l.TryGetValue("InstId", out var n) && Convert.ToInt32(n ?? 0) > 0 ? n : 1;
+                Db.Exec("UPDATE " + b + "6 SET PaidToDate = COALESCE(PaidToDate, 0) + CASE WHEN InsTotal < 0 THEN -@p2 ELSE @p2 END WHERE DocEntry = @p0 AND InstlmntID = @p1", doc, inst, sum);
+                Db.Exec("UPDATE " + b + "6 SET Status = CASE WHEN ABS(PaidToDate) >= ABS(InsTotal) - 0.005 THEN 'C' ELSE 'O' END WHERE DocEntry = @p0", doc);
+                Db.Exec("UPDATE O" + b + " SET PaidToDate = (SELECT SUM(PaidToDate) FROM " + b + "6 WHERE DocEntry = @p0), DocStatus = CASE WHEN EXISTS (SELECT 1 FROM " + b +
+                        "6 WHERE DocEntry = @p0 AND Status = 'O') THEN 'O' ELSE 'C' END WHERE DocEntry = @p0", doc);
+            }
+        });
 
         internal override void Numbering()
         {

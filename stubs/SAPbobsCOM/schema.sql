@@ -8,7 +8,7 @@ CREATE TABLE OADM (CompnyName nvarchar, CompnyAddr nvarchar, Country nvarchar, P
   MltpBrnchs nvarchar, XmlPath nvarchar, SEPACredID nvarchar, Version int);
 CREATE TABLE OADP (AttachPath nvarchar, PrintPath nvarchar);
 CREATE TABLE OACT (AcctCode nvarchar PRIMARY KEY, AcctName nvarchar, FormatCode nvarchar, ActType nvarchar, GroupMask int,
-  Postable nvarchar, FatherNum nvarchar, Levels int, LocManTran nvarchar, ActCurr nvarchar, CurrTotal numeric);
+  Postable nvarchar, FatherNum nvarchar, Levels int, LocManTran nvarchar, ActCurr nvarchar, CurrTotal numeric, Finanse nvarchar);
 CREATE TABLE OCRD (CardCode nvarchar PRIMARY KEY, CardName nvarchar, CardType nvarchar, CmpPrivate nvarchar, GroupCode int,
   Address nvarchar, ZipCode nvarchar, City nvarchar, Country nvarchar, State1 nvarchar, LicTradNum nvarchar, AddID nvarchar,
   BankCode nvarchar, DflAccount nvarchar, DflIBAN nvarchar, DflSwift nvarchar, GroupNum int, PymCode nvarchar, Currency nvarchar,
