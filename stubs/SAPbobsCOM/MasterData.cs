@@ -92,7 +92,7 @@ namespace SAPbobsCOM
         public string Description { get => S("Descript"); set => Put("Descript", value); }
         public string DefaultAccount { get => S("BnkDflt"); set => Put("BnkDflt", value); }
         public string GLAccount { get => S("GLAccount"); set => Put("GLAccount", value); }
-        public BoPaymentMeansEnum PaymentMeans { get => FromCode<BoPaymentMeansEnum>(S("PayMeans"), "CTB"); set => Put("PayMeans", ToCode(value, "CTB")); }
+        public BoPaymentMeansEnum PaymentMeans { get => FromCode<BoPaymentMeansEnum>(S("BankTransf"), "CTB"); set => Put("BankTransf", ToCode(value, "CTB")); }
     }
 
     public class BusinessPlaces : BusinessObject

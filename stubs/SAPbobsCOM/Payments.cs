@@ -51,6 +51,7 @@ namespace SAPbobsCOM
             Put("ObjType", Table == "ORCT" ? "24" : "46");
             if (S("Canceled") == "") Put("Canceled", "N");
             if (S("DocType") == "") Put("DocType", "C");
+            if (S("CardName") == "") Put("CardName", Db.Query("SELECT CardName FROM OCRD WHERE CardCode = @p0", S("CardCode")).Rows.Select(r => r[0]).FirstOrDefault());
         }
     }
 

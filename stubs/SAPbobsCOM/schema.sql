@@ -54,7 +54,7 @@ CREATE TABLE ODSC (BankCode nvarchar PRIMARY KEY, BankName nvarchar, CountryCod 
 CREATE TABLE DSC1 (AbsEntry int PRIMARY KEY, BankCode nvarchar, Account nvarchar, Branch nvarchar, IBAN nvarchar, ControlKey nvarchar,
   GLAccount nvarchar, BankKey nvarchar, SwiftNum nvarchar, Country nvarchar, AcctName nvarchar);
 CREATE TABLE OPYM (PayMethCod nvarchar PRIMARY KEY, Descript nvarchar, Type nvarchar, BnkActKey int, BnkDflt nvarchar, GLAccount nvarchar,
-  PayMeans nvarchar, Active nvarchar);
+  BankTransf nvarchar, Active nvarchar);
 CREATE TABLE OBNK (AcctCode nvarchar, Sequence int, CardCode nvarchar, DueDate datetime, DebAmount numeric, CredAmnt numeric,
   Memo nvarchar, PRIMARY KEY (AcctCode, Sequence));
 -- PASSWORD: the user's password, which the Service Layer stand-in checks at login (kept in clear by the stand-in).
@@ -141,7 +141,7 @@ CREATE TABLE SBO_MSDB_BACKUPSET (database_name nvarchar, backup_finish_date date
 -- each JDT BTF
 CREATE TABLE O{T} (TransId int PRIMARY KEY, Number int, BatchNum int, BtfStatus nvarchar, TransType nvarchar, ObjType nvarchar,
   BaseRef nvarchar, Ref1 nvarchar, Ref2 nvarchar, Ref3 nvarchar, Memo nvarchar, RefDate datetime, TaxDate datetime, DueDate datetime,
-  VatDate datetime, Series int, DocSeries int, AutoVAT nvarchar, Corisptivi nvarchar, CreatedBy int, DeferedTax nvarchar, FolioNum int,
+  VatDate datetime, Series int, DocSeries int, TransCode nvarchar, AutoVAT nvarchar, Corisptivi nvarchar, CreatedBy int, DeferedTax nvarchar, FolioNum int,
   FolioPref nvarchar, LocTotal numeric, StornoToTr int, Indicator nvarchar, UserSign int);
 CREATE TABLE {T}1 (TransId int, Line_ID int, Account nvarchar, ShortName nvarchar, ContraAct nvarchar, Debit numeric, Credit numeric,
   SYSDeb numeric, SYSCred numeric, FCDebit numeric, FCCredit numeric, FCCurrency nvarchar, BalDueDeb numeric, BalDueCred numeric,

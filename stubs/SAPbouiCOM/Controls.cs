@@ -137,11 +137,12 @@ namespace SAPbouiCOM
         /// <summary>The value as stored: dates yyyyMMdd, numbers with '.'.</summary>
         public string Value { get => Raw; set => Raw = value; }
 
-        /// <summary>The value as the user sees it: dates in the company's date format.</summary>
+        /// <summary>The value as the user sees it: dates in the company's date format; a number typed with the company's
+        /// separators is stored with '.'.</summary>
         public string String
         {
             get => DataType == BoDataType.dt_DATE ? Values.ShowDate(Raw) : Raw;
-            set => Raw = value;
+            set => Raw = DataType <= BoDataType.dt_PERCENT ? Values.ReadNumber(value) : value;
         }
 
         public bool Active
@@ -413,6 +414,16 @@ namespace SAPbouiCOM
             if (DateTime.TryParseExact(v.Trim(), DateForms, CultureInfo.InvariantCulture, DateTimeStyles.None, out var d)) return d.ToString("yyyyMMdd");
             try { return ((DateTime)((SAPbobsCOM.SBObob)StandIn.DbCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge)).Format_StringToDate(v).Fields.Item(0).Value).ToString("yyyyMMdd"); }
             catch (Exception) { throw new COMException("Invalid date " + v, -7011); }
+        }
+
+        /// <summary>A number as the user sees it (the company's thousands and decimal separators) as stored: "1.720,50" -> "1720.5".</summary>
+        internal static string ReadNumber(string v)
+        {
+            var a = StandIn.DbCompany.GetCompanyService().GetAdminInfo();
+            var t = (v ?? "").Trim();
+            if (a.ThousandsSeparator != "") t = t.Replace(a.ThousandsSeparator, "");
+            if (a.DecimalSeparator != "") t = t.Replace(a.DecimalSeparator, ".");
+            return double.TryParse(t, NumberStyles.Float, CultureInfo.InvariantCulture, out var d) ? d.ToString(CultureInfo.InvariantCulture) : v;
         }
 
         internal static string ShowDate(string yyyymmdd)

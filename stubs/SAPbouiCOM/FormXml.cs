@@ -6,8 +6,8 @@
 //     <ChooseFromListCollection><action type="add"><ChooseFromList UniqueID= ObjectType= MultiSelection=/>
 //     <items><action type="add|update"><item uid= type= left= top= width= height= visible= enabled= from_pane= to_pane=
 //       linkto= description= AffectsFormMode=><specific caption= val_on= val_off= pane= ChooseFromListUID= ChooseFromListAlias=
-//       DataTable= linkedObject= IsPassword=><databind databound= table= alias=/><ValidValues><action type="add"><ValidValue
-//       value= description=/>; matrices: <columns><action type="add"><column uid= type= title= editable= visible= width=>
+//       DataTable= linkedObject= IsPassword=><databind databound= table= alias=/><ValidValues [query="SELECT value, description
+//       ..." (the client's own lists of the company's codes)]><action type="add"><ValidValue value= description=/>; matrices: <columns><action type="add"><column uid= type= title= editable= visible= width=>
 //       <databind/><ValidValues/></column>; grids: <GridColumns>[<action type="add">]<GridColumn UniqueID= Type= (16, 113, 121 or
 //       gct_EditText, ...) Title= Editable= Visible= Width= ChooseFromListUID= ChooseFromListAlias= LinkedObjectType= ValOn= ValOff=>
 //       <ValidValues/></GridColumn>: the settings of the DataTable's column of that UniqueID, whenever the table is set or filled
@@ -174,6 +174,11 @@ namespace SAPbouiCOM
             }
             var vv = it.Specific is ComboBox cb ? cb.ValidValues : it.Specific is ButtonCombo bcb ? bcb.ValidValues : it.Specific is PaneComboBox pc ? pc.ValidValues : null;
             if (vv != null) foreach (var v in Actions(s, "ValidValues", "add")) vv.Add(A(v, "value"), A(v, "description"));
+            if (vv != null && Child(s, "ValidValues") is XElement vq && A(vq, "query") is string q)
+            {
+                var rs = (SAPbobsCOM.Recordset)StandIn.DbCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+                for (rs.DoQuery(q); !rs.EoF; rs.MoveNext()) vv.Add(Convert.ToString(rs.Fields.Item(0).Value), Convert.ToString(rs.Fields.Item(1).Value));
+            }
             if (it.Specific is ValueControl vc) { Bind(vc.DataBind, Child(s, "databind")); if (A(s, "value") is string v0) vc.Own = v0; }
         }
 

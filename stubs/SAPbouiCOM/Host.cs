@@ -154,6 +154,10 @@ namespace SAPbouiCOM
                         int k = g.DataTable.Col(col);
                         g.DataTable.SetValue(k, row, Values.Text(g.DataTable.Data[row][k]) == gc.ValOn ? gc.ValOff : gc.ValOn);
                         break;
+                    case Matrix mx when col != "" && mx.Columns.Item(col).Type == BoFormItemTypes.it_CHECK_BOX:
+                        var mc = (CheckBox)mx.Columns.Item(col).Cells.Item(row).Specific;
+                        mc.Checked = !mc.Checked;
+                        break;
                 }
                 after = true;
             }, col, row);
@@ -202,14 +206,33 @@ namespace SAPbouiCOM
                     var t = f.Mode == BoFormMode.fm_ADD_MODE ? BoEventTypes.et_FORM_DATA_ADD : BoEventTypes.et_FORM_DATA_UPDATE;
                     if (!app.RaiseFormData(f, t, true, ObjectKey(f))) break;
                     var udo = Udo(f);
-                    if (udo == null) StandIn.Print("  (the client's own saving of the record is not rebuilt by the stand-in)");
-                    bool saved = udo == null || SaveUdo(f, udo.Value, t == BoEventTypes.et_FORM_DATA_ADD);
+                    bool payment = (f.ObjectType == "24" || f.ObjectType == "46") && t == BoEventTypes.et_FORM_DATA_ADD;
+                    if (udo == null && !payment) StandIn.Print("  (the client's own saving of the record is not rebuilt by the stand-in)");
+                    bool saved = payment ? SavePayment(f) : udo == null || SaveUdo(f, udo.Value, t == BoEventTypes.et_FORM_DATA_ADD);
                     app.RaiseFormData(f, t, false, ObjectKey(f), saved);
                     if (!saved) break;
                     if (t == BoEventTypes.et_FORM_DATA_UPDATE) f.Mode = BoFormMode.fm_OK_MODE;
                     else if (udo != null) NewRecord(f, udo.Value.Head);
                     break;
             }
+        }
+
+        /// <summary>The client's adding of a payment (forms 170, 426): the head DB data source's record through the data API
+        /// (partner, dates, references, transfer account and sum), its new DocEntry and DocNum back in the data source.</summary>
+        static bool SavePayment(Form f)
+        {
+            var ds = f.DataSources.DBDataSources.Item(0);
+            string V(string a) => ds.GetValue(a, ds.Offset).Trim();
+            DateTime D(string a) => DateTime.TryParseExact(V(a), "yyyyMMdd", CultureInfo.InvariantCulture, DateTimeStyles.None, out var d) ? d : DateTime.Today;
+            var p = (SAPbobsCOM.Payments)StandIn.DbCompany.GetBusinessObject(f.ObjectType == "24" ? SAPbobsCOM.BoObjectTypes.oIncomingPayments : SAPbobsCOM.BoObjectTypes.oVendorPayments);
+            p.CardCode = V("CardCode"); p.DocDate = D("DocDate"); p.DueDate = D("DocDueDate"); p.TaxDate = p.DocDate;
+            p.CounterReference = V("CounterRef"); p.TransferAccount = V("TrsfrAcct"); p.TransferDate = p.DocDate;
+            p.TransferSum = double.TryParse(V("TrsfrSum"), NumberStyles.Float, CultureInfo.InvariantCulture, out var sum) ? sum : 0;
+            if (p.Add() != 0) { f.App.StatusBar.SetText(StandIn.DbCompany.GetLastErrorDescription()); return false; }
+            p.GetByKey(int.Parse(StandIn.DbCompany.GetNewObjectKey(), CultureInfo.InvariantCulture));
+            ds.SetValue("DocEntry", ds.Offset, p.DocEntry.ToString(CultureInfo.InvariantCulture));
+            ds.SetValue("DocNum", ds.Offset, p.DocNum.ToString(CultureInfo.InvariantCulture));
+            return true;
         }
 
         /// <summary>The user-defined object (OUDO, UDO1) of a form: its table, its key (DocEntry for a document, else Code) and
@@ -356,6 +379,11 @@ namespace SAPbouiCOM
                     return;
                 case Matrix m:
                     var spec = (ValueControl)m.Columns.Item(col).Cells.Item(row).Specific;
+                    if (spec is CheckBox mk)
+                    {
+                        if (mk.Checked != (value == mk.ValOn || value.Equals("checked", StringComparison.OrdinalIgnoreCase) || value == "1")) Press(f, it, false, col, row);
+                        return;
+                    }
                     spec.Raw = value;
                     app.RaiseItemPair(f, m.Columns.Item(col).Type == BoFormItemTypes.it_COMBO_BOX ? BoEventTypes.et_COMBO_SELECT : BoEventTypes.et_VALIDATE, it.UniqueID, null, col, row, true);
                     return;
@@ -390,8 +418,9 @@ namespace SAPbouiCOM
             var (it, col, row) = target == "" ? (null, "", -1) : Target(f, target);
             var uid = it?.UniqueID ?? "";
             f.Select();
+            // The after event comes when the context menu closes: after the entry chosen (the next `menu`), or at the next other action.
             if (f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, BeforeAction = true }))
-                f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
+                StandIn.ContextMenuClosed = () => f.App.RaiseRightClick(f, new ContextMenuInfo { ItemUID = uid, ColUID = col, Row = row, ActionSuccess = true });
         }
 
         /// <summary>An item, or a cell of a grid or matrix written item/column/row.</summary>

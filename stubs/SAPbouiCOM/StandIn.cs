@@ -12,10 +12,10 @@
 //   form <FormType>           open the client's own form (stubs/SAPbouiCOM/forms/<FormType>.xml), raising FORM_LOAD
 //   set <form> <item> <value> type a value (rest of the line; a combo box's value, Y/N for a check box)
 //   press <form> <item>       click an item (a button, folder, option button, check box, linked button) or a cell
-//                             (a grid's check box cell toggles, a grid link column's arrow opens the object)
+//                             (a grid's or matrix's check box cell toggles, a grid link column's arrow opens the object)
 //   select <form> <item> <row>  select a row of a grid (0 the first) or matrix (1 the first)
 //   choose <form> <item>      open the item's choose-from-list (then select @last 7 <row>, press @last 1)
-//   rclick <form> [<item>]    right-click an item (or cell), or the form itself
+//   rclick <form> [<item>]    right-click an item (or cell), or the form itself (the after event: when its menu closes)
 //   answer <button>           the button (1, 2, 3) the next message box is answered with
 //   dump <form>               print every item's value and the rows of grids and matrices
 //   close <form>              close a form as the user does
@@ -43,6 +43,8 @@ namespace SAPbouiCOM
         internal static bool UserInput;
         static readonly Queue<string> lines = new Queue<string>();
         static int? answer;
+        /// <summary>The after event of the last right click, raised when its context menu closes.</summary>
+        internal static Action ContextMenuClosed;
         static bool fromLoop, stopped;
 
         internal static void Print(string s) { Output.WriteLine(s); Output.Flush(); }
@@ -99,11 +101,16 @@ namespace SAPbouiCOM
             var p = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries);
             var app = Application;
             string Arg(int i) => i < p.Length ? p[i] : throw new InvalidOperationException("missing argument " + i);
+            var closes = ContextMenuClosed;
+            if (closes != null && !(p[0].Equals("menu", StringComparison.OrdinalIgnoreCase) || p[0].Equals("answer", StringComparison.OrdinalIgnoreCase))) { ContextMenuClosed = null; closes(); }
             try
             {
                 switch (p[0].ToLowerInvariant())
                 {
-                    case "menu": Host.Menu(app, Arg(1), false); break;
+                    case "menu":
+                        try { Host.Menu(app, Arg(1), false); }
+                        finally { if (ContextMenuClosed != null) { ContextMenuClosed = null; closes(); } }
+                        break;
                     case "form": Host.OpenHostForm(app, Arg(1)); break;
                     case "set":
                         UserInput = true;
