@@ -374,8 +374,10 @@ namespace SAPbouiCOM
                         if (on != (Values.Text(g.DataTable.Data[row][c]) == g.Cols[c].ValOn)) Press(f, it, false, g.Cols[c].UniqueID, row);
                         return;
                     }
+                    // A typed cell holds its new value when VALIDATE comes (a refused one keeps it); a combo's changes after COMBO_SELECT before.
                     bool combo = g.Cols[c].Type == BoGridColumnType.gct_ComboBox;
-                    app.RaiseItemPair(f, combo ? BoEventTypes.et_COMBO_SELECT : BoEventTypes.et_VALIDATE, it.UniqueID, () => g.DataTable.SetValue(c, row, value), g.Cols[c].UniqueID, row, true);
+                    if (!combo) g.DataTable.SetValue(c, row, value);
+                    app.RaiseItemPair(f, combo ? BoEventTypes.et_COMBO_SELECT : BoEventTypes.et_VALIDATE, it.UniqueID, combo ? () => g.DataTable.SetValue(c, row, value) : (Action)null, g.Cols[c].UniqueID, row, true);
                     return;
                 case Matrix m:
                     var spec = (ValueControl)m.Columns.Item(col).Cells.Item(row).Specific;
