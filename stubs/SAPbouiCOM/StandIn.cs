@@ -12,10 +12,10 @@
 //   form <FormType>           open the client's own form (stubs/SAPbouiCOM/forms/<FormType>.xml), raising FORM_LOAD
 //   set <form> <item> <value> type a value (rest of the line; a combo box's value, Y/N for a check box)
 //   press <form> <item>       click an item (a button, folder, option button, check box, linked button) or a cell
-//                             (a grid's check box cell toggles, a grid link column's arrow opens the object)
+//                             (a grid's or matrix's check box cell toggles, a grid link column's arrow opens the object)
 //   select <form> <item> <row>  select a row of a grid (0 the first) or matrix (1 the first)
 //   choose <form> <item>      open the item's choose-from-list (then select @last 7 <row>, press @last 1)
-//   rclick <form> [<item>]    right-click an item (or cell), or the form itself
+//   rclick <form> [<item>]    right-click an item (or cell), or the form itself (the after event: when its menu closes)
 //   answer <button>           the button (1, 2, 3) the next message box is answered with
 //   file [<path>]             the file the next file dialog (open or save) is answered with; none: cancelled
 //   dump <form>               print every item's value and the rows of grids and matrices
@@ -149,10 +149,14 @@ namespace SAPbouiCOM
             string Arg(int i) => i < p.Length ? p[i] : throw new InvalidOperationException("missing argument " + i);
             try
             {
-                if (!p[0].Equals("menu", StringComparison.OrdinalIgnoreCase)) CloseContextMenu();
+                // An answer given for the entry's message box keeps the context menu open for the entry.
+                if (!p[0].Equals("menu", StringComparison.OrdinalIgnoreCase) && !p[0].Equals("answer", StringComparison.OrdinalIgnoreCase)) CloseContextMenu();
                 switch (p[0].ToLowerInvariant())
                 {
-                    case "menu": Host.Menu(app, Arg(1), false); CloseContextMenu(); break;
+                    case "menu":
+                        try { Host.Menu(app, Arg(1), false); }
+                        finally { CloseContextMenu(); }
+                        break;
                     case "form": Host.OpenHostForm(app, Arg(1)); break;
                     case "set":
                         UserInput = true;
