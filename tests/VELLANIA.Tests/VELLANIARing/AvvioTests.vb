@@ -14,7 +14,7 @@ Public Class AvvioTests
     Public Sub AggiornamentoDb_AziendaVuota_Fino1073()
         Avvio.NuovaAzienda("manager")
 
-        Avvio.AggiornaDb()
+        Avvio.AggiornaDb(copia:=False)
 
         Assert.Equal(1073, AddonsDM.GetCurrDbVersion("Ring"))
         Assert.Contains("Aggiornamento database Add-On Ring (versione 1000) in corso...", Azienda.Uscita.ToString())

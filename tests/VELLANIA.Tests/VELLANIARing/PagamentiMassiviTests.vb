@@ -106,9 +106,8 @@ Public Class PagamentiMassiviTests
                 Assert.Equal(caso = "senzaData", Dopo(inizio).Contains("Indicare la data del bonifico."))
             Case Else
                 Assert.Equal(caso = "utenteAutorizzato", Schermata(USCITA).Items.Item("cmdRegPaga").Enabled)
-                Azienda.Sessione($"rclick {USCITA} grdPagamen/Sel/0")
-                Assert.Equal(caso = "utenteAutorizzato", AddOn.sboApp.Menus.Exists("mnuBRABENEX_DistintaPM_Genera"))
-                Azienda.Sessione($"dump {USCITA}")
+                Azienda.Sessione($"rclick {USCITA} grdPagamen/Sel/0", "answer 1", "menu mnuBRABENEX_DistintaPM_Genera", "answer 1")
+                Assert.Equal(caso = "utenteAutorizzato", Dopo(inizio).Contains("Generata distinta numero"))
         End Select
         frm.Close()
     End Sub
