@@ -178,6 +178,11 @@ namespace SAPbouiCOM
                     case "wait": System.Threading.Thread.Sleep(int.Parse(Arg(1), CultureInfo.InvariantCulture)); break;
                     case "close": Host.CloseForm(app, app.Forms.Find(Arg(1)), true); break;
                     case "added": Host.Added(app.Forms.Find(Arg(1)), Arg(2)); break;
+                    case "company":
+                        if (p.Length > 1) SAPbobsCOM.StandIn.CompanyDB = Arg(1);
+                        app.RaiseApp(BoAppEventTypes.aet_CompanyChanged);
+                        break;
+                    case "language": app.RaiseApp(BoAppEventTypes.aet_LanguageChanged); break;
                     case "shutdown":
                         stopped = true;
                         lines.Clear();
