@@ -37,6 +37,8 @@ Friend Module Avvio
                 file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".sqlite")
                 Azienda.Esegui($"VACUUM INTO '{file}'")
                 _copie(chiave) = file
+                Dim copia_ = file
+                AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() IO.File.Delete(copia_)
             End If
         End If
         _nuova = False
