@@ -248,7 +248,6 @@ Module mdlMain
     End Sub
 
     Private Sub CaricaContext()
-        Common.Servizi.ServiziLog.SetTabellaEccezioni("@BRABENEX_RINGECCEZ")
         Servizi.Context.Load()
         UIContext.Initialize()
     End Sub
