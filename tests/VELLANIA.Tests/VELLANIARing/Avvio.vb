@@ -37,8 +37,7 @@ Friend Module Avvio
                 file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".sqlite")
                 Azienda.Esegui($"VACUUM INTO '{file}'")
                 _copie(chiave) = file
-                Dim copia_ = file
-                AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() IO.File.Delete(copia_)
+                AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() IO.File.Delete(file)
             End If
         End If
         _nuova = False
