@@ -108,7 +108,9 @@ Public Class ServiziArchiviazione
 
             If listaDoc.Count > 0 Then
                 'estrae i documenti privi di allegato
-                For Each doc As Documento In listaDoc
+                ' Duplicate (ObjectType, DocEntry) pairs are collapsed, so each document is
+                ' listed once.
+                For Each doc As Documento In listaDoc.GroupBy(Function(d) New With {Key d.ObjectType, Key d.DocEntry}).Select(Function(g) g.First())
                     If ArchiviazioneDM.CaricaAllegati(doc.ObjectType, doc.DocEntry, attributi).Count = 0 Then
                         listaDocSenzaAllegato.Add(doc)
                     End If

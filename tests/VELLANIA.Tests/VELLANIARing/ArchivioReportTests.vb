@@ -92,7 +92,7 @@ Public Class ArchivioReportTests
 
     ''' <summary>
     ''' J47: each report reads the documents from its own columns: the general ledger (501, its journal lines) and the VAT
-    ''' report (47, its VAT lines, heading rows left out) find 102, not 101, without a DDT.
+    ''' report (47, its VAT lines, heading rows left out) find 102 once (501 has three lines of it), not 101, without a DDT.
     ''' </summary>
     <Theory>
     <InlineData("501")>
@@ -104,7 +104,7 @@ Public Class ArchivioReportTests
         Try
             Dim uscita = Sessione("form " & tipoForm, "rclick " & tipoForm, "menu mnuBRABENEX_ArchDocNoAll", "set @last grdElenco/Sel/1 Y",
                                   "press @last cmdOk", "answer 1", "dump @last")
-            Contiene(" 18 | Fattura da fornitore | 2 | 102 | 20250312 | F002 | Fornitore Due", uscita)
+            Assert.Single(uscita.Split(CChar(vbLf)).Where(Function(r) r.Contains(" 18 | Fattura da fornitore | 2 | 102 | 20250312 | F002 | Fornitore Due")))
             Assert.DoesNotContain("| 101 |", uscita)
         Finally
             Avvio.Stacca(catcher)
