@@ -3,7 +3,7 @@ Imports VELLANIA.Common.DAL
 
 ''' <summary>
 ''' Resets the company database for a fresh start (the /DbReset wizard, frmDbReset): deletes the company's
-''' transactions (marketing documents and drafts, incoming and outgoing payments, journal entries) and the records of
+''' transactions (marketing documents and drafts, incoming and outgoing payments, journal entries and vouchers) and the records of
 ''' the add-on's tables, in one transaction. Master data, the add-on's objects and settings and its installation record
 ''' (BRABENEX_ADDONS: database version, installation and licence) stay. Each step is announced (InizioNuovaOperazione)
 ''' and written, with the rows it deleted, to the log file of the run (LogFile).
@@ -36,7 +36,7 @@ Friend Class ServiziDbReset
             Operazione("Eliminazione pagamenti")
             Elimina("ORCT", "RCT2", "OVPM", "VPM2")
             Operazione("Eliminazione registrazioni contabili")
-            Elimina("OJDT", "JDT1")
+            Elimina("OJDT", "JDT1", "OBTF", "BTF1")
             Operazione("Eliminazione dati dell'add-on")
             Elimina(TabelleAddOn().Select(Function(t) "@" & t).ToArray())
 

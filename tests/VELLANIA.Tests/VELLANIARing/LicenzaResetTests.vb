@@ -30,7 +30,7 @@ Public Class LicenzaResetTests
 
     ''' <summary>
     ''' The wizard goes on only with every condition accepted and the transaction hook said removed; then the company's
-    ''' journal entries, documents and the add-on's records are deleted, its settings, installation and master data kept,
+    ''' journal entries and vouchers, documents and the add-on's records are deleted, its settings, installation and master data kept,
     ''' each step written to the log.
     ''' </summary>
     <Fact>
@@ -40,6 +40,7 @@ Public Class LicenzaResetTests
         For Each comando In {"INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C001', 'Cliente Uno', 'C')",
                              "INSERT INTO OINV (DocEntry, DocNum, CardCode) VALUES (1, 1, 'C001')", "INSERT INTO INV1 (DocEntry, LineNum) VALUES (1, 0), (1, 1)",
                              "INSERT INTO OJDT (TransId) VALUES (1)", "INSERT INTO JDT1 (TransId, Line_ID) VALUES (1, 0), (1, 1)",
+                             "INSERT INTO OBTF (TransId, BatchNum) VALUES (1, 1)", "INSERT INTO BTF1 (TransId, Line_ID, BatchNum) VALUES (1, 0, 1), (1, 1, 1)",
                              "INSERT INTO ""@BRABENEX_RINGATTRALL"" (Code, Name) VALUES ('00000001', 'Contratto')",
                              "INSERT INTO ""@BRABENEX_RINGPARAMS"" (Code, Name, U_ValoreStringa) VALUES ('ABABILIT', 'ABABILIT', 'S')"}
             Azienda.Esegui(comando)
@@ -52,7 +53,7 @@ Public Class LicenzaResetTests
         Azienda.Sessione("set @last 19 Y", "press @last 8", "set @last 23 Y", "press @last 8", "press @last 8", "answer 1", "dump @last", "close @last")
 
         Assert.Contains("8 button: Fine", Azienda.Uscita.ToString())
-        Assert.Equal((0, 0, 0, 0, 0), (Conta("OINV"), Conta("INV1"), Conta("OJDT"), Conta("JDT1"), Conta("@BRABENEX_RINGATTRALL")))
+        Assert.Equal((0, 0, 0, 0, 0, 0, 0), (Conta("OINV"), Conta("INV1"), Conta("OJDT"), Conta("JDT1"), Conta("OBTF"), Conta("BTF1"), Conta("@BRABENEX_RINGATTRALL")))
         Assert.Equal((1, 1, 1), (Conta("OCRD"), Conta("@BRABENEX_RINGPARAMS"), Conta("@BRABENEX_ADDONS")))
         Dim log = IO.File.ReadAllText(Ring.ServiziDbReset.LogFile)
         For Each riga In {"INV1: 2 righe eliminate", "OJDT: 1 righe eliminate", "@BRABENEX_RINGATTRALL: 1 righe eliminate", "DB reset completato."}
