@@ -126,8 +126,8 @@ Public Class ParametriAutorizzazioniTests
 
     ''' <summary>
     ''' BP rights on (settings), utente restricted to C001 and C002 (property 1, C002 included, F001 excluded), lists of
-    ''' partners (10001, column CardCode) and the sales analysis report (20233, grid 3, column 1) checked; the start's
-    ''' steps read them and let their forms' events through, and the three catchers are attached.
+    ''' partners (10001, column CardCode) and, by the row the DB upgrade ships, the purchase analysis by supplier (20251, grid 3,
+    ''' column 8) checked; the start's steps read them and let their forms' events through, and the three catchers are attached.
     ''' </summary>
     Private Function DirittiBp(utente As String) As Object()
         Nuova(utente)
@@ -136,7 +136,7 @@ Public Class ParametriAutorizzazioniTests
         UtenteDM.SalvaBp(New Ring.BO.Utente With {.Id = 2, .AbilitaRestrizioniBp = True, .BpProprieta = proprieta, .BpInclusi = New List(Of String) From {"C002"}, .BpEsclusi = New List(Of String) From {"F001"}})
         Azienda.Esegui("INSERT INTO ""@BRABENEX_RINGPARAMS"" (Code, Name, U_ValoreStringa) VALUES ('ABABILIT', 'ABABILIT', 'S')")
         Azienda.Esegui("INSERT INTO ""@BRABENEX_CFLFRMTYPE"" (Code, Name, U_FormType, U_CardCodeColId) VALUES ('1', '1', '10001', 'CardCode')")
-        Azienda.Esegui("INSERT INTO ""@BRABENEX_RPTFRMTYPE"" (Code, Name, U_FormType, U_CardCodeColId, U_GridItemUID) VALUES ('1', '1', '20233', '1', '3')")
+        Azienda.Esegui("INSERT INTO OPCH (DocEntry, DocNum, ObjType, CardCode, CardName, DocDate, DocTotal, VatSum) VALUES (1, 1, '18', 'C001', 'Cliente Uno', 20240110, 122, 22), (2, 2, '18', 'F001', 'Fornitore Uno', 20240111, 244, 44), (3, 3, '18', 'C002', 'Cliente Due', 20240112, 366, 66)")
         Azienda.Esegui("INSERT INTO OINV (DocEntry, DocNum, ObjType, CardCode, CardName, DocDate, DocTotal) VALUES (1, 1, '13', 'C001', 'Cliente Uno', 20240110, 122), (2, 2, '13', 'C003', 'Cliente Tre', 20240111, 244), (3, 3, '13', 'C002', 'Cliente Due', 20240112, 366)")
         Ring.Servizi.Context.LoadRingParams()
         Avvio.Passo("LoadBpAuthorizationDatas")
@@ -167,8 +167,8 @@ Public Class ParametriAutorizzazioniTests
     End Sub
 
     ''' <summary>
-    ''' The list of partners a restricted user opens (the leasing summary's partner field) and the sales analysis report
-    ''' keep only the rows of C001 and C002.
+    ''' The list of partners a restricted user opens (the leasing summary's partner field) and the purchase analysis by
+    ''' supplier keep only the rows of C001 and C002.
     ''' </summary>
     <Fact>
     Public Sub DirittiBp_ListeEReport()
@@ -180,12 +180,12 @@ Public Class ParametriAutorizzazioniTests
             Threading.Thread.Sleep(1500)
             Dim lista = CType(App.Forms.ActiveForm.Items.Item("7").Specific, SAPbouiCOM.Matrix)
             Assert.Equal({"C001", "C002"}, Enumerable.Range(1, lista.RowCount).Select(Function(r) CType(lista.Columns.Item("CardCode").Cells.Item(r).Specific, SAPbouiCOM.EditText).Value))
-            Azienda.Sessione("press @last 2", "close BRABENEX_ProLeasing", "form 20233")
+            Azienda.Sessione("press @last 2", "close BRABENEX_ProLeasing", "form 20251")
 
             Dim report = CType(App.Forms.ActiveForm.Items.Item("3").Specific, SAPbouiCOM.Matrix)
-            Assert.Equal({"C001", "C002"}, Enumerable.Range(1, report.RowCount).Select(Function(r) CType(report.Columns.Item("1").Cells.Item(r).Specific, SAPbouiCOM.EditText).Value))
+            Assert.Equal({"C001", "C002"}, Enumerable.Range(1, report.RowCount).Select(Function(r) CType(report.Columns.Item("8").Cells.Item(r).Specific, SAPbouiCOM.EditText).Value))
             Assert.Contains("Operazione completata. (Righe eliminate: 1,", Azienda.Uscita.ToString())
-            Azienda.Sessione("close 20233")
+            Azienda.Sessione("close 20251")
         Finally
             For Each c In catchers : Avvio.Stacca(c) : Next
         End Try
