@@ -345,11 +345,13 @@ namespace SAPbobsCOM
             return (f >= 0 && f < p.Length ? p[f] : p[1]).Replace("/", "'" + sep + "'");
         }
 
-        public Recordset Format_DateToString(DateTime Date) => One("Date", 'S', Date.ToString(DatePattern(), CultureInfo.InvariantCulture));
+        /// <summary>The ERP's null date (30/12/1899), an unset date, gives an empty text.</summary>
+        public Recordset Format_DateToString(DateTime Date) => One("Date", 'S', Date == Db.NullDate ? "" : Date.ToString(DatePattern(), CultureInfo.InvariantCulture));
 
-        /// <summary>Reads a date written yyyyMMdd or in the company's date format.</summary>
+        /// <summary>Reads a date written yyyyMMdd or in the company's date format; an empty text is the null date.</summary>
         public Recordset Format_StringToDate(string Date)
         {
+            if (Date == "") return One("Date", 'D', Db.NullDate);
             if (DateTime.TryParseExact(Date, new[] { "yyyyMMdd", DatePattern() }, CultureInfo.InvariantCulture, DateTimeStyles.None, out var d))
                 return One("Date", 'D', d);
             throw new COMException("Format_StringToDate - Invalid date " + Date, -1);

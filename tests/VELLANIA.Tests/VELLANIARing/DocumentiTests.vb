@@ -15,14 +15,18 @@ Public Class DocumentiTests
         "INSERT INTO PCH1 (DocEntry, LineNum, Dscription, AcctCode, LineTotal, U_BRABENEX_RateoRisc) VALUES (7, 0, 'Canone', '6010', 100, 'N'), (7, 1, 'Canone', '6010', 100, 'N')"}
 
     ''' <summary>
-    ''' J42: on invoice 7 the row menu opens the line's user fields; an end before the start is refused and nothing is
-    ''' written; then the accrual period 2026 is applied to every line, and the form, read again, shows it.
+    ''' J42: on invoice 7 the row menu opens the line's user fields; the second line, without accrual period, takes leasing
+    ''' contract CL-001 alone; an end before the start is refused and nothing is written; then the accrual period 2026 is
+    ''' applied to every line, and the form, read again, shows it.
     ''' </summary>
     <Fact>
     Public Sub AggiornaRiga_RateoSuTutteLeRighe()
-        Dim catcher = Documenti.Avvia(Fatture)
+        Dim catcher = Documenti.Avvia(Fatture.Concat({"INSERT INTO ""@BRABENEX_CONTRLEASIN"" (Code, Name, U_CodiceBP, U_NumContratto) VALUES ('00000001', '00000001', 'F001', 'CL-001')"}).ToArray())
         Try
-            Azienda.Sessione("form 141", "menu 1281", "set 141 8 7", "press 141 1", "rclick 141 38/0/1", "menu mnuBRABENEX_AggiornaRigaDocumento",
+            Azienda.Sessione("form 141", "menu 1281", "set 141 8 7", "press 141 1", "rclick 141 38/0/2", "menu mnuBRABENEX_AggiornaRigaDocumento",
+                             "set @last txtNuCoLea CL-001", "press @last cmdOk")
+            Assert.Equal("N  CL-001", Documenti.Valore("SELECT U_BRABENEX_RateoRisc || ' ' || COALESCE(U_BRABENEX_RatDataIni, '') || COALESCE(U_BRABENEX_RatDataFin, '') || ' ' || U_BRABENEX_ConLeasing FROM PCH1 WHERE LineNum = 1"))
+            Azienda.Sessione("rclick 141 38/0/1", "menu mnuBRABENEX_AggiornaRigaDocumento",
                              "set @last chkRateo Y", "set @last txtDataIni 20260101", "set @last txtDataFin 20251231", "press @last cmdOk")
             Assert.Contains("La data fine competenza non può essere precedente alla data di inizio.", Azienda.Uscita.ToString())
             Assert.Equal("N N", Documenti.Valore("SELECT GROUP_CONCAT(U_BRABENEX_RateoRisc, ' ') FROM PCH1"))
