@@ -27,7 +27,7 @@ Public Class CatchServiziDocumenti
 
     Private Sub SBO_Application_FormDataEvent(ByRef BusinessObjectInfo As SAPbouiCOM.BusinessObjectInfo, ByRef BubbleEvent As Boolean)
         If BusinessObjectInfo.FormUID = FormUniqueID AndAlso Not BusinessObjectInfo.BeforeAction AndAlso BusinessObjectInfo.ActionSuccess _
-            AndAlso BusinessObjectInfo.EventType = BoEventTypes.et_FORM_DATA_ADD AndAlso RingParams.Servizi.LeggiBloccoPagamentoDaBpInFattureAcquisto Then
+            AndAlso BusinessObjectInfo.EventType = BoEventTypes.et_FORM_DATA_ADD AndAlso BusinessObjectInfo.Type = ObjectType.oPurchaseInvoices AndAlso RingParams.Servizi.LeggiBloccoPagamentoDaBpInFattureAcquisto Then
             Try
                 BloccoPagamentoDaBp(ServiziXml.GetDocumentEntryFromXml(BusinessObjectInfo.ObjectKey))
             Catch ex As Exception

@@ -108,15 +108,17 @@ Public Class DocumentiTests
 
     ''' <summary>
     ''' J46 (CatchServiziDocumenti): with "read the payment block from the partner" on, an A/P invoice added for F001, whose
-    ''' payments are blocked for reason 3, takes that block.
+    ''' payments are blocked for reason 3, takes that block; a draft saved from the form (its key 1) leaves invoice 1 unblocked.
     ''' </summary>
     <Fact>
     Public Sub ServiziDocumenti_BloccoPagamentoDalFornitore()
         Dim catcher = Documenti.Avvia("UPDATE OCRD SET PaymBlock = 'Y', PyBlckDesc = 3 WHERE CardCode = 'F001'",
-                                      "INSERT INTO [@BRABENEX_RINGPARAMS] (Code, Name, U_ValoreStringa) VALUES ('SEBLPGFA', 'SEBLPGFA', 'S')")
+                                      "INSERT INTO [@BRABENEX_RINGPARAMS] (Code, Name, U_ValoreStringa) VALUES ('SEBLPGFA', 'SEBLPGFA', 'S')",
+                                      "INSERT INTO OPCH (DocEntry, DocNum, ObjType, DocDate, CardCode, PayBlock) VALUES (1, 1, '18', 20260105, 'F001', 'N')")
         Try
-            Azienda.Sessione(Fattura(0, "A22", 100))
-            Assert.Equal("Y 3", Documenti.Valore("SELECT PayBlock || ' ' || PayBlckRef FROM OPCH"))
+            Azienda.Sessione(Fattura(0, "A22", 100).Concat({"set 141 4 F001", "set 141 38/2/1 6010", "set 141 38/12/1 50", "menu 5907"}).ToArray())
+            Assert.Equal("1 N;2 Y 3", Documenti.Valore("SELECT GROUP_CONCAT(DocEntry || ' ' || PayBlock || IFNULL(' ' || PayBlckRef, ''), ';') FROM OPCH"))
+            Assert.Equal(1, CInt(Documenti.Valore("SELECT COUNT(*) FROM ODRF")))
         Finally
             Documenti.Chiudi(catcher)
         End Try
