@@ -55,7 +55,7 @@ Partial Public Class CatchCreaPrimaNotaCompensazioneContiAcquisti
   Private Sub SBO_Application_FormDataEvent(ByRef BusinessObjectInfo As SAPbouiCOM.BusinessObjectInfo, ByRef BubbleEvent As Boolean)
 
     If BusinessObjectInfo.FormUID = FormUniqueID Then
-      ' Runs only after a successful add. A failed save, or any update, creates no entries.
+      ' Runs only after a successful add of an invoice ("18"). A failed save, an update or a draft creates no entries.
       If BusinessObjectInfo.BeforeAction = False AndAlso
          BusinessObjectInfo.ActionSuccess Then
         Select Case BusinessObjectInfo.EventType
@@ -69,7 +69,7 @@ Partial Public Class CatchCreaPrimaNotaCompensazioneContiAcquisti
             ' ObjectKey is XML, and the DocEntry is read from it.
             ObjKey = BusinessObjectInfo.ObjectKey
 
-            CreaPrimeNota(VELLANIA.Common.Servizi.ServiziXml.GetDocumentEntryFromXml(ObjKey))
+            If ObjType = ObjectType.oPurchaseInvoices Then CreaPrimeNota(VELLANIA.Common.Servizi.ServiziXml.GetDocumentEntryFromXml(ObjKey))
         End Select
       End If
     End If

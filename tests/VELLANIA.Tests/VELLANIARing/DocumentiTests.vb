@@ -61,7 +61,7 @@ Public Class DocumentiTests
     ''' J45: a goods receipt of December 2025 (10 pieces, 100 on account 6010) invoiced in January 2026 for 120 (account
     ''' 6011): the previous period's entry debits 6010 with the difference 20 and credits 6011, the current period's entry
     ''' reverses it, each in its series, linked to each other. An invoice whose quantity differs from the receipt's makes
-    ''' none.
+    ''' none, nor does a draft saved from the form (its key 1, invoice 1's).
     ''' </summary>
     <Fact>
     Public Sub CompensazioneContiAcquisti_DuePrimeNote()
@@ -81,8 +81,8 @@ Public Class DocumentiTests
                 "SELECT GROUP_CONCAT(H.TransId || ' ' || H.Series || ' ' || H.RefDate || ' ' || L.Account || ' ' || L.Debit || ' ' || L.Credit, ';') FROM OJDT H JOIN JDT1 L ON L.TransId = H.TransId"))
             Assert.Equal("30 1-2", Documenti.Valore("SELECT U_ObjType || ' ' || U_IdOggetto1 || '-' || U_IdOggetto2 FROM [@BRABENEX_DOCLINK]"))
 
-            Azienda.Sessione(fattura(9))
-            Assert.Equal(2, CInt(Documenti.Valore("SELECT COUNT(*) FROM OPCH")))
+            Azienda.Sessione(fattura(9).Concat({"form 141", "set 141 4 F001", "set 141 38/2/1 6011", "set 141 38/12/1 120", "menu 5907", "close 141"}).ToArray())
+            Assert.Equal("2 1", Documenti.Valore("SELECT (SELECT COUNT(*) FROM OPCH) || ' ' || (SELECT COUNT(*) FROM ODRF)"))
             Assert.Equal(2, CInt(Documenti.Valore("SELECT COUNT(*) FROM OJDT")))
         Finally
             Documenti.Chiudi(catcher)
