@@ -456,9 +456,9 @@ Partial Public Class frmTrasformazioneBozze
             If dt.GetValue(UID_ColSel, irow).ToString = "Y" Then
                 sel = True
 
-                ' A row whose date was left unset in CaricaGriglia reads back as the default Date,
-                ' which equals Nothing.
-                If CDate(dt.GetValue(UID_ColDataReg, irow)) = Nothing Then
+                ' A row whose date was left unset in CaricaGriglia reads back as the ERP's null date
+                ' (30/12/1899), which AddOn.DateIsNull tells apart.
+                If DateIsNull(CDate(dt.GetValue(UID_ColDataReg, irow))) Then
                     StatusBarMsg("Data di registrazione mancante, richiamare la bozza e inserirla.", BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Error)
                     With grdBozze.Columns.Item(UID_ColDataReg)
                         ' Checking stops at the first selected row with a missing date, and the
@@ -468,7 +468,7 @@ Partial Public Class frmTrasformazioneBozze
                     Return False
                 End If
 
-                If CDate(dt.GetValue(UID_ColDataDoc, irow)) = Nothing Then
+                If DateIsNull(CDate(dt.GetValue(UID_ColDataDoc, irow))) Then
                     StatusBarMsg("Data documento mancante, richiamare la bozza e inserirla.", BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Error)
                     With grdBozze.Columns.Item(UID_ColDataDoc)
                         .Click(irow)

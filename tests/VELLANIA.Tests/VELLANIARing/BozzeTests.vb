@@ -70,11 +70,11 @@ Public Class BozzeTests
     ''' <summary>
     ''' J27: of the two drafts of March (122 and 61) the first is checked and turned into an A/P invoice (122), the second
     ''' stays; the check lists each draft's lines by account and VAT code (100 + 22 = 122); the list of documents made shows
-    ''' the invoice. Transforming with no draft chosen is refused.
+    ''' the invoice. Transforming with no draft chosen is refused, and so is the second, which has no document date.
     ''' </summary>
     <Fact>
     Public Sub TrasformazioneMassiva_BozzeInDocumenti()
-        Dim catcher = Documenti.Avvia(Documenti.DueBozze)
+        Dim catcher = Documenti.Avvia(Documenti.DueBozze.Concat({"UPDATE ODRF SET TaxDate = NULL WHERE DocEntry = 2"}).ToArray())
         Try
             Azienda.Sessione("menu mnuBRABENEX_TrasformazioneBozze", "press @last cmdCaricaB", "set @last grdBozze/Sel/0 Y", "press @last cmdVerific", "dump @last")
             Assert.Contains("0 Fattura da fornitore | 1 | 10 | FF | A-17 | 1 | 20260310 | 20260305 | F001 | Fornitore Uno Srl | 6010 | Acquisti merci | A22 | IVA 22% acquisti | EUR | 100 | 22 | 122 | EUR | 122", Azienda.Uscita.ToString())
@@ -88,7 +88,10 @@ Public Class BozzeTests
 
             Azienda.Sessione("press BRABENEX_TrasfBozze cmdTrasfor", "answer 1")
             Assert.Contains("Selezionare almeno un documento.", Azienda.Uscita.ToString())
+            Azienda.Sessione("set BRABENEX_TrasfBozze grdBozze/Sel/0 Y", "press BRABENEX_TrasfBozze cmdTrasfor", "answer 1")
+            Assert.Contains("Data documento mancante, richiamare la bozza e inserirla.", Azienda.Uscita.ToString())
             Assert.Equal(1, CInt(Documenti.Valore("SELECT COUNT(*) FROM OPCH")))
+            Assert.Equal("2", Documenti.Valore("SELECT GROUP_CONCAT(DocEntry) FROM ODRF"))
         Finally
             Documenti.Chiudi(catcher)
         End Try
