@@ -3,10 +3,11 @@ Imports VELLANIA.Common
 Partial Public Class frmInvioRiepilogoFatturato
 
     ''' <summary>
-    ''' Lets the events of this form's type through the client's filters and attaches this instance's SBO_Application_* handlers to the client's events (AddOn.sboApp).
+    ''' Lets the events its handler acts on (item pressed, form unload) of this form's type through the client's filters and attaches this instance's SBO_Application_* handlers to the client's events (AddOn.sboApp).
     ''' </summary>
     Private Sub SetEventFilters()
-        AddOn.AddEventFilter(SAPbouiCOM.BoEventTypes.et_ALL_EVENTS, FORM_TYPE)
+        AddOn.AddEventFilter(SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED, FORM_TYPE)
+        AddOn.AddEventFilter(SAPbouiCOM.BoEventTypes.et_FORM_UNLOAD, FORM_TYPE)
         AddHandler AddOn.sboApp.ItemEvent, AddressOf SBO_Application_ItemEvent
     End Sub
 

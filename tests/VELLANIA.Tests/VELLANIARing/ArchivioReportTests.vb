@@ -191,7 +191,8 @@ Public Class ArchivioReportTests
     ''' <summary>
     ''' J51: from the sales analysis, one mail for each customer with summary addresses (to a mail server on this machine,
     ''' named by the settings): the HTML summary of its documents, their invoice attachments merged into one PDF, the
-    ''' settings' blind copy; a BP activity lists the documents. A customer with no address gets nothing.
+    ''' settings' blind copy; a BP activity lists the documents. A customer with no address gets nothing. A press of OK asks
+    ''' once for confirmation; "No" sends nothing.
     ''' </summary>
     <Fact>
     Public Sub RiepilogoFatturato_UnaMailPerCliente_ConAttivita()
@@ -200,8 +201,9 @@ Public Class ArchivioReportTests
             Vendite(archivio, posta.Porta)
             Dim catcher As New Ring.CatchEvents()
             Try
-                Dim uscita = Sessione("form 20233", "rclick 20233", "menu mnuBRABENEX_RiepFatt", "press @last cmdOK", "answer 1")
-                Contiene("Operazione terminata.", uscita)
+                Dim uscita = Sessione("form 20233", "rclick 20233", "menu mnuBRABENEX_RiepFatt", "press @last cmdOK", "answer 2")
+                Assert.Equal(1, uscita.Split({"Confermi l'invio delle e-mail?"}, StringSplitOptions.None).Length - 1)
+                Contiene("Operazione terminata.", Sessione("press @last cmdOK", "answer 1"))
             Finally
                 Avvio.Stacca(catcher)
             End Try
