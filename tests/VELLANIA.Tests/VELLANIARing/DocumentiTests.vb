@@ -65,7 +65,7 @@ Public Class DocumentiTests
     ''' J45: a goods receipt of December 2025 (10 pieces, 100 on account 6010) invoiced in January 2026 for 120 (account
     ''' 6011): the previous period's entry debits 6010 with the difference 20 and credits 6011, the current period's entry
     ''' reverses it, each in its series, linked to each other. An invoice whose quantity differs from the receipt's makes
-    ''' none.
+    ''' none, nor does a draft saved from the form (its key 1, invoice 1's).
     ''' </summary>
     <Fact>
     Public Sub CompensazioneContiAcquisti_DuePrimeNote()
@@ -85,8 +85,8 @@ Public Class DocumentiTests
                 "SELECT GROUP_CONCAT(H.TransId || ' ' || H.Series || ' ' || H.RefDate || ' ' || L.Account || ' ' || L.Debit || ' ' || L.Credit, ';') FROM OJDT H JOIN JDT1 L ON L.TransId = H.TransId"))
             Assert.Equal("30 1-2", Documenti.Valore("SELECT U_ObjType || ' ' || U_IdOggetto1 || '-' || U_IdOggetto2 FROM [@BRABENEX_DOCLINK]"))
 
-            Azienda.Sessione(fattura(9))
-            Assert.Equal(2, CInt(Documenti.Valore("SELECT COUNT(*) FROM OPCH")))
+            Azienda.Sessione(fattura(9).Concat({"form 141", "set 141 4 F001", "set 141 38/2/1 6011", "set 141 38/12/1 120", "menu 5907", "close 141"}).ToArray())
+            Assert.Equal("2 1", Documenti.Valore("SELECT (SELECT COUNT(*) FROM OPCH) || ' ' || (SELECT COUNT(*) FROM ODRF)"))
             Assert.Equal(2, CInt(Documenti.Valore("SELECT COUNT(*) FROM OJDT")))
         Finally
             Documenti.Chiudi(catcher)
@@ -112,15 +112,17 @@ Public Class DocumentiTests
 
     ''' <summary>
     ''' J46 (CatchServiziDocumenti): with "read the payment block from the partner" on, an A/P invoice added for F001, whose
-    ''' payments are blocked for reason 3, takes that block.
+    ''' payments are blocked for reason 3, takes that block; a draft saved from the form (its key 1) leaves invoice 1 unblocked.
     ''' </summary>
     <Fact>
     Public Sub ServiziDocumenti_BloccoPagamentoDalFornitore()
         Dim catcher = Documenti.Avvia("UPDATE OCRD SET PaymBlock = 'Y', PyBlckDesc = 3 WHERE CardCode = 'F001'",
-                                      "INSERT INTO [@BRABENEX_RINGPARAMS] (Code, Name, U_ValoreStringa) VALUES ('SEBLPGFA', 'SEBLPGFA', 'S')")
+                                      "INSERT INTO [@BRABENEX_RINGPARAMS] (Code, Name, U_ValoreStringa) VALUES ('SEBLPGFA', 'SEBLPGFA', 'S')",
+                                      "INSERT INTO OPCH (DocEntry, DocNum, ObjType, DocDate, CardCode, PayBlock) VALUES (1, 1, '18', 20260105, 'F001', 'N')")
         Try
-            Azienda.Sessione(Fattura(0, "A22", 100))
-            Assert.Equal("Y 3", Documenti.Valore("SELECT PayBlock || ' ' || PayBlckRef FROM OPCH"))
+            Azienda.Sessione(Fattura(0, "A22", 100).Concat({"set 141 4 F001", "set 141 38/2/1 6010", "set 141 38/12/1 50", "menu 5907"}).ToArray())
+            Assert.Equal("1 N;2 Y 3", Documenti.Valore("SELECT GROUP_CONCAT(DocEntry || ' ' || PayBlock || IFNULL(' ' || PayBlckRef, ''), ';') FROM OPCH"))
+            Assert.Equal(1, CInt(Documenti.Valore("SELECT COUNT(*) FROM ODRF")))
         Finally
             Documenti.Chiudi(catcher)
         End Try
