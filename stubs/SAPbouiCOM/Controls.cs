@@ -75,25 +75,25 @@ namespace SAPbouiCOM
             TableName = TableName ?? ""; Alias = Alias ?? "";
             if (Bound && form != null)
             {
-                if (TableName == "") form.DataSources.UserDataSources.Item(Alias);
+                if (TableName == "") _ = form.DataSources.UserDataSources[Alias];
                 else form.DataSources.DBDataSources.Item(TableName).Column(Alias);
             }
             DataBound = Bound; this.TableName = TableName; this.Alias = Alias;
         }
 
         internal BoDataType DataType => !DataBound ? BoDataType.dt_SHORT_TEXT
-            : TableName == "" ? form.DataSources.UserDataSources.Item(Alias).DataType : form.DataSources.DBDataSources.Item(TableName).TypeOf(Alias);
+            : TableName == "" ? form.DataSources.UserDataSources[Alias].DataType : form.DataSources.DBDataSources.Item(TableName).TypeOf(Alias);
 
         internal string Get()
         {
-            if (TableName == "") return form.DataSources.UserDataSources.Item(Alias).ValueEx;
+            if (TableName == "") return form.DataSources.UserDataSources[Alias].ValueEx;
             var db = form.DataSources.DBDataSources.Item(TableName);
             return db.Size == 0 ? "" : db.GetValue(Alias, db.Offset);
         }
 
         internal void Set(string v)
         {
-            if (TableName == "") { form.DataSources.UserDataSources.Item(Alias).ValueEx = v; return; }
+            if (TableName == "") { form.DataSources.UserDataSources[Alias].ValueEx = v; return; }
             var db = form.DataSources.DBDataSources.Item(TableName);
             if (db.Size == 0) db.InsertRecord(0);
             db.SetValue(Alias, db.Offset, v);

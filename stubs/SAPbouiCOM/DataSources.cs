@@ -40,10 +40,15 @@ namespace SAPbouiCOM
             return u;
         }
 
-        public UserDataSource Item(object Index)
+        /// <summary>The default member, as in the client's API: `UserDataSources(alias)` in VB.</summary>
+        [System.Runtime.CompilerServices.IndexerName("Item")]
+        public UserDataSource this[object Index]
         {
-            if (Index is string uid) return list.FirstOrDefault(u => u.UID == uid) ?? throw new COMException("Data Source - Alias not found (" + uid + ")", -7002);
-            return list[Convert.ToInt32(Index)];
+            get
+            {
+                if (Index is string uid) return list.FirstOrDefault(u => u.UID == uid) ?? throw new COMException("Data Source - Alias not found (" + uid + ")", -7002);
+                return list[Convert.ToInt32(Index)];
+            }
         }
 
         public IEnumerator GetEnumerator() => list.ToList().GetEnumerator();

@@ -5,7 +5,7 @@ Imports Xunit
 ''' Accruals and deferrals (J28, J43) on a company the add-on's DB upgrade has prepared: A/P invoice 1 of 01/10/2025, a line
 ''' of 1500 (VAT deductible) on 5000 whose competence runs from 01/10/2025 to 31/03/2026, 182 days (92 in 2025, 90 in 2026);
 ''' A/R invoice 1 of 15/01/2026, a line of 920 on 4000 from 01/11/2025 to 31/01/2026, 92 days (61 in 2025, 31 in 2026).
-''' Journal entry series 20 (2025) and 21 (2026).
+''' Journal entry series 20 (2025, the default) and 21 (2026).
 ''' </summary>
 <Collection("Azienda")>
 Public Class RateiRiscontiTests
@@ -18,6 +18,7 @@ Public Class RateiRiscontiTests
         For Each comando In {
             "INSERT INTO OFPR (AbsEntry, Code, Name, Indicator, F_RefDate, T_RefDate) VALUES (1, '2025', '2025', '2025', 20250101, 20251231), (2, '2026', '2026', '2026', 20260101, 20261231)",
             "INSERT INTO NNM1 (Series, ObjectCode, SeriesName, Indicator, Locked) VALUES (20, '30', 'PN-25', '2025', 'N'), (21, '30', 'PN-26', '2026', 'N')",
+            "INSERT INTO ONNM (ObjectCode, DfltSeries) VALUES ('30', 20)",
             "INSERT INTO OACT (AcctCode, AcctName, ActType, Postable) VALUES ('5000', 'Costi per servizi', 'E', 'Y'), ('4000', 'Ricavi per servizi', 'I', 'Y'), ('1810', 'Risconti attivi', 'N', 'Y'), ('2810', 'Risconti passivi', 'N', 'Y')",
             "INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('F001', 'Verdi Srl', 'S'), ('C001', 'Rossi Spa', 'C')",
             "INSERT INTO OPCH (DocEntry, DocNum, ObjType, DocType, CANCELED, DocDate, TaxDate, CardCode, CardName) VALUES (1, 1, '18', 'S', 'N', 20251001, 20251001, 'F001', 'Verdi Srl')",
@@ -39,7 +40,7 @@ Public Class RateiRiscontiTests
     ''' <summary>
     ''' J28 from the screen: the deferral at 31/12/2025 of the A/P invoice (unprocessed documents of 2025) keeps the 90 days of
     ''' 2026: 1500 / 182 * 92 = 758.24 in 2025, 741.76 left. Nothing ticked, nothing is posted; ticked, the closing voucher of
-    ''' 31/12/2025 credits 5000 and debits the deferral account 1810 with 741.76, the opening one of 01/01/2026 reverses it
+    ''' 31/12/2025 (the default series preselected) credits 5000 and debits the deferral account 1810 with 741.76, the opening one of 01/01/2026 reverses it
     ''' (its cost line an accrual line from 01/01/2026 to 31/03/2026); the invoice then counts as processed.
     ''' </summary>
     <Fact>
@@ -53,7 +54,7 @@ Public Class RateiRiscontiTests
 
         Dim prima = Azienda.Uscita.ToString().Length
         Azienda.Sessione("set @last grdDocs/Sel/0 Y", "press @last cmdGenera", "answer 1",
-                         "set BRABENEX_RatRisGenePN cboSerieCh 20", "set BRABENEX_RatRisGenePN txtDataAp 20260101", "press BRABENEX_RatRisGenePN chkGenerAp",
+                         "set BRABENEX_RatRisGenePN txtDataAp 20260101", "press BRABENEX_RatRisGenePN chkGenerAp",
                          "set BRABENEX_RatRisGenePN cboSerieAp 21", "set BRABENEX_RatRisGenePN txtConto 1810", "set BRABENEX_RatRisGenePN txtContoPa 2810",
                          "press BRABENEX_RatRisGenePN cmdOk", "answer 1", "answer 1")
 
