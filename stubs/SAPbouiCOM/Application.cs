@@ -107,7 +107,7 @@ namespace SAPbouiCOM
 
         internal bool RaiseItem(Form f, ItemEvent e)
         {
-            e.FormUID = f.UniqueID; e.FormTypeEx = f.TypeEx; e.FormMode = (int)f.Mode;
+            e.FormUID = f.UniqueID; e.FormTypeEx = f.TypeEx; e.FormMode = (int)f.Mode; e.InnerEvent |= Host.Inner;
             if (!Passes(e.EventType, f.TypeEx) || ItemEvent == null) { f.AfterItemEvent(e); return true; }
             var bubble = Deliver("ItemEvent " + e.EventType + " " + Where(f) + (e.ItemUID == "" ? "" : " item " + e.ItemUID) + (e.ColUID == "" ? "" : " col " + e.ColUID)
                 + (e.Row < 0 ? "" : " row " + e.Row), e.BeforeAction, ItemEvent, (h, b) => { ((_IApplicationEvents_ItemEventEventHandler)h)(e.FormUID, ref e, ref b); return b; });

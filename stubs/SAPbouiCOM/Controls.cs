@@ -186,7 +186,8 @@ namespace SAPbouiCOM
         public string ValOn { get; set; } = "Y";
         public string ValOff { get; set; } = "N";
         public string Caption { get; set; } = "";
-        public bool Checked { get => Raw == ValOn; set => Raw = value ? ValOn : ValOff; }
+        /// <summary>Set by code to the other value, the client clicks it (its events, as inner events).</summary>
+        public bool Checked { get => Raw == ValOn; set { if (value != Checked && CellGet == null && Owner != null) Host.PressByCode(Owner); else Raw = value ? ValOn : ValOff; } }
     }
 
     public class OptionBtn : ValueControl
@@ -198,16 +199,22 @@ namespace SAPbouiCOM
         public string ValOff { get; set; } = "0";
         public string Caption { get; set; } = "";
 
+        /// <summary>Selected by code when it was not, the client clicks it (its events, as inner events).</summary>
         public bool Selected
         {
             get => Raw == ValOn;
             set
             {
                 if (!value) { if (!DataBind.DataBound) Raw = ValOff; return; }
-                Raw = ValOn;
-                foreach (var o in Owner.Form.Items.List.Select(i => i.Specific).OfType<OptionBtn>())
-                    if (o != this && o.Group != null && o.Group == Group && !(DataBind.DataBound && o.DataBind.DataBound && o.DataBind.TableName == DataBind.TableName && o.DataBind.Alias == DataBind.Alias)) o.Raw = o.ValOff;
+                if (!Selected) Host.PressByCode(Owner); else Choose();
             }
+        }
+
+        internal void Choose()
+        {
+            Raw = ValOn;
+            foreach (var o in Owner.Form.Items.List.Select(i => i.Specific).OfType<OptionBtn>())
+                if (o != this && o.Group != null && o.Group == Group && !(DataBind.DataBound && o.DataBind.DataBound && o.DataBind.TableName == DataBind.TableName && o.DataBind.Alias == DataBind.Alias)) o.Raw = o.ValOff;
         }
 
         /// <summary>Puts this button in the group of the option button ItemUID (one of a group is selected at a time).</summary>

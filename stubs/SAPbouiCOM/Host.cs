@@ -168,8 +168,8 @@ namespace SAPbouiCOM
                 switch (it.Specific)
                 {
                     case Folder d: d.Choose(); break;
-                    case CheckBox c: if (col == "") { c.Checked = !c.Checked; } break;
-                    case OptionBtn o: o.Selected = true; break;
+                    case CheckBox c: if (col == "") { c.Raw = c.Checked ? c.ValOff : c.ValOn; } break;
+                    case OptionBtn o: o.Choose(); break;
                     case LinkedButton l: FollowLink(f, it, l); break;
                     case Grid g when col != "" && g.Columns.Item(col) is GridColumnObject gc && gc.Type == BoGridColumnType.gct_CheckBox:
                         int k = g.DataTable.Col(col);
@@ -183,6 +183,17 @@ namespace SAPbouiCOM
                 after = true;
             }, col, row);
             if (after && !f.Closed && it.Specific is Button && (it.UniqueID == "1" || it.UniqueID == "2")) FormButton(f, it.UniqueID);
+        }
+
+        /// <summary>Whether the events raised now come from the add-on's code (ItemEvent.InnerEvent).</summary>
+        internal static bool Inner;
+
+        /// <summary>The add-on's code checks a check box or selects an option button: the client clicks it, its events inner ones.</summary>
+        internal static void PressByCode(Item it)
+        {
+            bool was = Inner;
+            Inner = true;
+            try { Press(it.Form, it, false); } finally { Inner = was; }
         }
 
         /// <summary>A click on a cell (item/column/row): on a grid column's link arrow (its LinkedObjectType) MATRIX_LINK_PRESSED

@@ -24,6 +24,7 @@ Public Class PagamentiMassiviTests
             "INSERT INTO OCRD (CardCode, CardName, CardType, CmpPrivate, Country, LicTradNum, BankCode, DflAccount, DflIBAN) VALUES ('F001', 'Alfa Srl', 'S', 'C', 'IT', '01234567897', '03069', '555', 'IT02L1234512345123456789012'), ('F002', 'Beta Spa', 'S', 'C', 'IT', '09876543210', '03069', '777', 'IT40S0542811101000000654321'), ('C001', 'Gamma Srl', 'C', 'C', 'IT', '11122233344', '', '', '')",
             "INSERT INTO OCRB (CardCode, LineNum, BankCode, Account, IBAN) VALUES ('F001', 0, '03069', '555', 'IT02L1234512345123456789012'), ('F002', 0, '03069', '777', 'IT40S0542811101000000654321')",
             "INSERT INTO OCTG (GroupNum, PymntGroup) VALUES (1, '30 gg')",
+            "INSERT INTO OCRG (GroupCode, GroupName, GroupType) VALUES (101, 'Fornitori', 'S'), (102, 'Clienti', 'C')",
             "INSERT INTO OPYM (PayMethCod, Descript, Type, BnkActKey, GLAccount, BankTransf) VALUES ('BONIF', 'Bonifico', 'O', 1, '10201', 'T'), ('BONIFI', 'Bonifico in entrata', 'I', 1, '10201', 'T')",
             "INSERT INTO NNM1 (Series, ObjectCode, SeriesName, Indicator, Locked) VALUES (15, '46', 'Primario', 'Default', 'N'), (16, '24', 'Primario', 'Default', 'N')",
             "INSERT INTO ONNM (ObjectCode, DfltSeries) VALUES ('46', 15), ('24', 16)",
@@ -54,7 +55,8 @@ Public Class PagamentiMassiviTests
     End Function
 
     ''' <summary>
-    ''' J13: the open, unblocked A/P instalments are listed by due date; registering three of them makes one vendor payment
+    ''' J13: the screen opens on suppliers, its combos listing the outgoing payment methods and the suppliers' groups; the
+    ''' open, unblocked A/P instalments are listed by due date; registering three of them makes one vendor payment
     ''' a supplier in one transaction (F001: 610 + 610 = 1220 on instalments 1 and 2 of invoice 1; F002: 500), and those
     ''' instalments are then paid.
     ''' </summary>
@@ -62,6 +64,8 @@ Public Class PagamentiMassiviTests
     Public Sub Uscita_RegistraUnPagamentoPerFornitore()
         Prepara()
         Dim frm As New Ring.frmPagamentiMassiviUscita()
+        Dim valori = Function(uid As String) String.Join(",", CType(Schermata(USCITA).Items.Item(uid).Specific, SAPbouiCOM.ComboBox).ValidValues.Cast(Of SAPbouiCOM.ValidValue).Select(Function(v) v.Value))
+        Assert.Equal({",BONIF", ",101"}, {valori("cboPagamen"), valori("51")})
         Azienda.Sessione($"press {USCITA} cmdCarDoc")
         Dim dt = Griglia(USCITA)
         Assert.Equal({"1/1", "2/1", "4/1", "1/2"}, Enumerable.Range(0, dt.Rows.Count).Select(Function(i) $"{dt.GetValue("DocEntry", i)}/{dt.GetValue("NumRata", i)}"))
@@ -154,7 +158,7 @@ Public Class PagamentiMassiviTests
         Azienda.Sessione($"press {USCITA} cmdDeselTu", $"set {USCITA} grdPagamen/Sel/3 Y", $"rclick {USCITA} grdPagamen/Sel/3", "answer 1", "menu mnuBRABENEX_DistintaPM_RimuoviRate")
         Assert.Equal(2, rateDistinta("00000001"))
 
-        Azienda.Sessione($"press {USCITA} 44", "press @last 5", "select @last grdDoc 0", "press @last cmdOk", $"press {USCITA} cmdCarDoc",
+        Azienda.Sessione($"press {USCITA} 44", "select @last grdDoc 0", "press @last cmdOk", $"press {USCITA} cmdCarDoc",
                          $"press {USCITA} cmdSelTutt", $"rclick {USCITA} grdPagamen/Sel/0", "answer 1", "menu mnuBRABENEX_DistintaPM_Sblocca")
         Assert.Equal("00000001", Schermata(USCITA).DataSources.UserDataSources.Item("UDS_15").Value)
         Assert.Equal(2, Griglia(USCITA).Rows.Count)
