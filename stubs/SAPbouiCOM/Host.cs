@@ -390,6 +390,8 @@ namespace SAPbouiCOM
             switch (it.Specific)
             {
                 case ComboBox cb:
+                    // The user picks one of its valid values: another is refused, as the client refuses it.
+                    cb.ValidValues.Pick(value, BoSearchKey.psk_ByValue);
                     app.RaiseItemPair(f, BoEventTypes.et_COMBO_SELECT, it.UniqueID, () => cb.Raw = value, changed: true);
                     return;
                 case ButtonCombo bc:

@@ -10,7 +10,7 @@
 // form) or @last (the form opened last); <item> is an item's unique ID, or item/column/row for a grid or matrix cell:
 //   menu <MenuUID>            click a menu (after rclick: an entry of the context menu)
 //   form <FormType>           open the client's own form (stubs/SAPbouiCOM/forms/<FormType>.xml), raising FORM_LOAD
-//   set <form> <item> <value> type a value (rest of the line; a combo box's value, Y/N for a check box)
+//   set <form> <item> <value> type a value (rest of the line; a combo box's value, one of its valid values; Y/N for a check box)
 //   press <form> <item>       click an item (a button, folder, option button, check box, linked button) or a cell
 //                             (a grid's or matrix's check box cell toggles, a grid link column's arrow opens the object)
 //   select <form> <item> <row>  select a row of a grid (0 the first) or matrix (1 the first)
