@@ -134,8 +134,9 @@ namespace SAPbouiCOM
             foreach (var f in App.Forms.List) f.Selected = f == this;
         }
 
-        /// <summary>Closes the form: FORM_UNLOAD before and after (the form is gone after).</summary>
-        public void Close() => Host.CloseForm(App, this, false);
+        /// <summary>Closes the form as the user does: FORM_CLOSE before (the add-on may cancel it) and after, then FORM_UNLOAD
+        /// before and after (the form is gone after).</summary>
+        public void Close() => Host.CloseForm(App, this, true);
 
         internal void AfterItemEvent(ItemEvent e) => Items.List.FirstOrDefault(i => i.UniqueID == e.ItemUID)?.AfterEvent(e);
     }

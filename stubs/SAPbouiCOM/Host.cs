@@ -128,7 +128,7 @@ namespace SAPbouiCOM
 
         // ---- closing ----
 
-        /// <summary>Closes a form: by the user FORM_CLOSE first (which the add-on may cancel); then FORM_UNLOAD before and, the form gone, after.</summary>
+        /// <summary>Closes a form: by the user (or the add-on's Form.Close) FORM_CLOSE first (which the add-on may cancel); then FORM_UNLOAD before and, the form gone, after.</summary>
         internal static bool CloseForm(Application app, Form f, bool byUser)
         {
             if (f.Closed) return true;
