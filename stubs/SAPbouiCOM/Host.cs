@@ -432,7 +432,8 @@ namespace SAPbouiCOM
                     return;
                 case ValueControl v:
                     var old = v.Raw;
-                    v.Raw = value;
+                    // An edit takes the value as the user sees it (a number with the company's separators).
+                    if (v is EditText e) e.String = value; else v.Raw = value;
                     f.ActiveItem = it.UniqueID;
                     if (app.RaiseItemPair(f, BoEventTypes.et_VALIDATE, it.UniqueID, null, changed: old != v.Raw))
                         app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_LOST_FOCUS, ItemUID = it.UniqueID, ActionSuccess = true });

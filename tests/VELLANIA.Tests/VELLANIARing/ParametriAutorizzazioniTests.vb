@@ -25,9 +25,9 @@ Public Class ParametriAutorizzazioniTests
     End Function
 
     ''' <summary>
-    ''' Every tab is shown and filled, the SMTP test mail reaches the mail server on this machine, the connection string is
-    ''' pasted; the save is refused while the purchase date range lacks its end and while the pasted connection has no
-    ''' credentials (nothing written), then saved to the settings table and handed to the add-on's context.
+    ''' Every tab is shown and filled (the previous year's credit typed 12.345,67), the SMTP test mail reaches the mail server
+    ''' on this machine, the connection string is pasted; the save is refused while the purchase date range lacks its end and
+    ''' while the pasted connection has no credentials (nothing written), then saved to the settings table and handed to the add-on's context.
     ''' </summary>
     <Fact>
     Public Sub Parametri_TutteLeSchede_Salvate()
@@ -36,7 +36,7 @@ Public Class ParametriAutorizzazioniTests
         Dim posta As New ServerPosta()
         Dim f As New Ring.frmParametri()
         f.Show()
-        Azienda.Sessione("set BRABENEX_ParametriStampeFiscali txtAnno 2024", "set BRABENEX_ParametriStampeFiscali cboModalit T", "set BRABENEX_ParametriStampeFiscali txtCredPre 1500",
+        Azienda.Sessione("set BRABENEX_ParametriStampeFiscali txtAnno 2024", "set BRABENEX_ParametriStampeFiscali cboModalit T", "set BRABENEX_ParametriStampeFiscali txtCredPre 12.345,67",
                          "press BRABENEX_ParametrRing fldArchivi", "press BRABENEX_ParametrRing fldInRiFat", "set BRABENEX_ParametriInvioRiepilogoFatturato txtIRFOGMA Fatturato del mese",
                          "press BRABENEX_ParametrRing fldServer", "set BRABENEX_ParametriServer txtServer 127.0.0.1", $"set BRABENEX_ParametriServer txtPorta {posta.Porta}",
                          "press BRABENEX_ParametriServer cmdMailTes", "answer 1", "press BRABENEX_ParametriServer 21",
@@ -59,7 +59,7 @@ Public Class ParametriAutorizzazioniTests
         Assert.Contains("Operazione terminata.", Uscita(prima))
         Assert.False(App.Forms.Cast(Of SAPbouiCOM.Form).Any(Function(x) x.TypeEx.StartsWith("BRABENEX_Parametr")))
         Dim p = ParametriDM.CaricaParametri()
-        Assert.Equal((2024, "Trimestrale", 1500D), (p.StampeFiscali.AnnoInizio, p.LiquidazioneIVA.Modalita.ToString(), p.LiquidazioneIVA.CreditoAnnoPrecedente))
+        Assert.Equal((2024, "Trimestrale", 12345.67D), (p.StampeFiscali.AnnoInizio, p.LiquidazioneIVA.Modalita.ToString(), p.LiquidazioneIVA.CreditoAnnoPrecedente))
         Assert.Equal(("127.0.0.1", posta.Porta, "Fatturato del mese"), (p.ServerSmtp.Server, p.ServerSmtp.Porta, p.InvioRiepilogoFatturato.OggettoMail))
         Assert.Equal(($"Driver={{Sql Server Native Client 11.0}};SERVER=;DATABASE={SAPbobsCOM.StandIn.CompanyDB};", "sa"), (p.ConnessioneDb.StringaConnessione, p.ConnessioneDb.Utente))
         Assert.Equal((#1/1/2024#, #12/31/2024#), (p.Controlli.DataAcqInizio.Value, p.Controlli.DataAcqFine.Value))
