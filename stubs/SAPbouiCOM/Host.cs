@@ -128,7 +128,7 @@ namespace SAPbouiCOM
 
         // ---- closing ----
 
-        /// <summary>Closes a form: by the user FORM_CLOSE first (which the add-on may cancel); then FORM_UNLOAD before and, the form gone, after.</summary>
+        /// <summary>Closes a form: by the user (or the add-on's Form.Close) FORM_CLOSE first (which the add-on may cancel); then FORM_UNLOAD before and, the form gone, after.</summary>
         internal static bool CloseForm(Application app, Form f, bool byUser)
         {
             if (f.Closed) return true;
@@ -168,8 +168,8 @@ namespace SAPbouiCOM
                 switch (it.Specific)
                 {
                     case Folder d: d.Choose(); break;
-                    case CheckBox c: if (col == "") { c.Checked = !c.Checked; } break;
-                    case OptionBtn o: o.Selected = true; break;
+                    case CheckBox c: if (col == "") { c.Raw = c.Checked ? c.ValOff : c.ValOn; } break;
+                    case OptionBtn o: o.Choose(); break;
                     case LinkedButton l: FollowLink(f, it, l); break;
                     case Grid g when col != "" && g.Columns.Item(col) is GridColumnObject gc && gc.Type == BoGridColumnType.gct_CheckBox:
                         int k = g.DataTable.Col(col);
@@ -183,6 +183,17 @@ namespace SAPbouiCOM
                 after = true;
             }, col, row);
             if (after && !f.Closed && it.Specific is Button && (it.UniqueID == "1" || it.UniqueID == "2")) FormButton(f, it.UniqueID);
+        }
+
+        /// <summary>Whether the events raised now come from the add-on's code (ItemEvent.InnerEvent).</summary>
+        internal static bool Inner;
+
+        /// <summary>The add-on's code checks a check box or selects an option button: the client clicks it, its events inner ones.</summary>
+        internal static void PressByCode(Item it)
+        {
+            bool was = Inner;
+            Inner = true;
+            try { Press(it.Form, it, false); } finally { Inner = was; }
         }
 
         /// <summary>A click on a cell (item/column/row): on a grid column's link arrow (its LinkedObjectType) MATRIX_LINK_PRESSED
@@ -379,6 +390,8 @@ namespace SAPbouiCOM
             switch (it.Specific)
             {
                 case ComboBox cb:
+                    // The user picks one of its valid values: another is refused, as the client refuses it.
+                    cb.ValidValues.Pick(value, BoSearchKey.psk_ByValue);
                     app.RaiseItemPair(f, BoEventTypes.et_COMBO_SELECT, it.UniqueID, () => cb.Raw = value, changed: true);
                     return;
                 case ButtonCombo bc:
@@ -419,7 +432,8 @@ namespace SAPbouiCOM
                     return;
                 case ValueControl v:
                     var old = v.Raw;
-                    v.Raw = value;
+                    // An edit takes the value as the user sees it (a number with the company's separators).
+                    if (v is EditText e) e.String = value; else v.Raw = value;
                     f.ActiveItem = it.UniqueID;
                     if (app.RaiseItemPair(f, BoEventTypes.et_VALIDATE, it.UniqueID, null, changed: old != v.Raw))
                         app.RaiseItem(f, new ItemEvent { EventType = BoEventTypes.et_LOST_FOCUS, ItemUID = it.UniqueID, ActionSuccess = true });
