@@ -200,14 +200,14 @@ Public Class PagamentiMassiviTests
     ''' transfer an instalment (610, 500, 300, 610), D one a document (invoice 1: 1220), F one a supplier (F001: 1520);
     ''' the grouping shows on the screen, the file holds the total 2020, and the batch is then locked on the house bank's
     ''' account with the execution date. A grouping the user chooses instead (scelta) makes the file and is saved as the
-    ''' default when the screen closes.
+    ''' default (salvato) when the screen closes.
     ''' </summary>
     <Theory>
-    <InlineData("N", "23", "610 500 300 610", "23")>
-    <InlineData("D", "1000006", "1220 500 300", "1000006")>
-    <InlineData("F", "25", "1520 500", "25")>
-    <InlineData("N", "23", "1520 500", "25")>
-    Public Sub FileSepa_RaggruppamentoDaiParametri(codice As String, opzione As String, importi As String, scelta As String)
+    <InlineData("N", "23", "610 500 300 610", "23", "N")>
+    <InlineData("D", "1000006", "1220 500 300", "1000006", "D")>
+    <InlineData("F", "25", "1520 500", "25", "F")>
+    <InlineData("N", "23", "1520 500", "25", "F")>
+    Public Sub FileSepa_RaggruppamentoDaiParametri(codice As String, opzione As String, importi As String, scelta As String, salvato As String)
         Prepara()
         Dim cartella = IO.Path.Combine(IO.Path.GetTempPath(), "sepa-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(cartella)
@@ -222,7 +222,7 @@ Public Class PagamentiMassiviTests
                          "set @last txtDataEs 20261218", "set @last cboMetPag TRF", "set @last cboBanca 1", "set @last 24 SUPP")
         Assert.True(CType(Schermata("BRABENEX_PagMaUscSepa").Items.Item(opzione).Specific, SAPbouiCOM.OptionBtn).Selected)
         Azienda.Sessione($"press @last {scelta}", "answer 1", "press @last cmdOk", "answer 2")
-        Assert.Equal({"N", "D", "F"}(Array.IndexOf({"23", "1000006", "25"}, scelta)), Valore("SELECT U_ValoreStringa FROM ""@BRABENEX_RINGPARAMS"" WHERE Code = 'PMURGFSE'"))
+        Assert.Equal(salvato, Valore("SELECT U_ValoreStringa FROM ""@BRABENEX_RINGPARAMS"" WHERE Code = 'PMURGFSE'"))
 
         Dim file = XDocument.Load(IO.Directory.GetFiles(IO.Path.Combine(cartella, "FilesSEPA")).Single())
         Dim ns As XNamespace = "urn:CBI:xsd:CBIPaymentRequest.00.04.01"
