@@ -137,11 +137,15 @@ Public Class AddonsDM
         Catch ex As Exception
             Throw New LastSqlException(ex.Message, ex, sql)
         End Try
-        If rs.EoF Then
-            Return 0
-        Else
-            Return rs.Fields.Item(0).Value
-        End If
+        Try
+            If rs.EoF Then
+                Return 0
+            Else
+                Return rs.Fields.Item(0).Value
+            End If
+        Finally
+            ComUtils.Release(rs)
+        End Try
     End Function
 
     Public Shared Function Exists(addonName As String) As Boolean
@@ -152,11 +156,15 @@ Public Class AddonsDM
         Catch ex As Exception
             Throw New LastSqlException(ex.Message, ex, sql)
         End Try
-        If rs.EoF Then
-            Return False
-        Else
-            Return True
-        End If
+        Try
+            If rs.EoF Then
+                Return False
+            Else
+                Return True
+            End If
+        Finally
+            ComUtils.Release(rs)
+        End Try
     End Function
 
 #End Region
@@ -170,7 +178,7 @@ Public Class AddonsDM
         Dim sql = ""
         Try
             sql = String.Format("UPDATE ""@{0}"" SET ""U_Installazione"" = '" & aii.Installazione.ToSql & "' WHERE ""U_Nome"" = '" & Replace(aii.Nome, "'", "''") & "'", ADDON_TABLE)
-            DAL.B1Helper.ExecuteQuery(sql)
+            ComUtils.Release(DAL.B1Helper.ExecuteQuery(sql))
         Catch ex As Exception
             Throw New LastSqlException("Errore in " & Reflection.MethodBase.GetCurrentMethod.Name & ".", ex, sql)
         End Try
