@@ -62,7 +62,7 @@ Public Class PeriodsCategoryDM
     ''' </summary>
     Public Shared Function GetByCategory(category As String) As BO.PeriodCategory
 
-        Dim sql As String = "SELECT * FROM ""OACP"" WHERE ""PeriodCat"" = " & category
+        Dim sql As String = "SELECT * FROM ""OACP"" WHERE ""PeriodCat"" = '" & category.Replace("'", "''") & "'"
         Dim rec As Recordset
         Try
             rec = B1Helper.ExecuteQuery(sql)
