@@ -34,12 +34,16 @@ Public Class SeriesDM
         Dim res As New List(Of SAPbobsCOM.BoObjectTypes)()
         ' idSerie is an Integer, so it is concatenated unquoted.
         Dim rec = DAL.B1Helper.ExecuteQuery("SELECT ""ObjectCode"" FROM ""NNM3"" WHERE ""Series"" = " & idSerie.ToString)
-        While Not rec.EoF
-            ' Each ObjectCode is converted to BoObjectTypes, giving one entry per object type
-            ' linked to the series.
-            res.Add(rec.Fields.Item("ObjectCode").Value)
-            rec.MoveNext()
-        End While
+        Try
+            While Not rec.EoF
+                ' Each ObjectCode is converted to BoObjectTypes, giving one entry per object type
+                ' linked to the series.
+                res.Add(rec.Fields.Item("ObjectCode").Value)
+                rec.MoveNext()
+            End While
+        Finally
+            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(rec)
+        End Try
         Return res
     End Function
 
