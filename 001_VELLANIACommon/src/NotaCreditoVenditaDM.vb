@@ -20,12 +20,16 @@ Public Class NotaCreditoVenditaDM
             Throw New LastSqlException("Errore in " & System.Reflection.MethodBase.GetCurrentMethod.Name & ".", ex, sql)
         End Try
 
-        If rec.EoF Then
-            Return
-        End If
+        Try
+            If rec.EoF Then
+                Return
+            End If
 
-        paidToDate = CDec(rec.Fields.Item("PaidToDate").Value)
-        paidToDateFc = CDec(rec.Fields.Item("PaidFC").Value)
+            paidToDate = CDec(rec.Fields.Item("PaidToDate").Value)
+            paidToDateFc = CDec(rec.Fields.Item("PaidFC").Value)
+        Finally
+            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(rec)
+        End Try
 
     End Sub
 
