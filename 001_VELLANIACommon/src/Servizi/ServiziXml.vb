@@ -15,7 +15,9 @@ Namespace Servizi
 			Dim xmlDoc As New XmlDocument
 			xmlDoc.LoadXml(xmlString)
 
-			Dim node As XmlNode = xmlDoc.SelectSingleNode(nodeName).ChildNodes(0)
+			Dim node As XmlNode = xmlDoc.SelectSingleNode(nodeName)
+			If (node Is Nothing) Then Return ""
+			node = node.ChildNodes(0)
 			If (node Is Nothing) Then Return ""
 
 			Return node.Value
