@@ -100,7 +100,7 @@ Namespace UI
                         ' reported in the status bar.
                         AddOn.OpenBusinessObjectInApplication(xmlNode.FirstChild.Attributes("Entry").Value, xmlNode.FirstChild.Attributes("Type").Value)
                     Catch ex As Exception
-                        AddOn.StatusBarMsg(ex.Message + ex.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
+                        AddOn.StatusBarMsg(ex.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
                     End Try
 
                 End If
