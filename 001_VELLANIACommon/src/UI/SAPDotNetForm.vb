@@ -29,6 +29,8 @@ Namespace UI
 
         Protected _Titolo As String
 
+        Private _loadVisible As Boolean
+
         Protected thread As System.Threading.Thread
 
         Public Overridable ReadOnly Property IsLoading As Boolean
@@ -113,6 +115,7 @@ Namespace UI
         ''' </summary>
         Public Overridable Sub LoadToSap(wait As Boolean, visible As Boolean)
             barrier.Reset()
+            _loadVisible = visible
             _isLoading = True
             thread = New System.Threading.Thread(AddressOf Incorpora)
             ' Windows Forms controls and the hosted ActiveX need an STA thread with its own
@@ -160,7 +163,7 @@ Namespace UI
                 SetEventFilters()
                 AddHandlers()
                 ResizeForm()
-                _sapForm.Visible = Me.Visible
+                _sapForm.Visible = _loadVisible
                 OnBeforeShow()
                 Me.Show()
                 OnAfterShow()
