@@ -175,10 +175,10 @@ Namespace UI
             Public pcPriClassBase As Integer
             Public dwFlags As UInt32
             ''' <summary>
-            ''' The exe name is marshalled as a fixed 256-character inline buffer, which keeps the
+            ''' The exe name is marshalled as a fixed 260-character inline buffer, which keeps the
             ''' structure layout that Process32Next fills.
             ''' </summary>
-            <MarshalAs(UnmanagedType.ByValTStr, sizeconst:=256)> _
+            <MarshalAs(UnmanagedType.ByValTStr, sizeconst:=260)> _
             Public szExeFile As String
         End Structure
 
