@@ -14,6 +14,7 @@ Partial Public Class frmAnteprimaCr
 	Private FormUniqueID As String
 
 	Private _TotalPages As Integer
+	Private _PagesReady As New System.Threading.ManualResetEvent(False)
 	Private _Titolo As String
     Private _Rpt As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
@@ -53,6 +54,7 @@ Partial Public Class frmAnteprimaCr
 			Form.Freeze(True)
 			FormUniqueID = Form.UniqueID
 			SetForm()
+			_PagesReady.Set()
 			Form.Freeze(False)
 
             AddOn.StatusBarMsg(String.Empty, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_None)
@@ -65,6 +67,7 @@ Partial Public Class frmAnteprimaCr
 
 		Catch ex As Exception
 
+            _PagesReady.Set()
             Servizi.ServiziLog.LogException(ex)
 
 			' A COMException with ErrorCode -10 is only logged. Every other error is also shown to
@@ -79,6 +82,7 @@ Partial Public Class frmAnteprimaCr
 
     Public ReadOnly Property TotalPages() As Integer
         Get
+            _PagesReady.WaitOne()
             Return _TotalPages
         End Get
     End Property
