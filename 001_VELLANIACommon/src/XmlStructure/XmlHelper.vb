@@ -77,7 +77,7 @@ Namespace XmlStructure
         Friend Shared Sub SerializeElement(ByVal indent As String, ByVal elementName As String, ByVal value As String, ByVal skipIfNull As Boolean, ByVal bld As System.Text.StringBuilder)
             If Not skipIfNull OrElse Not String.IsNullOrWhiteSpace(value) Then
                 bld.Append(indent) : bld.Append("<") : bld.Append(elementName) : bld.Append(">")
-                bld.Append(SerializeString(value))
+                If value IsNot Nothing Then bld.Append(SerializeString(value))
                 bld.Append("</") : bld.Append(elementName) : bld.AppendLine(">")
             End If
         End Sub
