@@ -125,6 +125,7 @@ Namespace AppFX.Mail
                     ' Disposing the message also disposes every attachment and the stream behind
                     ' it.
                     _MailDoc.Dispose()
+                    _Client.Dispose()
                 End If
             End If
             ' From here on, repeated Dispose calls do nothing.
