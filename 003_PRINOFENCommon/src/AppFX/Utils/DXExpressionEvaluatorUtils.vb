@@ -57,7 +57,7 @@ Public Class DXExpressionEvaluatorUtils
         Public Overrides Function Visit(ByVal theOperand As AggregateOperand) As CriteriaOperator
             ' The collection property is recorded before the aggregate's inner expressions are
             ' visited.
-            If IsNull(Visit(theOperand.CollectionProperty)) Then
+            If Not IsNull(theOperand.CollectionProperty) AndAlso IsNull(Visit(theOperand.CollectionProperty)) Then
                 Return Nothing
             End If
 
