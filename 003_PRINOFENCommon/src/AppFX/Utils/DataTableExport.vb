@@ -95,11 +95,20 @@ Public Class DataTableExport
 
   Public Sub ExportToHtml(fileName As String)
     ' Shows up to seven decimals without trailing zeros, e.g. 1234.5 as "1,234.5".
-    SetColumnFormat("#,###.#######")
-    TransformLinksForHtmlExport()
-    ' Fits the widths again after formatting and link prefixes have lengthened the text.
-    Gv.BestFitColumns()
-    Gv.ExportToHtml(fileName)
+    SetColumnFormat("#,##0.#######")
+    ' The link prefixes are written to a copy so the caller's table keeps its values.
+    Dim SourceTable As DataTable = _DataTable
+    _DataTable = SourceTable.Copy()
+    Try
+      Grd.DataSource = _DataTable
+      TransformLinksForHtmlExport()
+      ' Fits the widths again after formatting and link prefixes have lengthened the text.
+      Gv.BestFitColumns()
+      Gv.ExportToHtml(fileName)
+    Finally
+      _DataTable = SourceTable
+      Grd.DataSource = _DataTable
+    End Try
   End Sub
 
   Public Sub ExportToXlsx(fileName As String)
