@@ -70,7 +70,7 @@ Public Class FileSystemUtils
 
         If IO.File.Exists(percorsoCompletoFileOrigine) Then
 
-            Dim destinazione As String = CreaNomeFilePerCartellaTemporanea(IO.Path.GetExtension(percorsoCompletoFileOrigine))
+            Dim destinazione As String = CreaNomeFilePerCartellaTemporanea(IO.Path.GetExtension(percorsoCompletoFileOrigine).TrimStart("."c))
 
             ' File.Copy does not overwrite, so it throws if the name was taken after the check.
             IO.File.Copy(percorsoCompletoFileOrigine, destinazione)
