@@ -17,12 +17,16 @@ Public Class RegistryUtils
         Dim risultato As String = String.Empty
 
         'Cerco nello hive 32 bit
-        risultato = GetDisplayVersion(RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32), programName)
+        Using baseKey32 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
+            risultato = GetDisplayVersion(baseKey32, programName)
+        End Using
 
         'Se nn ä trovato
         If String.IsNullOrWhiteSpace(risultato) Then
             'Lo cerco nello hive 64 bit
-            risultato = GetDisplayVersion(RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64), programName)
+            Using baseKey64 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
+                risultato = GetDisplayVersion(baseKey64, programName)
+            End Using
         End If
 
         Return risultato
@@ -54,23 +58,27 @@ Public Class RegistryUtils
                 percorsoChiave = "SOFTWARE\Actian\Zen\InstallInfo"
                 programKey = localMachineKey.OpenSubKey(percorsoChiave)
 
-                If programKey IsNot Nothing Then
+                Using programKey
+                    If programKey IsNot Nothing Then
 
-                    'Note: 'Client 18.0.0.1349' non e' nelle InstallInfo, c'e solo in Uninstall
+                        'Note: 'Client 18.0.0.1349' non e' nelle InstallInfo, c'e solo in Uninstall
 
-                    Dim keys = programKey.GetSubKeyNames()
+                        Dim keys = programKey.GetSubKeyNames()
 
-                    ' When several subkeys match, the order returned by GetSubKeyNames decides
-                    ' which one is used. StartsWith here is case-sensitive.
-                    subKeyProgrammaTrovata = keys.Where(Function(n) n.StartsWith("Server") OrElse n.StartsWith("Workstation") OrElse n.StartsWith("Client")).FirstOrDefault()
+                        ' When several subkeys match, the order returned by GetSubKeyNames decides
+                        ' which one is used. StartsWith here is case-sensitive.
+                        subKeyProgrammaTrovata = keys.Where(Function(n) n.StartsWith("Server") OrElse n.StartsWith("Workstation") OrElse n.StartsWith("Client")).FirstOrDefault()
 
-                    If Not String.IsNullOrWhiteSpace(subKeyProgrammaTrovata) Then
-                        ' A matching subkey without ProductVersion returns an empty string here.
-                        ' It does not fall through to the Uninstall search.
-                        Return programKey.OpenSubKey(subKeyProgrammaTrovata).GetValue("ProductVersion", String.Empty).ToString()
+                        If Not String.IsNullOrWhiteSpace(subKeyProgrammaTrovata) Then
+                            ' A matching subkey without ProductVersion returns an empty string here.
+                            ' It does not fall through to the Uninstall search.
+                            Using subKey = programKey.OpenSubKey(subKeyProgrammaTrovata)
+                                Return subKey.GetValue("ProductVersion", String.Empty).ToString()
+                            End Using
+                        End If
+
                     End If
-
-                End If
+                End Using
 
                 'PER Windows 10 2018 se ä stato installato con Microsoft InstallSheild d' Actian
                 'Cerco in 
@@ -80,19 +88,23 @@ Public Class RegistryUtils
                 percorsoChiave = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall"
                 programKey = localMachineKey.OpenSubKey(percorsoChiave)
 
-                If programKey IsNot Nothing Then
+                Using programKey
+                    If programKey IsNot Nothing Then
 
-                    Dim keys = programKey.GetSubKeyNames()
+                        Dim keys = programKey.GetSubKeyNames()
 
-                    ' Covers installs that have no InstallInfo entry, such as a client listed only
-                    ' under Uninstall.
-                    subKeyProgrammaTrovata = keys.Where(Function(n) n.StartsWith("Actian PSQL") OrElse n.StartsWith("Pervasive PSQL")).FirstOrDefault()
+                        ' Covers installs that have no InstallInfo entry, such as a client listed only
+                        ' under Uninstall.
+                        subKeyProgrammaTrovata = keys.Where(Function(n) n.StartsWith("Actian PSQL") OrElse n.StartsWith("Pervasive PSQL") OrElse n.StartsWith("Client")).FirstOrDefault()
 
-                    If Not String.IsNullOrWhiteSpace(subKeyProgrammaTrovata) Then
-                        Return programKey.OpenSubKey(subKeyProgrammaTrovata).GetValue("DisplayVersion", String.Empty).ToString()
+                        If Not String.IsNullOrWhiteSpace(subKeyProgrammaTrovata) Then
+                            Using subKey = programKey.OpenSubKey(subKeyProgrammaTrovata)
+                                Return subKey.GetValue("DisplayVersion", String.Empty).ToString()
+                            End Using
+                        End If
+
                     End If
-
-                End If
+                End Using
 
                 ' Neither location holds a matching program in this registry view.
                 Return String.Empty
