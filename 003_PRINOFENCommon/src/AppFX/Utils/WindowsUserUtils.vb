@@ -63,11 +63,13 @@ Public Class WindowsUserUtils
             End If
 
             'Verifica credenziali
-            If pc.ValidateCredentials(userId, passwordLogin) Then
-                Return True
-            Else
-                Return False
-            End If
+            Using pc
+                If pc.ValidateCredentials(userId, passwordLogin) Then
+                    Return True
+                Else
+                    Return False
+                End If
+            End Using
 
         Catch ex As Exception
             Return False
@@ -133,16 +135,17 @@ Public Class WindowsUserUtils
             ProcStartInfo.Verb = "runas"
 
             Try
-                Dim p As Process = Process.Start(ProcStartInfo)
+                Using p As Process = Process.Start(ProcStartInfo)
 
 
-                If waitForExitMilliseconds.HasValue Then
-                    p.WaitForExit(waitForExitMilliseconds.Value)
-                Else
-                    p.WaitForExit()
-                End If
+                    If waitForExitMilliseconds.HasValue Then
+                        p.WaitForExit(waitForExitMilliseconds.Value)
+                    Else
+                        p.WaitForExit()
+                    End If
 
-                exitCode = p.ExitCode
+                    exitCode = p.ExitCode
+                End Using
 
                 'Se l' eseguibile ha restituito un exitCode <> 0, provo ad eseguirlo esplicitando
                 'le credeziali ipotizzate, ma senza verb=runas. Cos“ provo direttamente a lanciare il
@@ -159,15 +162,16 @@ Public Class WindowsUserUtils
                     ProcStartInfo2.Verb = "runas"
 
                     Try
-                        Dim p2 As Process = Process.Start(ProcStartInfo2)
+                        Using p2 As Process = Process.Start(ProcStartInfo2)
 
-                        If waitForExitMilliseconds.HasValue Then
-                            p2.WaitForExit(waitForExitMilliseconds.Value)
-                        Else
-                            p2.WaitForExit()
-                        End If
+                            If waitForExitMilliseconds.HasValue Then
+                                p2.WaitForExit(waitForExitMilliseconds.Value)
+                            Else
+                                p2.WaitForExit()
+                            End If
 
-                        exitCode = p2.ExitCode
+                            exitCode = p2.ExitCode
+                        End Using
 
                     Catch ex As Exception
                         Throw New Exception("RunAsAdmin error start process with ProcStartInfo " & vbCrLf & ProcStartInfo.FileName & vbCrLf & ProcStartInfo.Arguments & vbCrLf & ex.ToString)
@@ -202,15 +206,16 @@ Public Class WindowsUserUtils
 
             Try
 
-                Dim p As Process = Process.Start(ProcStartInfo)
+                Using p As Process = Process.Start(ProcStartInfo)
 
-                If waitForExitMilliseconds.HasValue Then
-                    p.WaitForExit(waitForExitMilliseconds.Value)
-                Else
-                    p.WaitForExit()
-                End If
+                    If waitForExitMilliseconds.HasValue Then
+                        p.WaitForExit(waitForExitMilliseconds.Value)
+                    Else
+                        p.WaitForExit()
+                    End If
 
-                exitCode = p.ExitCode
+                    exitCode = p.ExitCode
+                End Using
 
             Catch ex As Exception
                 Throw New Exception("RunAsAdmin error start process with ProcStartInfo " & vbCrLf & ProcStartInfo.FileName & vbCrLf & ProcStartInfo.Arguments & vbCrLf & ex.ToString)
