@@ -77,12 +77,13 @@ Public Class XmlUtils
 
                             ' With a ValidationEventHandler attached, schema violations go to the
                             ' handler instead of throwing. Only malformed XML throws XmlException.
-                            Dim reader As XmlReader = XmlReader.Create(xmlFilePath, settings)
+                            Using reader As XmlReader = XmlReader.Create(xmlFilePath, settings)
 
-                            'L' xml reader effettua la validazione
-                            Do While reader.Read()
-                            Loop
-                            reader.Close()
+                                'L' xml reader effettua la validazione
+                                Do While reader.Read()
+                                Loop
+                                reader.Close()
+                            End Using
 
                         End Using
                     End Using
