@@ -280,8 +280,10 @@ Public Class ProviderHelper
 
 #Region "Gestione dei parametri"
 	Public Shared Sub AddNewPar(ByRef pars As List(Of OleDbParameter), ByVal parName As String, ByVal parType As SqlDbType, ByVal value As Object)
-		Dim p As New OleDbParameter(parName, CObj(parType))
-		p.Value = value
+		Dim p As New OleDbParameter()
+		p.ParameterName = parName
+		p.DbType = New Global.System.Data.SqlClient.SqlParameter(parName, parType).DbType
+		p.Value = If(value, DBNull.Value)
 		' Parameters are appended in call order, which is the order OLE DB binds them.
 		pars.Add(p)
 	End Sub
