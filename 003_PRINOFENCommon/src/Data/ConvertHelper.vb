@@ -212,7 +212,7 @@ Public Class ConvertHelper
     Public Shared Function BtrieveNullDateToNullableDate(input) As Date?
         ' Only 31/12/9999 at exactly midnight becomes Nothing; every other date, including
         ' 1/1/0001, is returned.
-        If input Is Nothing Then Return Nothing
+        If input Is Nothing OrElse IsDBNull(input) Then Return Nothing
         Dim d As Date = CDate(input)
         If d = New Date(9999, 12, 31) Then Return Nothing Else Return d
     End Function
