@@ -33,16 +33,19 @@ Friend Class CsvDM
         Dim comm As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand("SELECT * FROM [" & splitPath(splitPath.Length - 1).Replace("]", "") & "]", Conn)
 
         Conn.Open()
+        Try
 
-        da.SelectCommand = comm
+            da.SelectCommand = comm
 
-        ds.Clear()
+            ds.Clear()
 
-        da.Fill(ds)
+            da.Fill(ds)
+
+        Finally
+            Conn.Close()
+        End Try
 
         Dim table As DataTable = ds.Tables(0)
-
-        Conn.Close()
 
         Return table
 
@@ -140,68 +143,72 @@ Friend Class CsvDM
     Private Shared Sub PopolaDataTable(ByRef table As DataTable, ByVal fileCsv As String, ByVal Header As Boolean, delimiter As Char)
         Dim riga As Integer
         Dim rdrCsv As New System.IO.StreamReader(fileCsv, Decodifica)
-        Dim infoCulture As New System.Globalization.NumberFormatInfo
-        ' Comma decimal and no grouping: "1234,5" parses to 1234.5, while "1.234,5" fails and is
-        ' logged.
-        infoCulture.NumberDecimalSeparator = ","
-        infoCulture.NumberGroupSeparator = ""
+        Try
+            Dim infoCulture As New System.Globalization.NumberFormatInfo
+            ' Comma decimal and no grouping: "1234,5" parses to 1234.5, while "1.234,5" fails and is
+            ' logged.
+            infoCulture.NumberDecimalSeparator = ","
+            infoCulture.NumberGroupSeparator = ""
 
 
-        ' Reset per file so the event carries only this file's errors.
-        ErroriManual = New System.Text.StringBuilder
-        If Header Then
-            ' The header line is counted, so reported row numbers match file line numbers starting
-            ' at 1.
-            riga += 1
-            rdrCsv.ReadLine()
-        End If
-        While rdrCsv.EndOfStream = False
-            riga += 1
-            ' A plain split with no quote handling: a delimiter inside quotes still splits the
-            ' field. Fields beyond the column count are ignored.
-            Dim datired() As String = rdrCsv.ReadLine.Split(delimiter)
-            Dim rigaTable As DataRow = table.NewRow
-            For c = 0 To table.Columns.Count - 1
-                ' Blank fields, and fields starting with a NUL character, stay DBNull.
-                If datired(c).TrimEnd() <> "" AndAlso Asc(datired(c)) <> 0 Then
-                    Try
+            ' Reset per file so the event carries only this file's errors.
+            ErroriManual = New System.Text.StringBuilder
+            If Header Then
+                ' The header line is counted, so reported row numbers match file line numbers starting
+                ' at 1.
+                riga += 1
+                rdrCsv.ReadLine()
+            End If
+            While rdrCsv.EndOfStream = False
+                riga += 1
+                ' A plain split with no quote handling: a delimiter inside quotes still splits the
+                ' field. Fields beyond the column count are ignored.
+                Dim datired() As String = rdrCsv.ReadLine.Split(delimiter)
+                Dim rigaTable As DataRow = table.NewRow
+                For c = 0 To table.Columns.Count - 1
+                    ' Blank fields, and fields starting with a NUL character, stay DBNull.
+                    If c >= datired.Length Then
+                        ErroriManual.AppendLine("Errore in: riga " & riga.ToString & ", colonna " & (c + 1).ToString & ", tipo " & table.Columns(c).DataType.Name & ", valore ")
+                    ElseIf datired(c).TrimEnd() <> "" AndAlso Asc(datired(c)) <> 0 Then
+                        Try
 
-                        If table.Columns(c).DataType Is GetType(Boolean) Then
-                            ' Only "0" and "1" are accepted; any other value stays null without an
-                            ' error.
-                            If datired(c) = "0" Then
-                                rigaTable(c) = False
-                            ElseIf datired(c) = "1" Then
-                                rigaTable(c) = True
+                            If table.Columns(c).DataType Is GetType(Boolean) Then
+                                ' Only "0" and "1" are accepted; any other value stays null without an
+                                ' error.
+                                If datired(c) = "0" Then
+                                    rigaTable(c) = False
+                                ElseIf datired(c) = "1" Then
+                                    rigaTable(c) = True
+                                End If
+
+                            ElseIf table.Columns(c).DataType Is GetType(DateTime) Or table.Columns(c).DataType Is GetType(DateTime) Then
+                                ' mi assicuro che il formato è dd/mm/yyyy, gli altri mi danno errore e mi fanno il giro lungo
+                                ' ParseExact validates the dd/MM/yyyy form; the parsed value is
+                                ' stored.
+                                rigaTable(c) = DateTime.ParseExact(datired(c), "dd/MM/yyyy", Nothing)
+                            ElseIf table.Columns(c).DataType Is GetType(Decimal) Then
+                                rigaTable(c) = Decimal.Parse(datired(c), infoCulture)
+                            ElseIf table.Columns(c).DataType Is GetType(Double) Then
+                                rigaTable(c) = Double.Parse(datired(c), infoCulture)
+                            Else
+                                ' Other types, such as Integer or Short, are converted by the
+                                ' DataColumn; a failure lands in the Catch.
+                                rigaTable(c) = datired(c)
                             End If
 
-                        ElseIf table.Columns(c).DataType Is GetType(DateTime) Or table.Columns(c).DataType Is GetType(DateTime) Then
-                            ' mi assicuro che il formato è dd/mm/yyyy, gli altri mi danno errore e mi fanno il giro lungo
-                            DateTime.ParseExact(datired(c), "dd/MM/yyyy", Nothing)
-                            ' ParseExact only validates the dd/MM/yyyy form; the string itself is
-                            ' stored and converted by the DataColumn.
-                            rigaTable(c) = datired(c)
-                        ElseIf table.Columns(c).DataType Is GetType(Decimal) Then
-                            rigaTable(c) = Decimal.Parse(datired(c), infoCulture)
-                        ElseIf table.Columns(c).DataType Is GetType(Double) Then
-                            rigaTable(c) = Double.Parse(datired(c), infoCulture)
-                        Else
-                            ' Other types, such as Integer or Short, are converted by the
-                            ' DataColumn; a failure lands in the Catch.
-                            rigaTable(c) = datired(c)
-                        End If
 
-
-                    Catch ex As Exception
-                        ' One line per bad cell; the row is still added, with that cell null.
-                        ErroriManual.AppendLine("Errore in: riga " & riga.ToString & ", colonna " & (c + 1).ToString & ", tipo " & table.Columns(c).DataType.Name & ", valore " & datired(c))
-                    End Try
-                End If
-            Next
-            table.Rows.Add(rigaTable)
-        End While
-        rdrCsv.Close()
-        rdrCsv.Dispose()
+                        Catch ex As Exception
+                            ' One line per bad cell; the row is still added, with that cell null.
+                            ErroriManual.AppendLine("Errore in: riga " & riga.ToString & ", colonna " & (c + 1).ToString & ", tipo " & table.Columns(c).DataType.Name & ", valore " & datired(c))
+                        End Try
+                    End If
+                Next
+                table.Rows.Add(rigaTable)
+            End While
+        Finally
+            rdrCsv.Close()
+            rdrCsv.Dispose()
+        End Try
 
     End Sub
     Private Shared Function AddColumn(dataT As DataTable, name As String, type As String) As Boolean
