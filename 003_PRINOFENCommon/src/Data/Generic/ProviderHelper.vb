@@ -64,6 +64,7 @@ Public Class ProviderHelper
                 Throw
             Finally
                 _Conn.Dispose()
+                _Trans = Nothing
             End Try
         End If
     End Sub
@@ -311,7 +312,11 @@ Public Class ProviderHelper
 
     Public Shared Function GetNextKey(fieldName As String, tableName As String) As String
         ' Rows whose value is not numeric are skipped, so CInt below can parse the maximum.
-        Dim result As Object = ExecuteScalarCommand("SELECT MAX(" & fieldName & ") FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1")
+        Dim data As DataTable = ExecuteDataTable("SELECT " & fieldName & " FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1", Nothing, CMD_TIMEOUT)
+        Dim result As Object = Nothing
+        For Each row As DataRow In data.Rows
+            If Not IsDBNull(row(0)) AndAlso (result Is Nothing OrElse CInt(row(0)) > CInt(result)) Then result = row(0)
+        Next
         If result Is Nothing OrElse IsDBNull(result) Then
             Return "1"
         Else
