@@ -26,7 +26,12 @@ Public Class Session
 
     Public Shared Sub OpenWithTransaction()
         Open()
-        OpenTransaction()
+        Try
+            OpenTransaction()
+        Catch
+            Close()
+            Throw
+        End Try
     End Sub
 
     Private Shared Sub OpenTransaction()
