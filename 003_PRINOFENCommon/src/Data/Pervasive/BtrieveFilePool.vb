@@ -35,6 +35,7 @@ Friend Class BtrieveFilePool
             ' Close statuses are ignored here, so every pooled file gets a close attempt.
             f.File.btrClose()
         Next
+        FileList.Clear()
     End Sub
 
     Private Shared Sub HandleBtrieveStatus(ByVal ret As Object, ByVal operation As String)
@@ -57,6 +58,7 @@ Friend Class BtrieveFilePool
         Public Sub New(ByVal file As Object, ByVal openMode As Integer, ByVal clientID() As Byte)
             Me._File = file
             Me._OpenMode = openMode
+            Me._ClientId = clientID
         End Sub
 
         Private _File As Object
