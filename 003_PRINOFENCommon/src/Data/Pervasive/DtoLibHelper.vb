@@ -9,10 +9,15 @@ Public Class DtoLibHelper
 
     Private Shared Function ConnectNewSession(ByVal serverName As String) As DtoSession
         Dim dtoSession As New DtoSession
-        Dim result As dtoResult = dtoSession.Connect(serverName, DTO_USER_NAME, DTO_PASSWORD)
-        ' Any status but DTO_EC_NoError throws, so callers never get an unconnected session.
-        If result <> dtoResult.DTO_EC_NoError Then Throw New ApplicationException(String.Format("DtoSession.Connect, error: {0} - {1}", CInt(result), result.ToString))
-        Return dtoSession
+        Try
+            Dim result As dtoResult = dtoSession.Connect(serverName, DTO_USER_NAME, DTO_PASSWORD)
+            ' Any status but DTO_EC_NoError throws, so callers never get an unconnected session.
+            If result <> dtoResult.DTO_EC_NoError Then Throw New ApplicationException(String.Format("DtoSession.Connect, error: {0} - {1}", CInt(result), result.ToString))
+            Return dtoSession
+        Catch
+            ComUtils.Release(dtoSession)
+            Throw
+        End Try
     End Function
 
     Private Shared Sub DisconnectSession(ByRef dtoSession As DtoSession)
