@@ -10,13 +10,16 @@ Namespace Data.Pervasive
         Public Function GetUtentiLock(ByVal computerName As String, ByVal nomeCartellaDB As String, ByVal nomeFileKeyTabella As String, ByRef errori As String) As String
             Dim utenti As String = String.Empty
             errori = String.Empty
+            Dim monitorSession As DTOLib2.DtoSession = Nothing
+            Dim connesso As Boolean = False
             Try
-                Dim monitorSession As New DTOLib2.DtoSession
+                monitorSession = New DTOLib2.DtoSession
                 Dim result As DTOLib2.dtoResult = monitorSession.Connect(computerName, "PSQL_Master", "<MONITOR_PASSWORD>")
                 If result <> 0 Then
                     errori &= "#" & CInt(result) & " Monitor - Impossibile connettersi al server. Result = " & result.ToString & vbNewLine
                     Return utenti
                 End If
+                connesso = True
                 For Each utente As DTOLib2.DtoMkdeClient In monitorSession.Monitor.MkdeClients
                     If utente.CurrentLocks > 0 Then
                         For Each h As DTOLib2.DtoMkdeClientHandle In utente.ClientHandles
@@ -33,11 +36,22 @@ Namespace Data.Pervasive
                     End If
                 Next
                 result = monitorSession.Disconnect
+                connesso = False
                 If result <> 0 Then
                     errori &= "#" & CInt(result) & " Monitor - Disconnessione non riuscita. Result = " & result.ToString & vbNewLine
                 End If
             Catch ex As Exception
                 errori = ex.ToString
+            Finally
+                If monitorSession IsNot Nothing Then
+                    Try
+                        If connesso Then
+                            monitorSession.Disconnect()
+                        End If
+                    Catch
+                    End Try
+                    PRINOFEN.Common.AppFX.Utils.ComUtils.Release(monitorSession)
+                End If
             End Try
             Return utenti.TrimEnd("|"c)
         End Function
