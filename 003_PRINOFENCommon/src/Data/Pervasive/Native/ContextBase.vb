@@ -39,7 +39,9 @@ Namespace Data.Pervasive.Native
                 If connectionString.Contains(";UID=") Then
                     ' Adding 5 skips "dbq=@", so "...;dbq=@DATI;UID=x" gives "DATI".
                     Dim start As Integer = connectionString.IndexOf("dbq=@") + 5
-                    Dim lngth As Integer = connectionString.IndexOf(";UID=") - start
+                    Dim finish As Integer = connectionString.IndexOf(";UID=", start)
+                    If finish < 0 Then finish = connectionString.Length
+                    Dim lngth As Integer = finish - start
                     Dim component As String = connectionString.Substring(start, lngth).Trim(";"c)
                 Else
                     Dim component As String = connectionString.Substring(connectionString.IndexOf("dbq=@") + 5).Trim(";"c)
