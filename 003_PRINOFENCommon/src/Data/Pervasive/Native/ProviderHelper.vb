@@ -100,6 +100,7 @@ Namespace Data.Pervasive.Native
                     Throw
                 Finally
                     _Conn.Dispose()
+                    _Trans = Nothing
                 End Try
             End If
         End Sub
@@ -283,7 +284,7 @@ Namespace Data.Pervasive.Native
 
             ' Only values that ISNUMERIC accepts take part, so non-numeric keys in the same column
             ' are ignored.
-            esito = ExecuteScalarCommand("SELECT MAX(" & fieldName & ") FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1")
+            esito = ExecuteScalarCommand("SELECT MAX(CONVERT(" & fieldName & ", SQL_INTEGER)) FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1")
 
             If esito Is Nothing Then
                 ret = "1"
