@@ -36,11 +36,11 @@ Public Class ContextBase
         ' then throws.
         _ConnectionString = connectionString
         If connectionString.Contains("dbq=@") Then
-            If connectionString.Contains(";UID=") Then
+            If connectionString.IndexOf(";UID=", connectionString.IndexOf("dbq=@")) >= 0 Then
                 ' The offset 5 skips "dbq=@". For example, "dbq=@C:\Dati;UID=x" yields "C:\Dati".
                 ' The match is case-sensitive.
                 Dim start As Integer = connectionString.IndexOf("dbq=@") + 5
-                Dim length As Integer = connectionString.IndexOf(";UID=") - start
+                Dim length As Integer = connectionString.IndexOf(";UID=", start) - start
                 Dim databasePath As String = connectionString.Substring(start, length).Trim(";"c)
             Else
                 Dim databasePath As String = connectionString.Substring(connectionString.IndexOf("dbq=@") + 5).Trim(";"c)
