@@ -23,6 +23,7 @@ Namespace Data.Pervasive.Odbc
 
             ' A connection that exists but is not Open is replaced rather than reopened.
             If _Conn Is Nothing OrElse _Conn.State <> ConnectionState.Open Then
+                If _Conn IsNot Nothing Then _Conn.Dispose()
                 _Conn = New OdbcConnection(ContextBase.ConnectionString)
                 _Conn.Open()
                 ' Runs on each reopen, so TipoDB follows whichever server the current connection
@@ -224,7 +225,12 @@ Namespace Data.Pervasive.Odbc
 
         Public Shared Function GetNextKey(fieldName As String, tableName As String) As String
             ' Only rows that ISNUMERIC accepts count toward MAX. With none, "1" is returned.
-            Dim id As Object = ExecuteScalarCommand("SELECT MAX(" & fieldName & ") FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1")
+            Dim id As Object = Nothing
+            Using rdr As OdbcDataReader = ExecuteReader("SELECT " & fieldName & " FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1")
+                While rdr.Read()
+                    If Not rdr.IsDBNull(0) AndAlso (id Is Nothing OrElse CDbl(rdr.GetValue(0)) > CDbl(id)) Then id = rdr.GetValue(0)
+                End While
+            End Using
             If id Is Nothing Then
                 Return "1"
             Else
