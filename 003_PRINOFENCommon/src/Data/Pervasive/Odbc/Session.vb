@@ -56,14 +56,16 @@ Namespace Data.Pervasive.Odbc
             If _TransCount < 0 Then
                 _TransCount = 0
             End If
-            Select Case transactionEndMode
-                Case CloseMode.Commit
-                    ProviderHelper.CommitTrans()
-                Case CloseMode.Rollback
-                    ProviderHelper.RollbackTrans()
-            End Select
-
-            Close()
+            Try
+                Select Case transactionEndMode
+                    Case CloseMode.Commit
+                        ProviderHelper.CommitTrans()
+                    Case CloseMode.Rollback
+                        ProviderHelper.RollbackTrans()
+                End Select
+            Finally
+                Close()
+            End Try
         End Sub
 
         Friend Shared ReadOnly Property SessionCount As Integer
