@@ -95,6 +95,7 @@ Namespace Data.Pervasive
                         Throw
                     Finally
                         _Conn.Close()
+                        _Tran = Nothing
                     End Try
                 End Using
             End Using
@@ -226,10 +227,14 @@ Namespace Data.Pervasive
 
                 ' Selects every X$User row with the group's Xu$Id except the group's own name.
                 dr = SecurityManager.ExecuteReader("SELECT Xu$Name FROM X$User WHERE Xu$Id = " & idGruppo & " AND Xu$Name <> '" & EscapeLiteral(SecurityManager._NomeGruppo) & "'")
+                Dim nomi As New System.Collections.Generic.List(Of String)
                 Do While dr.Read
-                    EliminaUtente(CStr(dr("Xu$Name")))
+                    nomi.Add(CStr(dr("Xu$Name")))
                 Loop
                 dr.Close()
+                For Each nome As String In nomi
+                    EliminaUtente(nome)
+                Next
             End Sub
 
             ''' <summary>
