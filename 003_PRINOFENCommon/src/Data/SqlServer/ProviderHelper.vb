@@ -307,15 +307,18 @@ Namespace Data.SqlServer
             ' Decremented first because ProviderHelper acts only when the count reaches 0.
             _TransCount -= 1
             If _TransCount < 0 Then _TransCount = 0
-            Select Case transactionEndMode
-                Case CloseMode.Commit
-                    ProviderHelper.CommitTrans()
-                Case CloseMode.Rollback
-                    ProviderHelper.RollbackTrans()
-            End Select
-            ' This also closes the session, so pair OpenWithTransaction with Close(mode), not with
-            ' plain Close.
-            Close()
+            Try
+                Select Case transactionEndMode
+                    Case CloseMode.Commit
+                        ProviderHelper.CommitTrans()
+                    Case CloseMode.Rollback
+                        ProviderHelper.RollbackTrans()
+                End Select
+            Finally
+                ' This also closes the session, so pair OpenWithTransaction with Close(mode), not with
+                ' plain Close.
+                Close()
+            End Try
         End Sub
 #End Region
 
