@@ -51,9 +51,9 @@ Public Class CalcoloImponibileHelper
                     dicDettagliConImponibileDI(dicDettagliConImponibileDI.Where(Function(f) f.Value >= 0).OrderBy(Function(g) Math.Abs(g.Value)).Last.Key) += deltaImponibileImpostaIVA
                 End If
 
-                deltaImponibileImpostaIVA = Arrotonda(dicDettagliConImponibileDE.Where(Function(f) f.Value < 0).Select(Function(g) g.Value).DefaultIfEmpty(0).Sum * tassoDiCambioDocumentoLocal, numeroDecimaliDILocal) - dicDettagliConImponibileDI.Where(Function(f) f.Value < 0).Select(Function(g) g.Value).DefaultIfEmpty(0).Sum
+                deltaImponibileImpostaIVA = Arrotonda(dicDettagliConImponibileDE.Where(Function(f) f.Value < 0).Select(Function(g) g.Value).DefaultIfEmpty(0).Sum * tassoDiCambioDocumentoLocal, numeroDecimaliDILocal) - dicDettagliConImponibileDI.Where(Function(f) dicDettagliConImponibileDE(f.Key) < 0).Select(Function(g) g.Value).DefaultIfEmpty(0).Sum
                 If deltaImponibileImpostaIVA <> 0 Then
-                    dicDettagliConImponibileDI(dicDettagliConImponibileDI.Where(Function(f) f.Value < 0).OrderBy(Function(g) Math.Abs(g.Value)).Last.Key) += deltaImponibileImpostaIVA
+                    dicDettagliConImponibileDI(dicDettagliConImponibileDI.Where(Function(f) dicDettagliConImponibileDE(f.Key) < 0).OrderBy(Function(g) Math.Abs(g.Value)).Last.Key) += deltaImponibileImpostaIVA
                 End If
             End If
         End If
