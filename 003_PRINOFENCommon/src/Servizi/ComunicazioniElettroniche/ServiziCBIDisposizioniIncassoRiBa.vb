@@ -103,11 +103,6 @@ Namespace Servizi.ComunicazioniElettroniche
             Dim record51 As Record51
             Dim record70 As Record70
 
-            ' All seven records of one payment share this progressive number, and Record51 also
-            ' uses it as the receipt number. The trailer's NumeroDisposizioni is taken from it
-            ' too.
-            ContatoreEffetti += 1
-
             ' DateTime.MinValue is the default of an unset DateTime, so it is treated as a missing
             ' date.
             If DateTime.Compare(dataScadenza, DateTime.MinValue) = 0 Then
@@ -164,6 +159,11 @@ Namespace Servizi.ComunicazioniElettroniche
             If String.IsNullOrWhiteSpace(riferimentiAlDebito) Then
                 Throw New ApplicationException("Riferimenti al debito non specificati")
             End If
+
+            ' All seven records of one payment share this progressive number, and Record51 also
+            ' uses it as the receipt number. The trailer's NumeroDisposizioni is taken from it
+            ' too.
+            ContatoreEffetti += 1
 
             record14 = New Record14()
             With record14
@@ -229,7 +229,7 @@ Namespace Servizi.ComunicazioniElettroniche
                 .IndirizzoDebitore.Valore = indirizzoDebitore
                 .CapDebitore.Valore = capDebitore
                 .ComuneESiglaProvinciaDebitore.Valore = comuneESiglaProvinciaDebitore
-                .BancaSportelloDomiciliataria.Valore = bancaSportelloDomiciliataria
+                .BancaSportelloDomiciliataria.Valore = If(bancaSportelloDomiciliataria, String.Empty)
             End With
             Records.Add(record40.GetRecord())
 
