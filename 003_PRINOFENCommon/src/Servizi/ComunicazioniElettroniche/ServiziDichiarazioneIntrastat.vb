@@ -612,7 +612,7 @@ Namespace Servizi.ComunicazioniElettroniche
             ' The statistical value is written only when the current declaration is monthly, and
             ' it uses the same flag passed to GetOutput below.
             If _Mese IsNot Nothing Then
-                record.ValoreStatisticoEuro = New CampoTipo9(13) With {.Valore = valoreStatisticoInEuro.Value}
+                record.ValoreStatisticoEuro = New CampoTipo9(13) With {.Valore = valoreStatisticoInEuro}
             End If
 
             _ContatoreRecordSezione2 += 1
@@ -889,8 +889,8 @@ Namespace Servizi.ComunicazioniElettroniche
                 .CodiceStatoMembroDestinatarioMerce = New CampoTipoX(2) With {.Valore = codiceStatoMembroDestinatarioMerce},
                 .CodiceIvaDestinatarioMerce = New CampoTipoX(12) With {.Valore = codiceIvaDestinatarioMerce},
                 .TipoOperazione = New CampoTipoX(1) With {.Valore = CStr(CInt(tipoOperazione))},
-                .CodiceStatoMembroNuovoDestinatarioMerce = New CampoTipoX(2) With {.Valore = codiceStatoMembroNuovoDestinatarioMerce},
-                .CodiceIvaNuovoDestinatarioMerce = New CampoTipoX(12) With {.Valore = codiceIvaNuovoDestinatarioMerce}
+                .CodiceStatoMembroNuovoDestinatarioMerce = New CampoTipoX(2) With {.Valore = If(codiceStatoMembroNuovoDestinatarioMerce, String.Empty)},
+                .CodiceIvaNuovoDestinatarioMerce = New CampoTipoX(12) With {.Valore = If(codiceIvaNuovoDestinatarioMerce, String.Empty)}
                 }
 
             ' Section 5 has a row count but no amount total, so only the counter moves.
@@ -1124,7 +1124,7 @@ Namespace Servizi.ComunicazioniElettroniche
                 .CodiceNomenclaturaCombinataMerce = New CampoTipo9(8) With {.Valore = codiceNomenclaturaCombinataMerce}
                 }
             If _Mese IsNot Nothing Then
-                record.ValoreStatisticoEuro = New CampoTipo9(13) With {.Valore = valoreStatisticoInEuro.Value}
+                record.ValoreStatisticoEuro = New CampoTipo9(13) With {.Valore = valoreStatisticoInEuro}
             End If
 
             _ContatoreRecordSezione2 += 1
@@ -1161,12 +1161,12 @@ Namespace Servizi.ComunicazioniElettroniche
                 .CodiceIvaFornitore = New CampoTipoX(12) With {.Valore = codiceIvaFornitore},
                 .AmmontareOperazioniEuro = New CampoTipo9(13) With {.Valore = ammontareOperazioniEuro},
                 .AmmontareOperazioniInValuta = New CampoTipo9(13) With {.Valore = ammontareOperazioniInValuta},
-                .NumeroFattura = New CampoTipoX(15) With {.Valore = numeroFattura},
+                .NumeroFattura = New CampoTipoX(15) With {.Valore = If(numeroFattura, String.Empty)},
                 .DataFattura = New CampoTipoData() With {.Valore = dataFattura},
                 .CodiceServizio = New CampoTipo9(6) With {.Valore = codiceServizioClassificazioneCPA},
                 .ModalitaErogazione = New CampoTipoX(1) With {.Valore = EnModalitaErogazioneToString(modalitaErogazione)},
                 .ModalitaIncasso = New CampoTipoX(1) With {.Valore = EnModalitaIncassoToString(modalitaIncasso)},
-                .CodicePaesePagamento = New CampoTipoX(2) With {.Valore = codicePaesePagamento}
+                .CodicePaesePagamento = New CampoTipoX(2) With {.Valore = If(codicePaesePagamento, String.Empty)}
                 }
 
             _ContatoreRecordSezione3 += 1
@@ -1239,12 +1239,12 @@ Namespace Servizi.ComunicazioniElettroniche
                 .CodiceIvaFornitore = New CampoTipoX(12) With {.Valore = codiceIvaFornitore},
                 .AmmontareOperazioniEuro = New CampoTipo9(13) With {.Valore = ammontareOperazioniEuro},
                 .AmmontareOperazioniInValuta = New CampoTipo9(13) With {.Valore = ammontareOperazioniInValuta},
-                .NumeroFattura = New CampoTipoX(15) With {.Valore = numeroFattura},
+                .NumeroFattura = New CampoTipoX(15) With {.Valore = If(numeroFattura, String.Empty)},
                 .DataFattura = New CampoTipoData() With {.Valore = dataFattura},
                 .CodiceServizio = New CampoTipo9(6) With {.Valore = codiceServizioClassificazioneCPA},
                 .ModalitaErogazione = New CampoTipoX(1) With {.Valore = EnModalitaErogazioneToString(modalitaErogazione)},
                 .ModalitaIncasso = New CampoTipoX(1) With {.Valore = EnModalitaIncassoToString(modalitaIncasso)},
-                .CodicePaesePagamento = New CampoTipoX(2) With {.Valore = codicePaesePagamento}
+                .CodicePaesePagamento = New CampoTipoX(2) With {.Valore = If(codicePaesePagamento, String.Empty)}
             }
 
             _ContatoreRecordSezione4 += 1
@@ -1295,7 +1295,7 @@ Namespace Servizi.ComunicazioniElettroniche
                     Throw New ApplicationException("Data fattura non specificata")
                 End If
             End If
-            If numeroFattura.Length > 15 Then
+            If numeroFattura IsNot Nothing AndAlso numeroFattura.Length > 15 Then
                 Throw New ApplicationException("Il numero fattura non può avere lunghezza superiore ai 15 caratteri")
             End If
 
@@ -1307,7 +1307,7 @@ Namespace Servizi.ComunicazioniElettroniche
                 Throw New ApplicationException("Il codice servizio classificazione CPA non può avere lunghezza superiore ai 6 caratteri")
             End If
 
-            If _Anno.Value < 2015 Then
+            If _Anno.Value >= 2015 Then
                 If modalitaErogazione = EnModalitaErogazione.None Then
                     Throw New ApplicationException("Modalità di erogazione servizio non specificata")
                 End If
