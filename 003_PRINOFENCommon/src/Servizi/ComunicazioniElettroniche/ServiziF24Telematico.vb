@@ -178,19 +178,21 @@ Namespace Servizi.ComunicazioniElettroniche
             ''' <param name="nomeFile">Il nome completo del file</param>
             Sub ScriviFile(ByVal nomeFile As String)
 
-                ' The trailer is built first, from each delega's payment record, so SetRecordTesta
-                ' and SetPagamento must have run for every delega. A missing payment record makes
-                ' the Sum in SetRecordCoda throw NullReferenceException. Because this runs on
-                ' every call, writing again after adding deleghe refreshes the counts and totals.
-                Me.SetRecordCoda()
-
-                ' Each 40_02 balance record is rebuilt here from the erari present at write time.
-                ' Record 50_01 and the trailer total are not rebuilt. They keep the balance
-                ' computed when SetPagamento ran, so they match record 40_02 only when every
-                ' AddErario came before SetPagamento.
+                ' Each 40_02 balance record is rebuilt here from the erari present at write time,
+                ' and the balance and credit total of record 50_01 are refreshed from it, so
+                ' SetPagamento must have run for every delega.
                 For Each d As DelegaF24 In Me.Deleghe
                     d.SetSaldoErario()
+                    d.Record_50_01_Pagamento.SaldoFinaleDelegaF24_Dec = d.Record_40_02_SaldoSezioneErario.SaldoSezione_Dec
+                    d.Record_50_01_Pagamento.SaldoFinaleDelegaF24 = F24Helper.DecimalToString(d.Record_50_01_Pagamento.SaldoFinaleDelegaF24_Dec, 15)
+                    d.Record_50_01_Pagamento.TotaleImportiAcreditoCompensati = F24Helper.DecimalToString(d.Erari.Sum(Function(e) e.ImportoACreditoCompensato_Dec), 15)
+                    d.Record_50_01_Pagamento.Valida()
                 Next
+
+                ' The trailer is built after the payment records are refreshed, so SetRecordTesta
+                ' must have run. Because this runs on every call, writing again after adding
+                ' deleghe refreshes the counts and totals.
+                Me.SetRecordCoda()
 
                 Dim tracciato As String = Me.AsStringa
 
