@@ -668,7 +668,7 @@ Namespace Servizi.ComunicazioniElettroniche
                             ' of the same rate/natura group in list order.
                             .IvaEsigibilita = listDettagliImponibili.First.IvaEsigibilita
                             .IvaRiferimentoNormativo = listDettagliImponibili.First.IvaRiferimentoNormativo
-                            .SoggettoARitenuta = (Not listDettagliImponibili.Any(Function(f) Not f.SoggettoARitenuta))
+                            .SoggettoARitenuta = (Not listDettagliImponibili.Any(Function(f) f IsNot dtoCompensazione AndAlso Not f.SoggettoARitenuta))
 
                             ' The difference is summary minus lines, so adding this line makes the
                             ' group total equal the received Imponibile.
