@@ -79,13 +79,14 @@ Namespace Servizi
                             ' content models are ambiguous still compile instead of failing.
                             readerSettings.Schemas.CompilationSettings.EnableUpaCheck = False
                             AddHandler readerSettings.ValidationEventHandler, handler
-                            Dim schemaReader As XmlReader = XmlReader.Create(xmlFilePath, readerSettings)
-                            ' Reading to the end drives the validation. Schema problems arrive
-                            ' through the handler instead of being thrown, but malformed XML is
-                            ' still thrown.
-                            While (schemaReader.Read())
-                            End While
-                            schemaReader.Close()
+                            Using schemaReader As XmlReader = XmlReader.Create(xmlFilePath, readerSettings)
+                                ' Reading to the end drives the validation. Schema problems arrive
+                                ' through the handler instead of being thrown, but malformed XML is
+                                ' still thrown.
+                                While (schemaReader.Read())
+                                End While
+                                schemaReader.Close()
+                            End Using
                         End Using
                     End Using
 
