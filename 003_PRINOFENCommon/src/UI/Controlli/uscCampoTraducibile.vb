@@ -97,9 +97,11 @@ Public Class uscCampoTraducibile
         End Get
         Set(ByVal value As CampoTraducibile)
             _Campo = value
-            ' A Nothing value is stored, but the binding source keeps its previous object.
+            ' A Nothing value is stored and the binding source falls back to the bare type.
             If _Campo IsNot Nothing Then
                 Me.bdsCampoTraducibile.DataSource = _Campo
+            Else
+                Me.bdsCampoTraducibile.DataSource = GetType(CampoTraducibile)
             End If
         End Set
     End Property
@@ -121,11 +123,12 @@ Public Class uscCampoTraducibile
     Private Sub txtCampo_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles txtCampo.ButtonClick
         ' The dialog receives the field and the service as they are. Neither is checked, so
         ' Inizializza and Campo should be set before the button is used.
-        Dim _Elenco As New frmTraduzioniCampo(Me.Campo, _SrvLingua)
-        ' Bound data is told of the change only when the dialog is confirmed.
-        If _Elenco.ShowDialog() = DialogResult.OK Then
-            NotifyByName("Campo")
-        End If
+        Using _Elenco As New frmTraduzioniCampo(Me.Campo, _SrvLingua)
+            ' Bound data is told of the change only when the dialog is confirmed.
+            If _Elenco.ShowDialog() = DialogResult.OK Then
+                NotifyByName("Campo")
+            End If
+        End Using
     End Sub
 
 #Region "Notifica delle modifiche per il binding"
