@@ -40,10 +40,11 @@ Friend Class frmEliminaUnbound
     Private Sub SimpleButton1_Click(sender As Object, e As EventArgs) Handles SimpleButton1.Click
         ' Only Yes and No are offered, so anything other than No confirms.
         If MessageBox.Show("Si è sicuri di voler eliminare le colonne selezionate?", "Conferma eliminazione", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.No Then
-            ' Copy of the columns, so removing from _vista.Columns does not disturb this lookup.
+            ' Copy of the non-bound columns, so removing from _vista.Columns does not disturb this
+            ' lookup.
             Dim listaColonneNoUnbound As New List(Of DevExpress.XtraGrid.Columns.GridColumn)
             For Each colonna As DevExpress.XtraGrid.Columns.GridColumn In _vista.Columns
-                listaColonneNoUnbound.Add(colonna)
+                If colonna.UnboundType <> DevExpress.Data.UnboundColumnType.Bound Then listaColonneNoUnbound.Add(colonna)
             Next
             Dim str As String = ""
             For Each itemChecked In Me.clbColonneUnbound.CheckedItems
