@@ -32,8 +32,8 @@ Namespace UI.Note
             DirectCast(control.Options, DevExpress.XtraRichEdit.RichEditControlOptionsBase).DocumentCapabilities.Numbering.MultiLevel = DevExpress.XtraRichEdit.DocumentCapability.Disabled
             ' This stops Ctrl+5 from triggering the control's built-in shortcut. The top-row 5 and
             ' the keypad 5 are distinct key codes, so both have to be removed.
-            control.RemoveShortcutKey(Keys.Control, Keys.D5)
-            control.RemoveShortcutKey(Keys.Control, Keys.NumPad5)
+            control.RemoveShortcutKey(Keys.D5, Keys.Control)
+            control.RemoveShortcutKey(Keys.NumPad5, Keys.Control)
         End Sub
     End Class
 End Namespace
