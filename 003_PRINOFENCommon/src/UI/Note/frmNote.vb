@@ -502,6 +502,7 @@ Public Class frmNote(Of TOggetto As Structure, TCategoria As Structure)
       MostraWarningPerModelloNontradotto(frmModelli.NotaSelezionata.Testo)
       InserisciTestoNota(frmModelli.NotaSelezionata.Testo)
     End If
+    frmModelli.Dispose()
 
   End Sub
 
@@ -525,8 +526,9 @@ Public Class frmNote(Of TOggetto As Structure, TCategoria As Structure)
       If Me.gvNote.ActiveEditor IsNot Nothing Then
 
         With TryCast(Me.gvNote.ActiveEditor, DevExpress.XtraEditors.MemoEdit)
-          .Text = .Text.Substring(0, PosizioneCursore.Value) & testo.ValoreStandard & .Text.Substring(PosizioneCursore.Value)
-          .SelectionStart = PosizioneCursore.Value + testo.ValoreStandard.Length
+          Dim pos As Integer = Math.Min(PosizioneCursore.Value, .Text.Length)
+          .Text = .Text.Substring(0, pos) & testo.ValoreStandard & .Text.Substring(pos)
+          .SelectionStart = pos + testo.ValoreStandard.Length
         End With
 
       End If
@@ -656,6 +658,7 @@ Public Class frmNote(Of TOggetto As Structure, TCategoria As Structure)
         Dim notaD As Core.Note.NotaDettaglio = gvNote.GetFocusedRow()
         Dim frmTrad As New frmTraduzioniCampo(notaD.Testo, Me._SrvLingua)
         frmTrad.ShowDialog()
+        frmTrad.Dispose()
 
       Else
         DevExpress.XtraEditors.XtraMessageBox.Show("Necessario validare l'inserimento della riga prima di inserire le traduzioni", "Riga non validata", MessageBoxButtons.OK, MessageBoxIcon.Information)
