@@ -153,7 +153,7 @@ Public Class DXAutorizzazioniGridHelper
             ' Detail views are included here but have no record in lAut, so all their columns
             ' become read-only.
             For Each gv As GridView In (From g As DevExpress.XtraGrid.Views.Base.BaseView In grd.ViewCollection Where TypeOf g Is GridView)
-                If gv.Tag Is Nothing Then Return
+                If gv.Tag Is Nothing Then Continue For
 
                 aut = lAut.Where(Function(A) A.IdGriglia = grd.Tag.ToString And A.IdVista = gv.Tag.ToString).FirstOrDefault
                 ' A record that exists but is inactive is applied only when the service flag is
@@ -191,7 +191,7 @@ Public Class DXAutorizzazioniGridHelper
                     col.Visible = False
                     col.OptionsColumn.ShowInCustomizationForm = False
 
-                Else
+                ElseIf Not AutCol.VisibileBloccato Then
                     col.OptionsColumn.ShowInCustomizationForm = True
                 End If
 
@@ -213,9 +213,9 @@ Public Class DXAutorizzazioniGridHelper
         GetGriglie(frm, Griglie)
 
         For Each grd As GridControl In Griglie
-            If grd.Tag Is Nothing Then Return
+            If grd.Tag Is Nothing Then Continue For
             For Each gv As GridView In (From g As DevExpress.XtraGrid.Views.Base.BaseView In grd.ViewCollection Where TypeOf g Is GridView)
-                If gv.Tag Is Nothing Then Return
+                If gv.Tag Is Nothing Then Continue For
                 For Each col As GridColumn In gv.Columns
                     ' The Tag is reset each time, replacing whatever it held. A column counts as
                     ' read-only when any column-level or view-level edit flag forbids editing.
