@@ -140,9 +140,9 @@ Public Class DXLayoutHelperFS
         Dim vie As ViewRepositoryCollection = griglia.ViewCollection
 
         ' The loop bound is the number of views that are neither being edited nor detail views.
-        ' Views are still taken by position from the start of ViewCollection.
+        ' Views are taken by position from those same eligible views.
         For j = 0 To vie.Where(Function(v) v.IsEditing = False And v.IsDetailView = False).Count - 1
-            Dim view As BaseView = griglia.ViewCollection(j)
+            Dim view As BaseView = vie.Where(Function(v) v.IsEditing = False And v.IsDetailView = False).ElementAt(j)
 
             Try
                 Dim gridLayoutFileName As String = GetNomeFileLayout(frm, griglia, view, layoutOriginale)
@@ -174,8 +174,8 @@ Public Class DXLayoutHelperFS
         GetChart(frm, charts)
         GetPivot(frm, pivots)
 
-        ' The folder is created only when a pivot exists.
-        If pivots.Any AndAlso Not Directory.Exists(cartella) Then
+        ' The folder is created only when a pivot or a chart exists.
+        If (pivots.Any OrElse charts.Any) AndAlso Not Directory.Exists(cartella) Then
             Directory.CreateDirectory(cartella)
         End If
 
@@ -229,7 +229,7 @@ Public Class DXLayoutHelperFS
         Dim opt As OptionsLayoutGrid = GetGridOptionLayout(salvaLayoutOriginale)
 
         For Each griglia As GridControl In griglie
-            SalvaLayoutGriglia(frm, griglia, opt, True, True)
+            SalvaLayoutGriglia(frm, griglia, opt, salvaLayoutOriginale, True)
         Next
     End Sub
 
