@@ -340,11 +340,11 @@ namespace DevExpress.XtraPrinting
 
 namespace DevExpress.XtraPrinting.Localization
 {
-    public enum PreviewStringId { RibbonFormText_PreviewStatusBarPageXofYFormat }
+    public enum PreviewStringId { PageInfo_PageNumberOfTotal }
     public class PreviewLocalizer
     {
         public static PreviewLocalizer Active { get; set; } = new PreviewLocalizer();
-        public virtual string GetLocalizedString(PreviewStringId id) => id == PreviewStringId.RibbonFormText_PreviewStatusBarPageXofYFormat ? "Page {0} of {1}" : id.ToString();
+        public virtual string GetLocalizedString(PreviewStringId id) => id == PreviewStringId.PageInfo_PageNumberOfTotal ? "[Page # of Pages #]" : id.ToString();
     }
 }
 

@@ -487,8 +487,8 @@ Namespace UI.Utils
 
             If FooterStr1 Is Nothing Then FooterStr1 = String.Empty
             If FooterStr2 Is Nothing Then FooterStr2 = String.Empty
-            ' The right footer defaults to the preview's localized page-number format string.
-            If FooterStr3 Is Nothing Then FooterStr3 = PreviewLocalizer.Active.GetLocalizedString(PreviewStringId.RibbonFormText_PreviewStatusBarPageXofYFormat)
+            ' The right footer defaults to the preview's localized page-number-of-total tag.
+            If FooterStr3 Is Nothing Then FooterStr3 = PreviewLocalizer.Active.GetLocalizedString(PreviewStringId.PageInfo_PageNumberOfTotal)
 
             ' Each call builds its own PrintingSystem, so previews never share a document.
             Dim pic As PrintableComponentLink = New PrintableComponentLink(New PrintingSystem)
@@ -515,6 +515,9 @@ Namespace UI.Utils
             pp.PrintingSystem = pic.PrintingSystem
             ' The preview is modal and blocks the caller until it is closed.
             pp.ShowDialog()
+            pp.Dispose()
+            pic.PrintingSystem.Dispose()
+            pic.Dispose()
 
         End Sub
     End Class
