@@ -415,9 +415,7 @@ Partial Public Class FormLocalizationHelper
                 For Each band As GridBand In bgv.Bands
                     LocalizzaBand(band, dizionario, culture)
                 Next
-            End If
-
-            If TypeOf (gv) Is AdvBandedGridView Then
+            ElseIf TypeOf (gv) Is AdvBandedGridView Then
                 Dim abgv = CType(gv, AdvBandedGridView)
                 For Each band As GridBand In abgv.Bands
                     band.Caption = dizionario.GetTraduzione(band.Caption, culture)
