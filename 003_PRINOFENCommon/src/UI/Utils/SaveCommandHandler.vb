@@ -49,8 +49,10 @@ Public Class SaveCommandHandler
             sf.FileName = _prefisso & fileName
         End If
 
-        If sf.ShowDialog() <> DialogResult.OK Then Return
+        Dim result = sf.ShowDialog()
         Dim ws = sf.FileName
+        sf.Dispose()
+        If result <> DialogResult.OK Then Return
 
         ' The folder part keeps its trailing backslash ("C:\Rep\RPT_A.repx" gives "C:\Rep\"). It
         ' is compared as a plain string, so _PathReport only matches when written the same way,
