@@ -45,9 +45,9 @@ Public Class XtraReportEndUserDesignerHelper
         End Sub
 
         Public Function CanHandleCommand(command As ReportCommand, ByRef useNextHandler As Boolean) As Boolean Implements ICommandHandler.CanHandleCommand
-            ' Only SaveFileAs and SaveAll are taken here. For every other command useNextHandler
-            ' is True and False is returned, so the designer's next handler runs.
-            useNextHandler = command <> ReportCommand.SaveFileAs AndAlso command <> ReportCommand.SaveAll
+            ' Only SaveFile, SaveFileAs and SaveAll are taken here. For every other command
+            ' useNextHandler is True and False is returned, so the designer's next handler runs.
+            useNextHandler = command <> ReportCommand.SaveFile AndAlso command <> ReportCommand.SaveFileAs AndAlso command <> ReportCommand.SaveAll
             Return Not useNextHandler
         End Function
 
