@@ -148,6 +148,7 @@ Partial Public Class CatchAutorBpCfl
             ' stays visible.
             If IndexBpCol = -1 Then
                 Mtx.Clear()
+                HideWait()
                 StatusBarMsg("Impossibile applicare le restrizioni sui BP: colonna '" & UID_BpCol & "' non trovata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
                 Exit Sub
             End If
@@ -189,7 +190,7 @@ Partial Public Class CatchAutorBpCfl
     End Sub
 
     Private Sub FormattalblWait()
-        If lblWaitItem Is Nothing AndAlso Form.Selected Then Exit Sub
+        If lblWaitItem Is Nothing Then Exit Sub
         With lblWaitItem
             .Height = 20
             .Width = 260
