@@ -63,6 +63,7 @@ Partial Public Class CatchAutorBpDataLoad
                 End Select
             End If
         Catch ex As Exception
+            If RingParams.AutorizzazioniBp.Abilitate AndAlso CurrentUser.RestrizioniBpAttive Then BubbleEvent = False
             StatusBarMsg("Errore durante controllo autorizzazioni Bp.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
             ServiziLog.LogException(ex)
             sboApp.MessageBox(ex.Message)
@@ -191,10 +192,13 @@ Partial Public Class CatchAutorBpDataLoad
 
             Case CInt(SAPbobsCOM.BoObjectTypes.oBankPages).ToString
                 Dim BankAccObj As SAPbobsCOM.BankPages = Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oBankPages)
-                If BankAccObj.GetByKey(GetKeyFromXml(objectKey, ""), GetKeyFromXml(objectKey, "")) Then
-                    BpCardCodeList.Add(BankAccObj.CardCode)
-                End If
-                ReleaseCom(BankAccObj)
+                Try
+                    If BankAccObj.GetByKey(GetKeyFromXml(objectKey, ""), GetKeyFromXml(objectKey, "")) Then
+                        BpCardCodeList.Add(BankAccObj.CardCode)
+                    End If
+                Finally
+                    ReleaseCom(BankAccObj)
+                End Try
                 Return BpCardCodeList
 
             Case CInt(SAPbobsCOM.BoObjectTypes.oStockTransfer).ToString
