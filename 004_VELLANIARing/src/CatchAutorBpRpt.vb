@@ -88,10 +88,13 @@ Partial Public Class CatchAutorBpRpt
                     Case BoEventTypes.et_FORM_ACTIVATE
                         If Not pVal.BeforeAction AndAlso DaElaborare Then
                             ShowWait()
-                            ReadMatrixSerializeMode(UID_Form)
-                            HideWait()
-                            DaElaborare = False
-                            _Working = False
+                            Try
+                                ReadMatrixSerializeMode(UID_Form)
+                                HideWait()
+                            Finally
+                                DaElaborare = False
+                                _Working = False
+                            End Try
 
                         End If
                     Case Else
