@@ -84,11 +84,14 @@ Partial Public Class CatchAutorUtenteRaggrPianoConti
                             Working = True
                         Case BoEventTypes.et_FORM_ACTIVATE
                             If DaElaborare Then
-                                ShowWait()
-                                ApplicaRestrizioni()
-                                HideWait()
-                                DaElaborare = False
-                                Working = False
+                                Try
+                                    ShowWait()
+                                    ApplicaRestrizioni()
+                                    HideWait()
+                                Finally
+                                    DaElaborare = False
+                                    Working = False
+                                End Try
                             End If
                         Case Else
 
