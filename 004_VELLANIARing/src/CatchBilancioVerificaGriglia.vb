@@ -208,7 +208,7 @@ Partial Public Class CatchBilancioVerificaGriglia
                 codiceBP = riga.Columns(UID_ColCodiceContoCodiceBP).Value
                 nazioneBP = ""
                 ' If the BP is not found, its country column stays empty.
-                If companyBP.GetByKey(codiceBP) Then
+                If companyBP.GetByKey(codiceBP) AndAlso Not String.IsNullOrEmpty(companyBP.Country) Then
                     'Prova a vedere se già nella lista
                     If Not dicNazioni.TryGetValue(companyBP.Country, nazioneBP) Then
                         nazParams.Code = companyBP.Country
