@@ -207,7 +207,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaParametri
 
     ''' <summary>
     ''' Counts open forms of type "1520000000". More than one shows a message and returns False.
-    ''' With none, it still returns True and frmGriglia stays Nothing.
+    ''' With none, it returns False and frmGriglia stays Nothing.
     ''' </summary>
     Private Function ControllaFormGriglia(ByRef frmGriglia As SAPbouiCOM.Form) As Boolean
         Dim cont As Integer
@@ -228,7 +228,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaParametri
 
         Next
 
-        ControllaFormGriglia = True
+        ControllaFormGriglia = (cont = 1)
 
     End Function
 
@@ -528,8 +528,9 @@ Partial Public Class CatchComunicazioneOperazioniIvaParametri
 
                 ' For quadro "SE" the amounts come from the document's system-currency totals,
                 ' truncated toward zero: DocTotalSys 1220.75 and VatSumSys 220.40 give Imponibile
-                ' 1000 and IVA 220. Every other quadro parses the grid's base and VAT cells.
-                If Qd = "SE" Then
+                ' 1000 and IVA 220. Every other row, journal entries included, parses the grid's
+                ' base and VAT cells.
+                If Qd = "SE" AndAlso doc IsNot Nothing Then
 
                     Imponibile = Math.Truncate(CDec(doc.DocTotalSys) - CDec(doc.VatSumSys))
                     IVA = Math.Truncate(doc.VatSumSys)
@@ -544,7 +545,10 @@ Partial Public Class CatchComunicazioneOperazioniIvaParametri
 
                 ' A row with both amounts zero is dropped, and it is also not counted in n, so the
                 ' progress count covers only the rows that reach the end of the loop.
-                If (Imponibile = 0 And IVA = 0) Then Continue For
+                If (Imponibile = 0 And IVA = 0) Then
+                    ComUtils.Release(doc)
+                    Continue For
+                End If
 
                 'per ogni documento forzato
                 d.QD = Qd
