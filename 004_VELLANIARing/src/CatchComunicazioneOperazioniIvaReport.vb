@@ -275,14 +275,12 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
                         CType(Mtx.Columns.Item(UID_ColComprendi).Cells.Item(row).Specific, SAPbouiCOM.CheckBox).Checked = False
                     End If
                 End If
+                AppFX.Utils.ComUtils.Release(oDoc)
 
             End If
             row += 1
 
             ProgBar.Value += 1
-
-            ' Every 100th row releases the COM object currently held in oDoc.
-            If (row Mod 100 = 0) Then AppFX.Utils.ComUtils.Release(oDoc)
 
             If (row Mod 50 = 0) Then
                 ' Shown every 50 rows, e.g. "150/420".
@@ -398,7 +396,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
                     'Si
                     Manage_MemorizzaFlagEscludibile_Click()
 
-                    Return True
+                    Return Not RigheModificate.Any
                 Case 2
                     'No
                     Return True
@@ -473,7 +471,8 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
                 CodiceCliente = RigaMatrice.Columns.Item(indiceColonnaCodiceCliente).Value
                 NomeCliente = RigaMatrice.Columns.Item(indiceColonnaNomeCliente).Value
             End If
-            If RigaMatrice.Columns.Item(indiceColonnaComprendi).Value = "Y" Then
+            If RigaMatrice.Columns.Item(indiceColonnaComprendi).Value = "Y" AndAlso
+                    Not RigaMatrice.Columns.Item(indiceColonnaObjType).Value = "" Then
                 Dim doc As New BO.Documento
                 doc.CardCode = CodiceCliente
                 doc.CardName = NomeCliente
@@ -495,14 +494,10 @@ Partial Public Class CatchComunicazioneOperazioniIvaReport
     End Sub
     Private Sub ClienteControllatoHandler(progress As Integer, conteggioClienti As Integer)
 
-        ' A Static local in an instance method lives as long as this object. Only the first
-        ' callback after the form opens sets Maximum, and later runs keep the bar created with
-        ' Mtx.RowCount.
-        Static bFirst As Boolean = True
-
-        If bFirst Then
+        ' Every run creates a new bar with Mtx.RowCount, so Maximum is set to the client count
+        ' whenever it differs.
+        If ProgBar.Maximum <> conteggioClienti Then
             ProgBar.Maximum = conteggioClienti
-            bFirst = False
         End If
         ProgBar.Value = progress
 
