@@ -23,8 +23,11 @@ Partial Public Class CatchConaiDocs
             FormUniqueID = formUID
             Form = AddOn.sboApp.Forms.Item(FormUniqueID)
             Form.Freeze(True)
-            SetForm()
-            Form.Freeze(False)
+            Try
+                SetForm()
+            Finally
+                Form.Freeze(False)
+            End Try
         Catch ex As Exception
             Common.Servizi.ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString(), 1, "Ok", "", "")
