@@ -178,6 +178,8 @@ Partial Public Class CatchDiffCambiDettaglio
             Global.PRINOFEN.Common.AppFX.Utils.ComUtils.Release(doc)
         Next
 
+        Global.PRINOFEN.Common.AppFX.Utils.ComUtils.Release(jrn)
+
         ' GetTempFileName creates an empty .tmp file. Its base name is reused in the same folder,
         ' e.g. tmpA1B2.tmp becomes DifferenzeCambi_tmpA1B2.csv.
         Dim temp As String = IO.Path.GetTempFileName
