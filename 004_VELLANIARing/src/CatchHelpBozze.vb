@@ -50,6 +50,7 @@ Partial Public NotInheritable Class CatchHelpBozze
             SetForm()
             Form.Freeze(False)
         Catch ex As Exception
+            If Form IsNot Nothing Then Form.Freeze(False)
             ServiziLog.LogException(ex)
             AddOn.sboApp.MessageBox("Errore durante il caricamento." & ex.ToString)
         End Try
@@ -140,13 +141,13 @@ Partial Public NotInheritable Class CatchHelpBozze
 
     Private Sub SBO_Application_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean)
         ' Static, so it keeps the last validated card code between events. A repeat validation
-        ' with the same code skips the query.
+        ' with the same code skips the query while the count is shown.
         Static oldValue As String = ""
         ' Only after-action events for this instance's form are handled.
         If pVal.FormUID <> FormUniqueID OrElse pVal.BeforeAction Then Exit Sub
         ' Outside Add mode the draft items are hidden on every event, so the count only appears
         ' while adding a document.
-        If Form.Mode <> SAPbouiCOM.BoFormMode.fm_ADD_MODE Then
+        If pVal.EventType <> SAPbouiCOM.BoEventTypes.et_FORM_UNLOAD AndAlso Form.Mode <> SAPbouiCOM.BoFormMode.fm_ADD_MODE Then
             ShowBozzeItems(False)
         End If
         Select Case pVal.EventType
@@ -155,7 +156,7 @@ Partial Public NotInheritable Class CatchHelpBozze
                     Dim numBozze As Integer
                     ' Validating either the code or the name field triggers this, but the count is
                     ' always queried by card code.
-                    If oldValue <> txtCardCode.Value Then
+                    If oldValue <> txtCardCode.Value OrElse Not txtBozzeItem.Visible Then
                         numBozze = DraftsDM.GetNumFattureAcquisto(txtCardCode.Value, BO.EnumTipoBozza.FatturaAcquisto)
                         If numBozze > 0 Then
                             SetUdsValue(Form, UID_txtBozze, numBozze.ToString)
