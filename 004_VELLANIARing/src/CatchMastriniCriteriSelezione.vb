@@ -75,8 +75,11 @@ Partial Public Class CatchMastriniCriteriSelezione
 
 			' Freezing stops the form from redrawing while every control is looked up.
 			Form.Freeze(True)
-			SetForm()
-			Form.Freeze(False)
+			Try
+				SetForm()
+			Finally
+				Form.Freeze(False)
+			End Try
 
 		Catch ex As Exception
 			Common.Servizi.ServiziLog.LogException(ex)
