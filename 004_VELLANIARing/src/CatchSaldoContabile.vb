@@ -28,10 +28,11 @@ Partial Public Class CatchSaldoContabile
 
             Me.Form = AddOn.sboApp.Forms.Item(Me.FormUniqueID)
             Me.Form.Freeze(True)
-
-            SetForm()
-
-            Me.Form.Freeze(False)
+            Try
+                SetForm()
+            Finally
+                Me.Form.Freeze(False)
+            End Try
         Catch ex As Exception
             Common.Servizi.ServiziLog.LogException(ex)
             sboApp.MessageBox("Errore durante il caricamento." & ex.ToString)
