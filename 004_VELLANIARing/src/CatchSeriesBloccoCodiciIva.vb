@@ -36,6 +36,7 @@ Partial Public Class CatchSeriesBloccoCodiciIva
       SetClass()
       Form.Freeze(False)
     Catch ex As Exception
+      If Form IsNot Nothing Then Form.Freeze(False)
       ServiziLog.LogException(ex)
       sboApp.MessageBox("Errore durante il caricamento." & ex.ToString())
     End Try
