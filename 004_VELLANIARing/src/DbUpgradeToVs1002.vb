@@ -24,6 +24,7 @@ Friend Class DbUpgradeToVs1002
 		' A name "Ring" gives "BRABENEX_RING".
 		parentId = String.Format("{0}_{1}", "BRABENEX", AddonInfo.Name.ToUpper)
 
+		Try
 		With prm
 			.PermissionID = parentId
 			.Name = "Ring"
@@ -55,7 +56,9 @@ Friend Class DbUpgradeToVs1002
 
 		End With
 
-		ComUtils.Release(prm)
+		Finally
+			ComUtils.Release(prm)
+		End Try
 
 	End Sub
 
