@@ -17,6 +17,7 @@ Friend Class DbUpgradeToVs1005
 		' Built from AddonInfo.Name: a name "Ring" gives "BRABENEX_RING_ACQUIST".
 		Dim parentId As String = String.Format("{0}_{1}_{2}", "BRABENEX", AddonInfo.Name.ToUpper, "ACQUIST")
 
+		Try
 		With prm
 			.PermissionID = parentId
 			.Name = "Acquisti"
@@ -38,7 +39,9 @@ Friend Class DbUpgradeToVs1005
 
 		End With
 
-		ComUtils.Release(prm)
+		Finally
+			ComUtils.Release(prm)
+		End Try
 
 	End Sub
 
