@@ -199,6 +199,8 @@ Friend Class DbUpgradeToVs1007
 
         prm = CType(Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserPermissionTree), SAPbobsCOM.UserPermissionTree)
 
+        Try
+
         With prm
             .PermissionID = UID_MY_AUTOR_PARAM_BP_UTENTE
             .Name = "Parametriz. autorizzazioni Bp per utente"
@@ -211,7 +213,9 @@ Friend Class DbUpgradeToVs1007
 
         End With
 
-        ComUtils.Release(prm)
+        Finally
+            ComUtils.Release(prm)
+        End Try
 
     End Sub
 
