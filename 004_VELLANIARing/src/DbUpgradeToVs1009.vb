@@ -77,6 +77,7 @@ Friend Class DbUpgradeToVs1009
 
         prm = CType(Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserPermissionTree), SAPbobsCOM.UserPermissionTree)
 
+        Try
         With prm
             .PermissionID = UID_MY_AUTOR_CONTABILITA
             .Name = "Contabilità"
@@ -97,7 +98,9 @@ Friend Class DbUpgradeToVs1009
 
         End With
 
-        ComUtils.Release(prm)
+        Finally
+            ComUtils.Release(prm)
+        End Try
 
     End Sub
 
