@@ -79,6 +79,7 @@ Friend Class DbUpgradeToVs1010
 
         prm = CType(Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserPermissionTree), SAPbobsCOM.UserPermissionTree)
 
+        Try
         With prm
             .PermissionID = UID_MY_AUTOR_TABELLE
             .Name = "Tabelle"
@@ -108,7 +109,9 @@ Friend Class DbUpgradeToVs1010
 
         End With
 
-        ComUtils.Release(prm)
+        Finally
+            ComUtils.Release(prm)
+        End Try
 
     End Sub
 
