@@ -39,10 +39,12 @@ Public Class DbUpgradeToVs1013
 
         ' Add returns nonzero on failure. This call bypasses DbUtil, so the repair-mode flags do
         ' not apply: any failure throws and rolls back the step.
-        If oUPT.Add() <> 0 Then
-            Throw New ApplicationException(mdlMain.Company.GetLastErrorCode & " " & mdlMain.Company.GetLastErrorDescription)
-        End If
-
-        Global.PRINOFEN.Common.AppFX.Utils.ComUtils.Release(oUPT)
+        Try
+            If oUPT.Add() <> 0 Then
+                Throw New ApplicationException(mdlMain.Company.GetLastErrorCode & " " & mdlMain.Company.GetLastErrorDescription)
+            End If
+        Finally
+            Global.PRINOFEN.Common.AppFX.Utils.ComUtils.Release(oUPT)
+        End Try
     End Sub
 End Class
