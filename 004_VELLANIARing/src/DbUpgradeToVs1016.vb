@@ -61,6 +61,8 @@ Class DbUpgradeToVs1016
             If ret <> 0 Then
                 Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
             End If
+        Else
+            AppFX.Utils.ComUtils.Release(uDef)
         End If
 
     End Sub
