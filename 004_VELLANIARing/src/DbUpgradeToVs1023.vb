@@ -31,6 +31,7 @@ Class DbUpgradeToVs1023
         oUserTree.ParentID = "BRABENEX_RING"
 
         If oUserTree.Add <> 0 Then
+            AppFX.Utils.ComUtils.Release(oUserTree)
             Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
         End If
 
@@ -42,6 +43,7 @@ Class DbUpgradeToVs1023
         oUserTree.ParentID = UID
 
         If oUserTree.Add <> 0 Then
+            AppFX.Utils.ComUtils.Release(oUserTree)
             Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
         End If
 
