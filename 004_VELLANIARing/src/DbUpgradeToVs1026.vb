@@ -17,9 +17,9 @@ Friend Class DbUpgradeToVs1026
 	Private Shared Sub CreaRing_AlertPlafondSP()
 
 		If Context.IsHana Then
-			B1Helper.ExecuteQuery(My.Resources.BRABENEX_SP_Ring_AlertPlafond_Vs1026_HANA)
+			ComUtils.Release(B1Helper.ExecuteQuery(My.Resources.BRABENEX_SP_Ring_AlertPlafond_Vs1026_HANA))
 		Else
-			B1Helper.ExecuteQuery(My.Resources.BRABENEX_SP_Ring_AlertPlafond_Vs1026)
+			ComUtils.Release(B1Helper.ExecuteQuery(My.Resources.BRABENEX_SP_Ring_AlertPlafond_Vs1026))
 		End If
 
 	End Sub
