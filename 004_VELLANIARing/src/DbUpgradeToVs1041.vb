@@ -64,6 +64,8 @@ Friend Class DbUpgradeToVs1041
 			If retValue <> 0 Then
 				Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
 			End If
+		Else
+			ComUtils.Release(oUserObjectsMD)
 		End If
 
 
