@@ -61,25 +61,25 @@ Friend Class DbUpgradeToVs1043
 			Dim oFC As SAPbobsCOM.UserObjectMD_FindColumns = oUserObjectsMD.FindColumns
 
 			'Data riscatto
-			oFC.ColumnAlias = "U_DataRiscatto" : oFC.Add()
+			oFC.Add() : oFC.ColumnAlias = "U_DataRiscatto"
 
 			'Valore riscatto
-			oFC.ColumnAlias = "U_ValoreRiscatto" : oFC.Add()
+			oFC.Add() : oFC.ColumnAlias = "U_ValoreRiscatto"
 
 			'Giorno di addebito in banca
-			oFC.ColumnAlias = "U_GiornoAddebito" : oFC.Add()
+			oFC.Add() : oFC.ColumnAlias = "U_GiornoAddebito"
 
 			'Assicurazione compresa
-			oFC.ColumnAlias = "U_AssicurazComp" : oFC.Add()
+			oFC.Add() : oFC.ColumnAlias = "U_AssicurazComp"
 
 			'Descrizione assicurazione
-			oFC.ColumnAlias = "U_AssicurazDes" : oFC.Add()
+			oFC.Add() : oFC.ColumnAlias = "U_AssicurazDes"
 
 			'Numero libro cespiti
-			oFC.ColumnAlias = "U_NumLibroCes" : oFC.Add()
+			oFC.Add() : oFC.ColumnAlias = "U_NumLibroCes"
 
 			'Numero libro cespiti officina
-			oFC.ColumnAlias = "U_NumLibroCesOff" : oFC.Add()
+			oFC.Add() : oFC.ColumnAlias = "U_NumLibroCesOff"
 
 			' Turns on change logging for contracts into the ABRABENEX_CONTRLEASI table.
 			oUDO.CanLog = SAPbobsCOM.BoYesNoEnum.tYES
@@ -93,6 +93,8 @@ Friend Class DbUpgradeToVs1043
 			If retValue <> 0 Then
 				Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
 			End If
+		Else
+			ComUtils.Release(oUserObjectsMD)
 		End If
 
 
