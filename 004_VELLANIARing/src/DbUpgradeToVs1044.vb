@@ -26,10 +26,12 @@ Friend Class DbUpgradeToVs1044
     If oUserObjMD.GetByKey("BRABENEX_ContrLeasin") Then
       With oUserObjMD
         With oUserObjMD.FindColumns
+          .Add()
+          .SetCurrentLine(.Count - 1)
           .ColumnAlias = "U_AliqAmmortam"
           .Add()
+          .SetCurrentLine(.Count - 1)
           .ColumnAlias = "U_AliqAmmort1A"
-          .Add()
         End With
 
         .CanLog = SAPbobsCOM.BoYesNoEnum.tYES
@@ -46,6 +48,8 @@ Friend Class DbUpgradeToVs1044
       If lRetCode <> 0 Then
         Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
       End If
+    Else
+      ComUtils.Release(oUserObjMD)
     End If
   End Sub
 End Class
