@@ -34,6 +34,7 @@ Friend Class DbUpgradeToVs1055
 
   Private Shared Sub CreaAutorizzazioniSupplementari()
     Dim oUserPermTree As SAPbobsCOM.UserPermissionTree
+    Dim lRetCode As Integer
 
     ' The parent node is added first, because both child nodes name it as ParentID.
     oUserPermTree = Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserPermissionTree)
@@ -41,9 +42,10 @@ Friend Class DbUpgradeToVs1055
     oUserPermTree.Name = "Banche e pagamenti"
     oUserPermTree.Options = SAPbobsCOM.BoUPTOptions.bou_FullNone
     oUserPermTree.ParentID = "BRABENEX_RING"
-    ' Add returns 0 on success. Any nonzero code converts to True and throws.
-    If oUserPermTree.Add Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
+    ' Add returns 0 on success. Any nonzero code throws.
+    lRetCode = oUserPermTree.Add
     ComUtils.Release(oUserPermTree)
+    If lRetCode <> 0 Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
 
     oUserPermTree = Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserPermissionTree)
     oUserPermTree.PermissionID = UID_MY_AUTOR_PAGAMENTI_MASSIVI_USCITA
@@ -51,8 +53,9 @@ Friend Class DbUpgradeToVs1055
     oUserPermTree.Options = SAPbobsCOM.BoUPTOptions.bou_FullNone
     oUserPermTree.ParentID = UID_MY_AUTOR_BANCHE_PAGAMENTI
     oUserPermTree.UserPermissionForms.FormType = FORM_TYPE_PAGAMENTI_MASSIVI_USCITA
-    If oUserPermTree.Add Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
+    lRetCode = oUserPermTree.Add
     ComUtils.Release(oUserPermTree)
+    If lRetCode <> 0 Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
 
     oUserPermTree = Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserPermissionTree)
     oUserPermTree.PermissionID = UID_MY_AUTOR_PAGAMENTI_MASSIVI_USCITA_REGISTRAZIONE
@@ -61,7 +64,8 @@ Friend Class DbUpgradeToVs1055
     ' This is a sibling of the outgoing payments node under the banks node, and it is bound to no
     ' form.
     oUserPermTree.ParentID = UID_MY_AUTOR_BANCHE_PAGAMENTI
-    If oUserPermTree.Add Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
+    lRetCode = oUserPermTree.Add
     ComUtils.Release(oUserPermTree)
+    If lRetCode <> 0 Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
   End Sub
 End Class
