@@ -203,36 +203,45 @@ Public Class ServiziArchiviazione
 
         infoDoc = mdlMain.Company.GetBusinessObject(CType(objType, SAPbobsCOM.BoObjectTypes))
 
-        If infoDoc.GetByKey(docEntry) Then
-            ' The text stamped on each attachment is the document number, date and customer code.
-            ' Service documents add the first line's account.
-            strInfoDoc = "Protocollo n°: " & infoDoc.DocNum.ToString & " - Registrato il: " & infoDoc.DocDate.ToString("dd.MM.yyyy") & " - Codice BP: " & infoDoc.CardCode
+        Try
+            If infoDoc.GetByKey(docEntry) Then
+                ' The text stamped on each attachment is the document number, date and customer code.
+                ' Service documents add the first line's account.
+                strInfoDoc = "Protocollo n°: " & infoDoc.DocNum.ToString & " - Registrato il: " & infoDoc.DocDate.ToString("dd.MM.yyyy") & " - Codice BP: " & infoDoc.CardCode
 
-            If infoDoc.DocType = SAPbobsCOM.BoDocumentTypes.dDocument_Service Then
-                infoDoc.Lines.SetCurrentLine(0)
-                strInfoDoc = strInfoDoc & " - Conto: " & infoDoc.Lines.AccountCode
+                If infoDoc.DocType = SAPbobsCOM.BoDocumentTypes.dDocument_Service Then
+                    infoDoc.Lines.SetCurrentLine(0)
+                    strInfoDoc = strInfoDoc & " - Conto: " & infoDoc.Lines.AccountCode
+                End If
+
+                allegati = ArchiviazioneDM.CaricaAllegati(objType, docEntry)
+
+                For Each allegato As BO.DocArcAllegato In allegati
+
+                    If IO.Path.GetExtension(allegato.NomeCompletoFile).ToUpper <> ".PDF" Then Continue For
+
+                    ' Each attachment is edited on a temporary copy. The copy is written back only
+                    ' after both PDF steps return, so an exception leaves the archived file unchanged.
+                    sourcePdfFile = IO.Path.GetTempFileName
+                    IO.File.Delete(sourcePdfFile)
+                    sourcePdfFile = IO.Path.ChangeExtension(sourcePdfFile, "pdf")
+
+                    Try
+                        IO.File.Copy(allegato.NomeCompletoFile, sourcePdfFile, True)
+
+                        IBCommon.PDF.PdfLib.Ridimensiona(sourcePdfFile, 0.97D)
+                        IBCommon.PDF.PdfLib.InserisciTestoInfondo(sourcePdfFile, strInfoDoc, "Verdana", 8, True)
+
+                        IO.File.Copy(sourcePdfFile, allegato.NomeCompletoFile, True)
+                    Finally
+                        IO.File.Delete(sourcePdfFile)
+                    End Try
+                Next
+            Else
+                Throw New ApplicationException("Documento definitivo non trovato. (DocEntry: " & docEntry.ToString & ")")
             End If
-
-            allegati = ArchiviazioneDM.CaricaAllegati(objType, docEntry)
-
-            For Each allegato As BO.DocArcAllegato In allegati
-
-                ' Each attachment is edited on a temporary copy. The copy is written back only
-                ' after both PDF steps return, so an exception leaves the archived file unchanged.
-                sourcePdfFile = IO.Path.GetTempFileName
-                IO.File.Delete(sourcePdfFile)
-                sourcePdfFile = IO.Path.ChangeExtension(sourcePdfFile, "pdf")
-
-                IO.File.Copy(allegato.NomeCompletoFile, sourcePdfFile, True)
-
-                IBCommon.PDF.PdfLib.Ridimensiona(sourcePdfFile, 0.97D)
-                IBCommon.PDF.PdfLib.InserisciTestoInfondo(sourcePdfFile, strInfoDoc, "Verdana", 8, True)
-
-                IO.File.Copy(sourcePdfFile, allegato.NomeCompletoFile, True)
-                IO.File.Delete(sourcePdfFile)
-            Next
-        Else
-            Throw New ApplicationException("Documento definitivo non trovato. (DocEntry: " & docEntry.ToString & ")")
-        End If
+        Finally
+            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(infoDoc)
+        End Try
     End Sub
 End Class
