@@ -236,6 +236,9 @@ Public Class ServiziCompensazioneContiAcquisti
             End If
         Next
 
+        ' Nothing to offset when every account already balances.
+        If Not contiCarichi.Any(Function(c) c.Value.Delta <> 0) Then Return
+
         Dim primo As Boolean
         Dim primaNotaPeriodoPrecedente As SAPbobsCOM.JournalEntries
         Dim valuesred As Double
