@@ -392,8 +392,8 @@ Friend Class ServiziContrattoLeasing
                 Prospetto.Add(ProspettoLaData)
             End If
 
-            ProspettoLaData.CodiceBP_Sort = ProspettoLaData.CodiceBP
-            ProspettoLaData.NumeroContratto_Sort = ProspettoLaData.NumeroContratto
+            ProspettoLaData.CodiceBP_Sort = contratto.CodiceBP
+            ProspettoLaData.NumeroContratto_Sort = contratto.NumeroContratto
 
             ProspettoLaData.CodiceBP = contratto.CodiceBP
 
@@ -556,7 +556,11 @@ Friend Class ServiziContrattoLeasing
 
                     item.RagioneSociale = "RISCATTO:"
                     item.ImponibileInScadenzaAnno = contratto.ValoreRiscatto
-                    item.TotaleIvatoInScadenzaAnno = Math.Round(item.ImponibileInScadenzaAnno * ((100 + CDec(vat.VatGroups_Lines.Rate)) / 100), 2)
+                    If Not String.IsNullOrWhiteSpace(contratto.CodiceIva) Then
+                        If vat.GetByKey(contratto.CodiceIva) Then
+                            item.TotaleIvatoInScadenzaAnno = Math.Round(item.ImponibileInScadenzaAnno * ((100 + CDec(vat.VatGroups_Lines.Rate)) / 100), 2)
+                        End If
+                    End If
 
                     prospetto.Add(item)
 
