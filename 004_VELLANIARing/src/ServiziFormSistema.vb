@@ -26,6 +26,13 @@ Friend Class ServiziFormSistema
             End With
 
         Catch ex As Exception
+            Try
+                With form.Items.Item(uid_lblWait)
+                    DirectCast(.Specific, SAPbouiCOM.StaticText).Caption = message
+                    .Visible = True
+                End With
+            Catch
+            End Try
         End Try
 
 
