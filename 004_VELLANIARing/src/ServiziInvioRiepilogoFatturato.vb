@@ -27,6 +27,7 @@ Friend Class ServiziInvioRiepilogoFatturato
             If USR.GetByKey(DataContextBase.Company.UserSignature) Then
                 mittenteMail = USR.eMail
             End If
+            Utils.ComUtils.Release(USR)
 
             If mittenteMail.Length = 0 Then
                 Throw New ApplicationException("Nessun idirizzo e-mail impostato per l'utente corrente.")
@@ -44,38 +45,44 @@ Friend Class ServiziInvioRiepilogoFatturato
 
                 Dim BP As SAPbobsCOM.BusinessPartners = DataContextBase.Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oBusinessPartners)
 
-                If BP.GetByKey(clientCode) Then
-                    indirizziMail = BP.UserFields.Fields.Item("U_BRABENEX_IRFMAIL").Value.ToString
-                    If indirizziMail.Length > 0 Then
+                Try
+                    If BP.GetByKey(clientCode) Then
+                        indirizziMail = BP.UserFields.Fields.Item("U_BRABENEX_IRFMAIL").Value.ToString
+                        If indirizziMail.Length > 0 Then
 
-                        ' Returns a temporary .pdf path. The file exists only if at least one
-                        ' archived PDF was found, so the mail may go out without an attachment.
-                        allegato = ConcatenaPdf(sapListaDocByCliente)
+                            ' Returns a temporary .pdf path. The file exists only if at least one
+                            ' archived PDF was found, so the mail may go out without an attachment.
+                            allegato = ConcatenaPdf(sapListaDocByCliente)
 
-                        Dim riepilogoHTML As String = GetRiepilogoHtml(sapListaDocByCliente)
+                            Dim riepilogoHTML As String = GetRiepilogoHtml(sapListaDocByCliente)
 
-                        InviaMailRiepilogoFatturato(indirizziMail, oggettoMail, corpoMail, riepilogoHTML, cartellaAllegati, allegato, ccnMail, mittenteMail)
+                            InviaMailRiepilogoFatturato(indirizziMail, oggettoMail, corpoMail, riepilogoHTML, cartellaAllegati, allegato, ccnMail, mittenteMail)
 
-                        ' The activity is added after the mail is sent. If Add fails, the mail is
-                        ' already out and the remaining customers are not processed.
-                        CreaAttivitaBp(clientCode, sapListaDocByCliente)
+                            ' The activity is added after the mail is sent. If Add fails, the mail is
+                            ' already out and the remaining customers are not processed.
+                            CreaAttivitaBp(clientCode, sapListaDocByCliente)
 
-                        If IO.File.Exists(allegato) Then
-                            IO.File.Delete(allegato)
+                            If IO.File.Exists(allegato) Then
+                                IO.File.Delete(allegato)
+                            End If
+
                         End If
-
+                    Else
+                        ' A missing customer aborts the whole run, not only this customer.
+                        Throw New ApplicationException("Cliente " & clientCode & " non trovato.")
                     End If
-                Else
-                    ' A missing customer aborts the whole run, not only this customer.
-                    Throw New ApplicationException("Cliente " & clientCode & " non trovato.")
-                End If
 
-                Utils.ComUtils.Release(BP)
+                Finally
+                    Utils.ComUtils.Release(BP)
+                End Try
             Next
 
         Catch ex As System.Exception
             Throw
         Finally
+            If IO.File.Exists(allegato) Then
+                IO.File.Delete(allegato)
+            End If
             ' Every loaded document is released here, whether the run succeeds or fails.
             If Not sapListaDoc Is Nothing Then
                 For Each doc As SAPbobsCOM.Documents In sapListaDoc
@@ -95,12 +102,16 @@ Friend Class ServiziInvioRiepilogoFatturato
 
         For Each ring_doc As Documento In listaDoc
             Try
+                SapDoc = Nothing
                 SapDoc = DataContextBase.Company.GetBusinessObject(ring_doc.ObjectType)
                 If SapDoc.GetByKey(ring_doc.DocEntry) Then
                     sapListaDoc.Add(SapDoc)
+                Else
+                    Utils.ComUtils.Release(SapDoc)
                 End If
             Catch ex As System.Exception
                 'ignora documento.
+                If SapDoc IsNot Nothing Then Utils.ComUtils.Release(SapDoc)
             End Try
         Next
 
@@ -329,9 +340,13 @@ Friend Class ServiziInvioRiepilogoFatturato
 
         ' Any non-zero result from Add is raised together with the company's last error code and
         ' description.
-        If Actividad.Add <> 0 Then
-            Throw New ApplicationException("Errore nel metodo " & System.Reflection.MethodBase.GetCurrentMethod.Name & ": " & DataContextBase.Company.GetLastErrorCode & " " & DataContextBase.Company.GetLastErrorDescription)
-        End If
+        Try
+            If Actividad.Add <> 0 Then
+                Throw New ApplicationException("Errore nel metodo " & System.Reflection.MethodBase.GetCurrentMethod.Name & ": " & DataContextBase.Company.GetLastErrorCode & " " & DataContextBase.Company.GetLastErrorDescription)
+            End If
+        Finally
+            Utils.ComUtils.Release(Actividad)
+        End Try
     End Sub
 
 End Class
