@@ -58,11 +58,14 @@ Friend Class ServiziPagamentoMassivoEntrata
                 Select Case rata.TipoOggetto
                     Case SAPbobsCOM.BoObjectTypes.oInvoices
                         pag.Invoices.InvoiceType = SAPbobsCOM.BoRcptInvTypes.it_Invoice
+                    Case SAPbobsCOM.BoObjectTypes.oCreditNotes
+                        pag.Invoices.InvoiceType = SAPbobsCOM.BoRcptInvTypes.it_CredItnote
                     Case SAPbobsCOM.BoObjectTypes.oPurchaseInvoices
                         pag.Invoices.InvoiceType = SAPbobsCOM.BoRcptInvTypes.it_PurchaseInvoice
                     Case SAPbobsCOM.BoObjectTypes.oPurchaseCreditNotes
                         pag.Invoices.InvoiceType = SAPbobsCOM.BoRcptInvTypes.it_PurchaseCreditNote
                     Case Else
+                        ComUtils.Release(pag)
                         Throw New ValidationException(String.Format("Tipo oggetto '{0}' non supportato.", rata.TipoOggetto))
                 End Select
                 pag.Invoices.DocEntry = rata.DocEntry
@@ -74,6 +77,7 @@ Friend Class ServiziPagamentoMassivoEntrata
             ' A failure throws and stops the loop. Payments already added for earlier groups stay
             ' in place.
             If pag.Add() <> 0 Then
+                ComUtils.Release(pag)
                 Throw New ApplicationException(CStr(mdlMain.Company.GetLastErrorCode()) & " " & mdlMain.Company.GetLastErrorDescription())
             Else
                 ComUtils.Release(pag)
@@ -90,11 +94,15 @@ Friend Class ServiziPagamentoMassivoEntrata
         ' Stays empty when the payment method is not found or has no default account.
         GetContoBancaByPagamento = ""
         Dim pagRic As SAPbobsCOM.WizardPaymentMethods = CType(mdlMain.Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oWizardPaymentMethods), SAPbobsCOM.WizardPaymentMethods)
-        If pagRic.GetByKey(codiceModalitaPagamento) Then
-            If pagRic.DefaultAccount <> "" Then
-                GetContoBancaByPagamento = Common.Servizi.ServiziHouseBankAccounts.GetByAccount(pagRic.DefaultAccount).GLAccount
+        Try
+            If pagRic.GetByKey(codiceModalitaPagamento) Then
+                If pagRic.DefaultAccount <> "" Then
+                    GetContoBancaByPagamento = Common.Servizi.ServiziHouseBankAccounts.GetByAccount(pagRic.DefaultAccount).GLAccount
+                End If
             End If
-        End If
+        Finally
+            ComUtils.Release(pagRic)
+        End Try
     End Function
 
 End Class
