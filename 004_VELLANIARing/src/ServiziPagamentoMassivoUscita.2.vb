@@ -231,10 +231,10 @@ Partial Public Class ServiziPagamentoMassivoUscita
                 Dim indirizzoSt As String = Str_SEPA(admininfo.Address, 1000)
                 Dim indirizzo70 As String = Str_SEPA(indirizzoSt, 70)
                 Dim indirizzo70Add As String = ""
-                ' The cut text can exceed 70 characters only when accented letters were
-                ' expanded after the cut.
-                If indirizzo70.Length > 70 Then
-                    indirizzo70Add = indirizzoSt.Substring(70)
+                ' The text past the first 70 characters of the full address goes into the
+                ' second address line, itself cut to 70.
+                If indirizzoSt.Length > 70 Then
+                    indirizzo70Add = Str_SEPA(indirizzoSt.Substring(70), 70)
                 End If
                 ' The transaction count is the number of groups, and the control sum is the
                 ' total of all selected payments, which matches the sum of the group totals.
