@@ -169,7 +169,7 @@ Public Class ServiziRateiRisconti
                 If RingParams.RateiRisconti.NumeroMassimoLineePrimaNota Then
                     ' Each document produces two lines, its own account and the counterpart, so
                     ' the line limit is halved to get documents per journal entry.
-                    count = RingParams.RateiRisconti.NumeroMassimoLineePrimaNota / 2
+                    count = Math.Max(1, RingParams.RateiRisconti.NumeroMassimoLineePrimaNota \ 2)
                 Else
                     count = divisore.Count
                 End If
@@ -189,11 +189,15 @@ Public Class ServiziRateiRisconti
             ' export/import mode.
             Company.XmlExportType = SAPbobsCOM.BoXmlExportTypes.xet_ExportImportMode
             ' Creazione doc finale
-            Dim nuovoDoc As SAPbobsCOM.JournalVouchers = Company.GetBusinessObjectFromXML(tempFilename, 0)
-            Dim retriveErr = nuovoDoc.Add
-            If retriveErr <> 0 Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
-            AppFX.Utils.ComUtils.Release(nuovoDoc)
-            IO.File.Delete(tempFilename)
+            Dim nuovoDoc As SAPbobsCOM.JournalVouchers = Nothing
+            Try
+                nuovoDoc = Company.GetBusinessObjectFromXML(tempFilename, 0)
+                Dim retriveErr = nuovoDoc.Add
+                If retriveErr <> 0 Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
+            Finally
+                If nuovoDoc IsNot Nothing Then AppFX.Utils.ComUtils.Release(nuovoDoc)
+                IO.File.Delete(tempFilename)
+            End Try
 
         End Sub
 
@@ -395,6 +399,7 @@ Public Class ServiziRateiRisconti
             Else
                 osservazioni = docOrig.Nota
             End If
+            osservazioni = If(osservazioni, "")
             osservazioni = osservazioni.Substring(0, Math.Min(osservazioni.Length, maxLength))
             Return osservazioni
         End Function
