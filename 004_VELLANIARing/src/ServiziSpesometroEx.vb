@@ -402,6 +402,7 @@ Friend Class ServiziSpesometroEx
     ' Individual firms are not supported and stop the export with an exception.
     If impresaIndividuale Then
       ' Impresa individuale
+      FileClose(80)
       Throw New ApplicationException("Impresa individuale non gestita!")
     Else
       ' Persone Giuridiche
@@ -527,6 +528,7 @@ Friend Class ServiziSpesometroEx
               TRD.Valore = Trim(D.CFis)
             Else
               MsgBox("Cliente senza PIva e CFiscale -> " & D.QD_CliCod_key, MsgBoxStyle.Critical)
+              FileClose(80)
               Exit Sub
             End If
             Write_Record(StmpQD, TRD, iNumRec, RTD, bForzaPUT:=False)
@@ -601,6 +603,7 @@ Friend Class ServiziSpesometroEx
                 TRD.Valore = Trim(D.Piva)
               Else
                 MsgBox("Fornitore senza PIva -> " & D.QD_CliCod_key, MsgBoxStyle.Critical)
+                FileClose(80)
                 Exit Sub
               End If
               Write_Record(StmpQD, TRD, iNumRec, RTD, bForzaPUT:=False)
@@ -662,6 +665,7 @@ Friend Class ServiziSpesometroEx
               TRD.Valore = Trim(D.CFis)
             Else
               MsgBox("Cliente senza PIva e CFiscale -> " & D.QD_CliCod_key, MsgBoxStyle.Critical)
+              FileClose(80)
               Exit Sub
             End If
             Write_Record(StmpQD, TRD, iNumRec, RTD, bForzaPUT:=False)
@@ -702,6 +706,7 @@ Friend Class ServiziSpesometroEx
               TRD.Valore = Trim(D.Piva)
             Else
               MsgBox("Cliente senza PIva e CFiscale -> " & D.QD_CliCod_key, MsgBoxStyle.Critical)
+              FileClose(80)
               Exit Sub
             End If
             Write_Record(StmpQD, TRD, iNumRec, RTD, bForzaPUT:=False)
@@ -946,7 +951,7 @@ Friend Class ServiziSpesometroEx
     RTZ.Filler01 = "".PadRight(14)                                        ' 02 -> 15 Filler - Riempire di spazi
     RTZ.NumRecord_B = "000000001"                                         ' 16 -> 24 Numero record B (Statico - 000000001 per forza) è presente sempre solo un record Tipo B
     RTZ.NumRecord_C = "000000000"                                         ' 25 -> 33 Numero record tipo C (Statico - 000000000 per forza) I record Tipo C non sono gestiti dal quadro di provincia
-    RTZ.NumRecord_D = CStr(iNumRec).PadLeft(9, "0"c)                      ' 34 -> 42 Numero record D b
+    RTZ.NumRecord_D = CStr(iNumTotaleRecordD).PadLeft(9, "0"c)            ' 34 -> 42 Numero record D b
     RTZ.NumRecord_E = "000000001"                                         ' 43 -> 51 Numero record E (Statico - 000000001 per forza) è presente sempre solo un record Tipo E
     RTZ.Filler02 = "".PadRight(1846)                                      ' 51 -> 2888 Filler - Riempire di spazi
     RTZ.ChrControllo = "A"                                                ' 2889 Sempre " A " Alt A
