@@ -96,9 +96,9 @@ Public Class ServiziStampeFiscali
             data1 = GetDataInizialePeriodoByAnno(periodo1, anno1)
         End If
         Dim p2 As BO.PeriodoIva = GetPeriodo(periodo2)
-        If p2.TipoPeriodo = BO.EnumModalitaIVA.Annuale Then
-            ' A year as second period counts from the day after it ends, for example AAA 2023
-            ' gives 01/01/2024.
+        If p2.TipoPeriodo = BO.EnumModalitaIVA.Annuale AndAlso p1.TipoPeriodo <> BO.EnumModalitaIVA.Annuale Then
+            ' A year as second period after a non-yearly one counts from the day after it ends,
+            ' for example AAA 2023 gives 01/01/2024.
             data2 = GetDataFinalePeriodoByAnno(periodo2, anno2).AddDays(1)
         Else
             data2 = GetDataInizialePeriodoByAnno(periodo2, anno2)
@@ -112,6 +112,7 @@ Public Class ServiziStampeFiscali
         Dim m As Integer = 12 * (data2.Year - data1.Year) + data2.Month - data1.Month
         ' Only the first period's type decides whether the gap is counted in quarters.
         If p1.TipoPeriodo = BO.EnumModalitaIVA.Trimestrale Then
+            If m Mod 3 <> 0 Then Return False
             m = m \ 3
         End If
         If p1.TipoPeriodo = BO.EnumModalitaIVA.Annuale Or p2.TipoPeriodo = BO.EnumModalitaIVA.Annuale Then
