@@ -24,6 +24,8 @@ Partial Friend Class frmAnteprimaStampa
     Private _Titolo As String
     Private _ViewType As EnumViewType
     Private _TotalPages As Integer
+    Private _TmpFile As String
+    Private _PdfFile As String
 
 
     Public Sub New(r As CrystalDecisions.CrystalReports.Engine.ReportDocument, titolo As String, viewType As EnumViewType)
@@ -114,6 +116,7 @@ Partial Friend Class frmAnteprimaStampa
                 Case BoEventTypes.et_FORM_UNLOAD
 
                     RemoveHandlers()
+                    DeleteTempFiles()
 
                 Case BoEventTypes.et_FORM_RESIZE
 
@@ -127,6 +130,17 @@ Partial Friend Class frmAnteprimaStampa
 
     Public Sub Close()
         Form.Close()
+    End Sub
+
+    Private Sub DeleteTempFiles()
+        For Each f As String In {_TmpFile, _PdfFile}
+            If f IsNot Nothing Then
+                Try
+                    System.IO.File.Delete(f)
+                Catch ex As System.IO.IOException
+                End Try
+            End If
+        Next
     End Sub
 
     Private Sub Resize()
@@ -164,7 +178,9 @@ Partial Friend Class frmAnteprimaStampa
         ' GetTempFileName creates an empty .tmp file. The report goes to the same name with a .pdf
         ' extension, e.g. tmp1A2B.tmp becomes tmp1A2B.pdf.
         Dim file As String = System.IO.Path.GetTempFileName()
+        _TmpFile = file
         file = System.IO.Path.ChangeExtension(file, "pdf")
+        _PdfFile = file
         _Rpt.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, file)
 
         _TotalPages = IBCommon.PDF.PdfLib.GetPageCount(file)
@@ -180,10 +196,12 @@ Partial Friend Class frmAnteprimaStampa
     Private Sub ShowExternalPdfpreview()
 
         Dim file As String = System.IO.Path.GetTempFileName()
+        Dim tmpFile As String = file
         file = System.IO.Path.ChangeExtension(file, "pdf")
         ' The title must be usable in a file name, e.g. "Report" gives %TEMP%\Report_tmp1A2B.pdf.
         file = System.IO.Path.GetDirectoryName(file) & "\" & _Titolo & "_" & System.IO.Path.GetFileName(file)
         _Rpt.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, file)
+        System.IO.File.Delete(tmpFile)
 
         _TotalPages = IBCommon.PDF.PdfLib.GetPageCount(file)
 
