@@ -39,6 +39,9 @@ Partial Public Class frmDocumentiAllegati
     '---Documenti Archiviati eliminati dalla sessione
     Private _ListaEliminati As New List(Of BO.DocArcAllegato)
 
+    '---Esito dell'ultima pressione di OK
+    Private _OkRiuscito As Boolean = True
+
 #End Region
 
 #Region "Proprietà"
@@ -247,10 +250,12 @@ Partial Public Class frmDocumentiAllegati
                     Case SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED
                         Select Case pVal.ItemUID
                             ' Handled in the before phase, while Form.Mode still shows update
-                            ' mode. BubbleEvent is never set to False, so standard processing
-                            ' continues even when validation fails.
+                            ' mode. BubbleEvent is set to False when validation or the save
+                            ' fails, so standard processing stops.
                             Case UID_cmdOK
+                                _OkRiuscito = True
                                 Manage_cmdOK_Click()
+                                If Not _OkRiuscito Then BubbleEvent = False
                             Case UID_cmdNuovo
                                 Manage_cmdNuovo_Click()
                         End Select
@@ -278,11 +283,13 @@ Partial Public Class frmDocumentiAllegati
         Select Case Form.Mode
             Case SAPbouiCOM.BoFormMode.fm_UPDATE_MODE
                 AddOn.StatusBarMsg("Operazione in corso...", SAPbouiCOM.BoMessageTime.bmt_Long, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
-                If ControllaDati() Then
+                _OkRiuscito = ControllaDati()
+                If _OkRiuscito Then
                     Try
                         Salva()
                         AddOn.StatusBarMsg("Operazione terminata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                     Catch ex As Exception
+                        _OkRiuscito = False
                         AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
                         Common.Servizi.ServiziLog.LogException(ex)
                         AddOn.sboApp.MessageBox(ex.ToString, 1, "Ok")
@@ -317,6 +324,7 @@ Partial Public Class frmDocumentiAllegati
         For Each att As BO.DocArcAllegato In _ListaEliminati
             DAL.ArchiviazioneDM.EliminaAllegato(att)
         Next
+        _ListaEliminati.Clear()
 
         ' Every grid row is written back, changed or not, along with its attribute code.
         For i As Integer = 0 To grdDoc.DataTable.Rows.Count - 1
