@@ -66,7 +66,7 @@ Public Class frmElencoDocumentiCollegati
                         Dim docColl As New BO.DocumentoCollegato
                         docColl.ObjectType = _OwnerObjType
                         docColl.IdOggetto1 = _OwnerDocId
-                        docColl.IdOggetto2 = CInt(grdDoc.DataTable.GetValue(UID_ColDocEntry, RowClicked))
+                        docColl.IdOggetto2 = CInt(grdDoc.DataTable.GetValue(UID_ColDocEntry, grdDoc.GetDataTableRowIndex(RowClicked)))
                         ListaIDaEliminare.Add(docColl)
                 End Select
 
