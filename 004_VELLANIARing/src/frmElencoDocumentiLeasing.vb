@@ -151,7 +151,7 @@ Partial Public Class frmElencoDocumentiLeasing
                         ' The DocEntry column has one linked object type for all rows, and the
                         ' rows can hold different kinds of document. So before the link is
                         ' followed, the type is switched to the clicked row's ObjType.
-                        ColDocEntry.LinkedObjectType = grdDoc.DataTable.GetValue(UID_ColObjType, pVal.Row).ToString
+                        ColDocEntry.LinkedObjectType = grdDoc.DataTable.GetValue(UID_ColObjType, grdDoc.GetDataTableRowIndex(pVal.Row)).ToString
                 End Select
             Else
                 Select Case pVal.EventType
