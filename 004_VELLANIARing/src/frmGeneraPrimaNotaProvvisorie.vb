@@ -294,7 +294,7 @@ Partial Friend Class frmGeneraPrimaNotaProvvisorie
             If sboApp.MessageBox("Si conferma l'operazione?", 2, "Si", "No") = 1 Then
 
                 Dim serieApertura As Integer
-                If cboSeriePnApertura.Selected IsNot Nothing Then serieApertura = cboSeriePnApertura.Selected.Value
+                If cboSeriePnApertura.Selected IsNot Nothing AndAlso cboSeriePnApertura.Selected.Value <> "" Then serieApertura = cboSeriePnApertura.Selected.Value
 
                 ' ControllaDati has already ensured a non-empty closing series, so converting its
                 ' value to Integer does not meet an empty string.
