@@ -153,7 +153,8 @@ Partial Friend Class frmGestioneLicenza
 
 	Private Sub SBO_Application_ItemEvent(FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean)
 		If pVal.FormUID <> FormUniqueID Then
-			BubbleEvent = False
+			' Opened by the start's user licence check, the form holds back the other forms' events.
+			If _StopAddonOnClose Then BubbleEvent = False
 			Return
 		End If
 
