@@ -310,6 +310,7 @@ Partial Public Class frmGiornaleBollatoProgressivi
     For Each itemElim As String In ListaEliminati
       GiornaleBollatoProgressivoDM.Elimina(itemElim)
     Next
+    ListaEliminati.Clear()
   End Sub
 
   Public Sub Close()
