@@ -441,11 +441,13 @@ Partial Public Class frmLiquidazioneIVA
                             ' The entity is cleared so that later actions cannot use the deleted
                             ' settlement.
                             LiqIva = Nothing
+                            AbilitaBottoneFunzioni(False)
 
                     End Select
                 End If
 
             Catch ex As Exception
+                If BusinessObjectInfo.BeforeAction Then BubbleEvent = False
                 AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
                 VELLANIA.Common.Servizi.ServiziLog.LogException(ex)
                 AddOn.sboApp.MessageBox(ex.Message)
