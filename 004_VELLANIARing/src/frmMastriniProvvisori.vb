@@ -269,7 +269,7 @@ Partial Public Class frmMastriniProvvisori
                         ' back to its data table row.
                         Dim sRow As Integer = Grd.GetDataTableRowIndex(pVal.Row)
 
-                        If pVal.ColUID = UID_ColTipoDocNumero Then
+                        If pVal.ColUID = UID_ColTipoDocNumero OrElse pVal.ColUID = UID_ColIdDocumento Then
 
                             ' PN and PNP open IdDocumento using the row's own TipoDoc as object
                             ' type. BD opens a draft. Other types open nothing.
