@@ -81,6 +81,18 @@ Partial Friend Class frmPagamentiMassiviUscitaCreaFileSepa
                     DirectCast(ex, System.Runtime.InteropServices.COMException).ErrorCode = -10) Then
                 sboApp.MessageBox(String.Format("Errore durante il caricamento della form {0}: {1}", FORM_TYPE, ex.ToString()))
             End If
+            ' The half-built form is discarded so Show finds Nothing and displays nothing.
+            If Form IsNot Nothing Then
+                Try
+                    RemoveHandlers()
+                    RemoveFilters()
+                    Form.Freeze(False)
+                    Form.Close()
+                Catch closeEx As Exception
+                    Common.Servizi.ServiziLog.LogException(closeEx)
+                End Try
+                Form = Nothing
+            End If
         End Try
 
     End Sub
