@@ -295,7 +295,7 @@ Partial Public Class frmParamAutorizBpUtente
                 ' menu GRIGLIE BP
                 If (eventInfo.BeforeAction AndAlso (eventInfo.ItemUID = UID_grdBpInclusi Or eventInfo.ItemUID = UID_grdBpEsclusi)) Then
                     Me.Form.EnableMenu("1292", True)
-                    If (eventInfo.Row <> -1) Then Me.Form.EnableMenu("1293", True)
+                    Me.Form.EnableMenu("1293", eventInfo.Row <> -1)
                     ' The menu event has no item or row, so the grid and row under the right-click
                     ' are stored here for it.
                     Me._CurrentBpGridUID = eventInfo.ItemUID
@@ -763,6 +763,7 @@ Partial Public Class frmParamAutorizBpUtente
                     ' GetByKey returns False when no partner has that code.
                     If (Not bp.GetByKey(cd)) Then
                         AddOn.StatusBarMsg("Il bp " & cd & " non esiste.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
+                        PRINOFEN.Common.AppFX.Utils.ComUtils.Release(CType(bp, Object))
                         Me.SelezionaUtenteInGriglia(u.Id)
                         Return False
                     End If
@@ -771,6 +772,7 @@ Partial Public Class frmParamAutorizBpUtente
                 For Each cd As String In o.BpEsclusi
                     If (Not bp.GetByKey(cd)) Then
                         AddOn.StatusBarMsg("Il bp " & cd & " non esiste.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
+                        PRINOFEN.Common.AppFX.Utils.ComUtils.Release(CType(bp, Object))
                         Me.SelezionaUtenteInGriglia(u.Id)
                         Return False
                     End If
@@ -842,11 +844,12 @@ Partial Public Class frmParamAutorizBpUtente
 
             If (Me.ControllaDati(Me._WorkUsers)) Then
                 For Each u In Me._WorkUsers
-                    ' Only users changed since their last save are written. Caricato = False makes
-                    ' the next selection reload the user from the database.
+                    ' Only users changed since their last save are written. Caricato = False, set
+                    ' for every saved user except the one on screen, makes the next selection
+                    ' reload the user from the database.
                     If (u.Modificato And Not u.Salvato) Then
                         DAL.UtenteDM.SalvaBp(u.Utente)
-                        u.Caricato = False
+                        u.Caricato = (u Is Me._SelectedUser)
                         u.Modificato = False
                         u.Salvato = True
                     End If
