@@ -613,15 +613,16 @@ Partial Public Class frmParamAutorizRaggrContiUtente
             If Me.ControllaDati(Me._WorkUsers) Then
                 For Each wu As WorkUser In Me._WorkUsers
 
-                    ' Only users changed since their last save are written. Caricato is reset so
-                    ' the next view reloads the saved data from the database.
+                    ' Only users changed since their last save are written. Caricato is reset,
+                    ' except for the shown user, so the next view reloads the saved data from the
+                    ' database.
                     If wu.Modificato And Not wu.Salvato Then
 
                         ' If a save throws, the loop stops. Users saved before it stay marked as
                         ' saved, and _DatiModificati stays True.
                         DAL.UtenteDM.SalvaRaggruppamentoConti(wu.Utente)
 
-                        wu.Caricato = False
+                        wu.Caricato = (wu Is Me._SelectedUser)
                         wu.Modificato = False
                         wu.Salvato = True
                     End If
