@@ -128,7 +128,9 @@ Friend NotInheritable Class frmParametriInvioRiepilogoFatturato
             .InvioRiepilogoFatturato.Ccn = Me.txtCcn.Value
             ' The combo value is the activity Code as text, as added in LoadCombo, converted
             ' back to Integer here.
-            .InvioRiepilogoFatturato.TipoAttivita = CInt(Me.cboTipoAttivita.Selected.Value)
+            If Me.cboTipoAttivita.Selected IsNot Nothing Then
+                .InvioRiepilogoFatturato.TipoAttivita = CInt(Me.cboTipoAttivita.Selected.Value)
+            End If
             ' Read through the helper by item UID rather than from Selected, unlike the
             ' activity type.
             .InvioRiepilogoFatturato.CodiceAttributo = AddOn.GetUdsValue(Me.FormObject, UID_cboAttributi)
