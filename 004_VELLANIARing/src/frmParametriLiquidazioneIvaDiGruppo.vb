@@ -212,6 +212,7 @@ Partial Friend Class frmParametriLiquidazioneIvaDiGruppo
             End Select
         Catch ex As Exception
             UiUtils.ShowAndLogGeneralException(ex)
+            bubbleEvent = False
         End Try
     End Sub
 
@@ -298,6 +299,7 @@ Partial Friend Class frmParametriLiquidazioneIvaDiGruppo
         Dim rowIndex As Integer = mtxSocieta.GetNextSelectedRow(0, SAPbouiCOM.BoOrderType.ot_RowOrder)
         If rowIndex <> -1 Then
             ' The 1-based matrix row becomes a 0-based record index.
+            mtxSocieta.FlushToDataSource()
             DbDsSocieta.RemoveRecord(rowIndex - 1)
             ReloadMtxSocietaFormDataSource()
             SetFormToUpdateMode()
