@@ -261,10 +261,10 @@ Partial Public Class frmProspettoLeasing
             ' Gestione degli eventi prima dell'elaborazione standard
             Select Case pVal.EventType
                 Case BoEventTypes.et_MATRIX_LINK_PRESSED
-                    ' Cancels the standard link navigation. The grid row index is then read
-                    ' directly as a DataTable row.
+                    ' Cancels the standard link navigation. The grid row index is then converted
+                    ' to the matching DataTable row.
                     BubbleEvent = False
-                    VisualizzaDocumentiContratto(pVal.Row)
+                    VisualizzaDocumentiContratto(grdProspetto.GetDataTableRowIndex(pVal.Row))
             End Select
 
         Else
