@@ -62,6 +62,7 @@ Partial Friend Class frmRateiRiscontiGeneraPrimaNota
             StatusBarMsg("", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_None)
         Catch ex As Exception
             ServiziLog.LogException(ex)
+            If Form IsNot Nothing Then Form.Freeze(False)
             ' A COMException with ErrorCode -10 is only logged. Every other error is also shown to
             ' the user.
             If Not (TypeOf (ex) Is System.Runtime.InteropServices.COMException AndAlso DirectCast(ex, System.Runtime.InteropServices.COMException).ErrorCode = -10) Then 'Riferimento che esiste già
