@@ -326,18 +326,20 @@ Partial Public Class frmRegistriIvaStampa
         UI.LongRunningOperationHelper.StartHandle(MsgOperazioneInCorso)
         Try
             For Each regItem In RegistriDaStampare
+                rpt = Nothing
                 Try
                     rpt = ServiziRegistriIva.GetReportRegistro(regItem, admin, Anno, periodo, Definitivo, tipoData, pag)
                     StampaRegistro(rpt, regItem.Codice, periodo.CodPeriodo, Anno, pag, regItem.Descrizione, nomePeriodo)
-                    ' The report is disposed only when the preview goes to PDF; on the other path,
-                    ' rpt stays alive after MostraReport returns.
-                    If mdlMain.RingParams.StampeFiscali.AnteprimaDiStampaInPDF Then
-                        rpt.Dispose()
-                    End If
                 Catch ex As Servizi.ValidationException
                     Throw
                 Catch ex As Exception
                     Throw New ApplicationException(String.Format("Errore durante la stampa di '{0}':{1}{2}", regItem.Descrizione, vbCrLf, ex.ToString), ex)
+                Finally
+                    ' The report is disposed only when the preview goes to PDF; on the other path,
+                    ' rpt stays alive after MostraReport returns.
+                    If mdlMain.RingParams.StampeFiscali.AnteprimaDiStampaInPDF AndAlso rpt IsNot Nothing Then
+                        rpt.Dispose()
+                    End If
                 End Try
             Next
         Finally
