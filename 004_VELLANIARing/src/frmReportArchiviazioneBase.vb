@@ -54,8 +54,11 @@ Partial Friend MustInherit Class frmReportArchiviazioneBase
 
             ' Freezing stops the form from redrawing while the controls are set up.
             Form.Freeze(True)
-            SetForm()
-            Form.Freeze(False)
+            Try
+                SetForm()
+            Finally
+                Form.Freeze(False)
+            End Try
 
 #End Region
 
