@@ -209,11 +209,11 @@ Partial Public Class frmReportIvaDocumentiCollegati
                         'gestisco il link cliccabile dentro la lista
                         Select Case pVal.ColUID
 
-                            Case UID_ColObjType
+                            Case UID_ColDocId
                                 'IL DOCUMENTO PRINCIPALE
                                 ColIdOggetto.LinkedObjectType = grdDoc.DataTable.GetValue(UID_ColObjType, pVal.Row).ToString
 
-                            Case UID_ColDocumentoCollegatoTipoOggetto
+                            Case UID_ColDocumentoCollegatoIdOggetto
                                 'IL DOCUMENTO COLLEGATO
                                 ColIdOggettoLink.LinkedObjectType = grdDoc.DataTable.GetValue(UID_ColDocumentoCollegatoTipoOggetto, pVal.Row).ToString
 
