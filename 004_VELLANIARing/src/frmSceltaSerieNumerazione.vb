@@ -50,6 +50,7 @@ Partial Friend Class frmSceltaSerieNumerazione
             AddOn.StatusBarMsg(String.Empty, SAPbouiCOM.BoMessageTime.bmt_Short)
 
         Catch ex As Exception
+            If Me.Form IsNot Nothing Then Me.Form.Freeze(False)
             sboApp.MessageBox(String.Format("Errore durante il caricamento della form {0}: {1}", Me.FormType, ex.ToString))
         End Try
     End Sub
