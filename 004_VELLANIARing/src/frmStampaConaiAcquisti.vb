@@ -35,6 +35,7 @@ Partial Public Class frmStampaConaiAcquisti
             ' The exception is logged before the -10 check, so even an ignored error leaves a log
             ' entry.
             ServiziLog.LogException(ex)
+            If Form IsNot Nothing Then Form.Freeze(False)
             If TypeOf ex Is System.Runtime.InteropServices.COMException AndAlso DirectCast(ex, System.Runtime.InteropServices.COMException).ErrorCode = -10 Then
                 'Errore ignorato in quanto sembra sia generato anche in condizioni di normale funzionamento
             Else
