@@ -29,6 +29,9 @@ Partial Public Class frmStampaRiepilogoPlafond
             StatusBarMsg("", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_None)
         Catch ex As Exception
             ServiziLog.LogException(ex)
+            If Form IsNot Nothing Then
+                Form.Freeze(False)
+            End If
             ' As in the other forms, the error is always logged, but the message box is skipped
             ' only for a COMException with ErrorCode -10.
             If Not TypeOf (ex) Is COMException OrElse Not CType(ex, COMException).ErrorCode = -10 Then
