@@ -63,9 +63,6 @@ Partial Public Class frmTrasformazioneBozzeVerifica
             'imposta i dati
             Call SetData(entries)
 
-            'Defrost Form
-            Form.Freeze(False)
-
         Catch ex As Exception
             Call VELLANIA.Common.Servizi.ServiziLog.LogException(ex)
             ' A COMException with ErrorCode -10 is only logged. Any other exception is also shown
@@ -73,6 +70,9 @@ Partial Public Class frmTrasformazioneBozzeVerifica
             If Not TypeOf ex Is System.Runtime.InteropServices.COMException OrElse DirectCast(ex, System.Runtime.InteropServices.COMException).ErrorCode <> -10 Then
                 VELLANIA.Common.AddOn.sboApp.MessageBox(String.Format("Errore durante il caricamento della form {0}: {1}", FORM_TYPE, ex.ToString))
             End If
+        Finally
+            'Defrost Form
+            If Form IsNot Nothing Then Form.Freeze(False)
         End Try
     End Sub
 
