@@ -355,6 +355,7 @@ Module mdlMain
         AddOn.RemoveEventFilters("604")
         AddOn.RemoveEventFilters("254000029")
         AddOn.RemoveEventFilters("1520000100")
+        AddOn.RemoveEventFilters("134")
         AddOn.RemoveEventFilters(BoEventTypes.et_FORM_DATA_LOAD)   'Dati caricati
 
         For Each cflFormType In CflFormTypeList
