@@ -121,17 +121,25 @@ Public Class DichiarazioneIntentoBPDM
     Private Shared Sub InserisciDichiarazioni(dichiarazioni As IList(Of DichiarazioneIntentoBP))
         Dim SQL As String = ""
         Dim ID As String
+        Dim maxIdLista As Long = 0
+        Dim valoreId As Long
 
         Try
+            For Each d In dichiarazioni
+                If Not String.IsNullOrWhiteSpace(d.Id) AndAlso Long.TryParse(d.Id, valoreId) AndAlso valoreId > maxIdLista Then
+                    maxIdLista = valoreId
+                End If
+            Next
+
             Using iterator = dichiarazioni.GetEnumerator
                 While iterator.MoveNext()
                     Dim item = iterator.Current
 
-                    ' A blank Id marks a new declaration, which gets the highest Code plus one,
-                    ' zero-padded to 8 digits: 41 becomes "00000042". A non-blank Id is kept, so a
-                    ' declaration keeps the same Code across saves.
+                    ' A blank Id marks a new declaration, which gets the highest Code, in the table
+                    ' or among the Ids in the list, plus one, zero-padded to 8 digits: 41 becomes
+                    ' "00000042". A non-blank Id is kept, so a declaration keeps the same Code across saves.
                     If String.IsNullOrWhiteSpace(item.Id) Then
-                        ID = (UserTableDM.GetMaxCodiceUT("@BRABENEX_DICHINTBP") + 1).ToString("00000000")
+                        ID = (Math.Max(UserTableDM.GetMaxCodiceUT("@BRABENEX_DICHINTBP"), maxIdLista) + 1).ToString("00000000")
                     Else
                         ID = item.Id
                     End If
