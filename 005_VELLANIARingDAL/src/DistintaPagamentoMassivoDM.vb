@@ -29,9 +29,9 @@ Public Class DistintaPagamentoMassivoDM
 
         'Dettaglio distinta: lo carico come righe già all'interno della distinta
         While Not rs.EoF
-          ' Every joined row adds one installment, in U_InstallmentId order. The header fields
-          ' are taken from the first row only.
-          distinta.Rate.Add(DataReaderToClassRata(rs))
+          ' Every joined row that carries a line adds one installment, in U_InstallmentId order.
+          ' The header fields are taken from the first row only.
+          If rs.Fields.Item("IdRata").IsNull() = BoYesNoEnum.tNO Then distinta.Rate.Add(DataReaderToClassRata(rs))
           rs.MoveNext()
         End While
       Else
@@ -39,6 +39,7 @@ Public Class DistintaPagamentoMassivoDM
         distinta = New DistintaPagamentoMassivoSconosciuta()
       End If
 
+      ComUtils.Release(rs)
       Return distinta
     Catch ex As Exception
       ' Any failure is wrapped together with the SQL text that was run.
@@ -88,6 +89,7 @@ Public Class DistintaPagamentoMassivoDM
       lst.Add(userTable)
       rs.MoveNext()
     End While
+    ComUtils.Release(rs)
 
     Return lst
   End Function
@@ -327,6 +329,7 @@ Public Class DistintaPagamentoMassivoDM
       ComUtils.Release(ut)
       If result<>0 Then Throw New ApplicationException(DataContextBase.Company.GetLastErrorCode & " " & DataContextBase.Company.GetLastErrorDescription)
     Else
+      ComUtils.Release(ut)
       Throw New ApplicationException($"Distinta {e.Id} non trovata.")
     End If
 
