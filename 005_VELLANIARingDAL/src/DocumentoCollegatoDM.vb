@@ -26,11 +26,15 @@ Public Class DocumentoCollegatoDM
             Throw New LastSqlException("Errore in " & MethodBase.GetCurrentMethod().Name & ".", ex, sql)
         End Try
 
-        While rec.EoF = False
-            Dim tmp As Documento = DataReaderToClass(idOggetto, rec)
-            result.Add(tmp)
-            rec.MoveNext()
-        End While
+        Try
+            While rec.EoF = False
+                Dim tmp As Documento = DataReaderToClass(idOggetto, rec)
+                result.Add(tmp)
+                rec.MoveNext()
+            End While
+        Finally
+            ComUtils.Release(rec)
+        End Try
 
         Return result
 
