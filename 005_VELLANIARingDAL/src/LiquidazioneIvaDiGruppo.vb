@@ -12,13 +12,15 @@ Friend Class LiquidazioneIvaDiGruppoProxy
     Private ElencoSocietaLoaded As Boolean
 
     Public Sub New()
+        ' The base constructor sets the empty default list through the setter: that is not loaded.
+        ElencoSocietaLoaded = False
     End Sub
 
     Public Overrides Property ElencoSocieta As IList(Of BO.LiquidazioneIvaDiGruppo.Societa)
         Get
             ' The flag is set only after the query returns, so a failed load is retried on the
-            ' next read. Setting the list does not set the flag, so the first read still
-            ' replaces it with the stored rows.
+            ' next read. Setting the list also sets the flag, so a later read returns the
+            ' assigned list.
             If Not ElencoSocietaLoaded Then
                 MyBase.ElencoSocieta = LiquidazioneIvaDiGruppoDM.GetElencoSocieta(MyBase.Id)
                 ElencoSocietaLoaded = True
@@ -27,6 +29,7 @@ Friend Class LiquidazioneIvaDiGruppoProxy
         End Get
         Set(value As IList(Of BO.LiquidazioneIvaDiGruppo.Societa))
             MyBase.ElencoSocieta = value
+            ElencoSocietaLoaded = True
         End Set
     End Property
 
