@@ -385,9 +385,10 @@ Public Class MastriniContabiliDM
                     {3}
                     GROUP BY A.""ShortName""", String.Join("', '", elencoContiBp.Select(Function(c) Replace(c, "'", "''"))), daData.ToSql, BuildWhereBPoConti("A", businessPartners), BuildWhereSerie("B", listaIdSerie))
 
+            Dim rs As SAPbobsCOM.Recordset = Nothing
+
             Try
 
-                Dim rs As SAPbobsCOM.Recordset
                 Dim row As DsRptMastriniContabili.SaldiInizialiRow
 
                 With dt
@@ -419,6 +420,10 @@ Public Class MastriniContabiliDM
 
             Catch ex As Exception
                 Throw New LastSqlException("Errore in " & System.Reflection.MethodBase.GetCurrentMethod.Name & ".", ex, sql)
+            Finally
+                If rs IsNot Nothing Then
+                    ComUtils.Release(rs)
+                End If
             End Try
 
         End Sub
