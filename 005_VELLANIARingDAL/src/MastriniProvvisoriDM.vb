@@ -95,7 +95,7 @@ Public Class MastriniProvvisoriDM
 
         Dim rs As SAPbobsCOM.Recordset
         Dim r As DtoMastriniProvvisoriBpConto
-        rs = B1Helper.ExecuteQuery(sqlJournalEntries & vbNewLine & " UNION " & vbNewLine & sqlProvvisori & vbNewLine)
+        rs = B1Helper.ExecuteQuery(sqlJournalEntries & vbNewLine & " UNION ALL " & vbNewLine & sqlProvvisori & vbNewLine)
         While Not rs.EoF
             r = New DtoMastriniProvvisoriBpConto
             r.CodiceBpConto = rs.Fields.Item(campoChiave).Value.ToString
@@ -112,11 +112,10 @@ Public Class MastriniProvvisoriDM
         ' first and the draft totals are added later. Codes absent from elencoBpConti are
         ' ignored.
         For Each bpConto In elencoBpConti
-            r = saldi.FirstOrDefault(Function(d) d.CodiceBpConto = bpConto.CodiceBpConto)
-            If Not r Is Nothing Then
+            For Each r In saldi.Where(Function(d) d.CodiceBpConto = bpConto.CodiceBpConto)
                 bpConto.SaldoInizialeDivisaInterna += r.SaldoInizialeDivisaInterna
                 bpConto.SaldoInizialeDivisaEsterna += r.SaldoInizialeDivisaEsterna
-            End If
+            Next
         Next
     End Sub
 
