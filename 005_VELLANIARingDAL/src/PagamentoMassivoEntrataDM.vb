@@ -96,10 +96,14 @@ Public Class PagamentoMassivoEntrataDM
         '---------------------------------------
 
         Dim r As SAPbobsCOM.Recordset = B1Helper.ExecuteQuery(sql.ReplaceSquareBracketsToDoubleQuotes())
-        While r.EoF = False
-            result.Add(DataReaderToClass(r))
-            r.MoveNext()
-        End While
+        Try
+            While r.EoF = False
+                result.Add(DataReaderToClass(r))
+                r.MoveNext()
+            End While
+        Finally
+            ComUtils.Release(r)
+        End Try
 
         Return result
     End Function
@@ -263,10 +267,14 @@ Public Class PagamentoMassivoEntrataDM
         '---------------------------------------
 
         Dim r As SAPbobsCOM.Recordset = B1Helper.ExecuteQuery(sql2.ReplaceSquareBracketsToDoubleQuotes())
-        While r.EoF = False
-            result.Add(DataReaderToClass(r))
-            r.MoveNext()
-        End While
+        Try
+            While r.EoF = False
+                result.Add(DataReaderToClass(r))
+                r.MoveNext()
+            End While
+        Finally
+            ComUtils.Release(r)
+        End Try
 
         Return result
     End Function
