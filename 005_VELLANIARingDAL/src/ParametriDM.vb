@@ -17,8 +17,8 @@ Public Class ParametriDM
         ' keeps its default. An empty table returns an object made only of defaults.
         Dim o As New BO.Parametri
 
-        ' These are declared outside the loop. Only stringaValue is reset on every row, so
-        ' only the string column is read as empty when null.
+        ' These are declared outside the loop. Only stringaValue and oData are reset on every
+        ' row, so only the string column is read as empty and the date as Nothing when null.
         Dim stringaValue As String
         Dim interoValue As Integer
         Dim decimale As Decimal
@@ -69,6 +69,8 @@ Public Class ParametriDM
                         If AddOn.DateIsNull(oData.Value) Then
                             oData = Nothing
                         End If
+                    Else
+                        oData = Nothing
                     End If
 
                     ' Codes are matched in upper case, so a row whose code differs only in
@@ -200,6 +202,8 @@ Public Class ParametriDM
         Catch ex As Exception
             ' The exception carries the query text along with the original error.
             Throw New LastSqlException("Errore in caricamento parametri.", ex, strSql)
+        Finally
+            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(oRs)
         End Try
     End Function
 
@@ -452,6 +456,8 @@ Public Class ParametriDM
 
         Catch ex As Exception
             Throw New LastSqlException("Errore in salvataggio parametro.", ex, strSql)
+        Finally
+            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(oRs)
         End Try
     End Sub
 
@@ -466,8 +472,12 @@ Public Class ParametriDM
         Dim strSql As String
         strSql = "SELECT 1 FROM ""@BRABENEX_RINGPARAMS"" WHERE ""Code"" = '" & parName & "'"
 
-        Call oRs.DoQuery(strSql)
-        Return Not oRs.EoF
+        Try
+            Call oRs.DoQuery(strSql)
+            Return Not oRs.EoF
+        Finally
+            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(oRs)
+        End Try
     End Function
 
 #Region "Registro modifiche"
