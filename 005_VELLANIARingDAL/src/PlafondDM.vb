@@ -53,6 +53,7 @@ Public Class PlafondDM
 
             r.MoveNext()
         End While
+        PRINOFEN.Common.AppFX.Utils.ComUtils.Release(r)
 
         Return list
 
@@ -76,7 +77,9 @@ Public Class PlafondDM
             Throw New LastSqlException("Errore in " & MethodBase.GetCurrentMethod.Name & ".", ex, sql)
         End Try
 
-        Return r.EoF = False
+        Dim esistono As Boolean = r.EoF = False
+        PRINOFEN.Common.AppFX.Utils.ComUtils.Release(r)
+        Return esistono
 
     End Function
 
