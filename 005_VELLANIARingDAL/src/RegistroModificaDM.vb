@@ -19,6 +19,8 @@ Friend Class RegistroModificaDM
             rec.DoQuery(sql)
         Catch ex As Exception
             Throw New LastSqlException("Errore in inserimento registro modifica.", ex, sql)
+        Finally
+            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(rec)
         End Try
     End Sub
 
