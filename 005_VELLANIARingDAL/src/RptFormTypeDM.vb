@@ -28,6 +28,8 @@ Public Class RptFormTypeDM
             Return rows
         Catch ex As Exception
             Throw New LastSqlException($"Errore in {Reflection.MethodBase.GetCurrentMethod().Name}", ex, _SQL)
+        Finally
+            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(row)
         End Try
     End Function
 
