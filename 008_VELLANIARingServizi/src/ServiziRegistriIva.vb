@@ -292,9 +292,11 @@ Public Class ServiziRegistriIva
 
         Dim pdfBytes As Byte()
 
-        Using memoryStream As New MemoryStream()
-            streamDiStampa.CopyTo(memoryStream)
-            pdfBytes = memoryStream.ToArray()
+        Using streamDiStampa
+            Using memoryStream As New MemoryStream()
+                streamDiStampa.CopyTo(memoryStream)
+                pdfBytes = memoryStream.ToArray()
+            End Using
         End Using
 
         If definitivo Then
