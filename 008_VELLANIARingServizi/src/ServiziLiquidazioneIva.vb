@@ -762,9 +762,11 @@ Public Class ServiziLiquidazioneIva
             totPag = Common.Servizi.ServiziCrystalReport.GetLastPageNumber(rpt)
         End Using
         Dim bf As Byte()
-        Using ms As New MemoryStream
-            bs.CopyTo(ms)
-            bf = ms.ToArray
+        Using bs
+            Using ms As New MemoryStream
+                bs.CopyTo(ms)
+                bf = ms.ToArray
+            End Using
         End Using
         If Not ristampa Then
             AggiornaPaginaFinale(liqiva, totPag)
