@@ -279,6 +279,26 @@ Public Class MastriniGiornaleTests
     End Sub
 
     ''' <summary>
+    ''' J58 from 21/02/2026: C001 opens at 1350, its posted entries (1200) and the voucher waiting in its batch (150) both
+    ''' coming before that day; then 1430 after the draft invoice.
+    ''' </summary>
+    <Fact>
+    Public Sub SaldoContabile_MastriniProvvisori_SaldoAperturaConVoucher()
+        Dim catcher As New Ring.CatchEvents()
+        Avvio.Passo("SetEventFilters")
+        Try
+            Azienda.Sessione("form 10000809", "set 10000809 7 C001", "set 10000809 15 Y", "set 10000809 17 20260221",
+                             "rclick 10000809", "menu mnuBRABENEX_RptMastriniProvvisori")
+
+            Dim dt = Griglia("BRABENEX_MastrProvvi", "grdMastr")
+            Dim righe = Enumerable.Range(0, dt.Rows.Count).Select(Function(i) $"{dt.GetValue("TipoRegist", i)}|{dt.GetValue("Provv", i)}|{CDec(dt.GetValue("SaldoDI", i)):0}")
+            Assert.Equal({"|N|1350", "BD|Y|1430"}, righe)
+        Finally
+            Avvio.Stacca(catcher)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' J59: the ledger selection with business partners C001 to C002 from 01/02/2026 to 15/02/2026 and the opening
     ''' balance: from the start of the business C001 opens at 1500 (1000 + 500), from the start of the financial year at 500
     ''' (January only); then 1200 or 200 after the payment. Partners with no movement: nothing to show, and no window.
