@@ -83,6 +83,16 @@ Public Class StampeFiscaliTests
     End Sub
 
     ''' <summary>
+    ''' A period follows another only with nothing between them: a year follows the year before, May does not follow the
+    ''' first quarter (April is missing).
+    ''' </summary>
+    <Fact>
+    Public Sub PeriodiSequenziali_SenzaSalti()
+        Assert.True(ServiziStampeFiscali.IsPeriodiSequenziali("AAA", 2023, "AAA", 2024))
+        Assert.False(ServiziStampeFiscali.IsPeriodiSequenziali("T01", 2024, "M05", 2024))
+    End Sub
+
+    ''' <summary>
     ''' A quarter is refused when the settings say monthly.
     ''' </summary>
     <Fact>
