@@ -124,6 +124,14 @@ Public Class RegoleDatiTests
     End Sub
 
     <Fact>
+    Public Sub PeriodsCategoryDM_PerCategoria_NomeDiTesto()
+        Azienda.Nuova()
+        Azienda.Esegui("INSERT INTO OACP (AbsEntry, PeriodCat, FinancYear, Year, PeriodName) VALUES (1, 'ES2025', '20250101', 2025, 'Esercizio 2025')")
+
+        Assert.Equal("Esercizio 2025", PeriodsCategoryDM.GetByCategory("ES2025").PeriodName)
+    End Sub
+
+    <Fact>
     Public Sub UserTableDM_CodiceSuccessivo_DopoIlMassimoNumerico()
         Azienda.Nuova()
         DbUtil.AddUserTable("BRABENEX_RINGPARAMS", "Parametri", SAPbobsCOM.BoUTBTableType.bott_NoObject)
