@@ -89,6 +89,8 @@ Friend Class DbUpgradeToVs1038
 			If retValue <> 0 Then
 				Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
 			End If
+		Else
+			ComUtils.Release(oUserObjectsMD)
 		End If
 
 	End Sub
