@@ -39,6 +39,8 @@ Friend Class DbUpgradeToVs1058
       If lRetCode <> 0 Then
         Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
       End If
+    Else
+      ComUtils.Release(oUserObjMD)
     End If
   End Sub
 End Class
