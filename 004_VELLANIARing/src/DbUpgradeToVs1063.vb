@@ -49,6 +49,8 @@ Friend Class DbUpgradeToVs1063
             If lRetCode <> 0 Then
                 Throw New ApplicationException(mdlMain.Company.GetLastErrorCode() & " " & mdlMain.Company.GetLastErrorDescription())
             End If
+        Else
+            AppFX.Utils.ComUtils.Release(oUdo)
         End If
     End Sub
 
