@@ -46,6 +46,8 @@ Friend Class DbUpgradeToVs1064
             If lRetCode <> 0 Then
                 Throw New ApplicationException(mdlMain.Company.GetLastErrorCode() & " " & mdlMain.Company.GetLastErrorDescription())
             End If
+        Else
+            AppFX.Utils.ComUtils.Release(oUdo)
         End If
     End Sub
 
