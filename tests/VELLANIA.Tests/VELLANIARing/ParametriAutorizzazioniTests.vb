@@ -191,6 +191,23 @@ Public Class ParametriAutorizzazioniTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A report whose partner column the settings name wrongly (20251, column 9, which its grid lacks) shows the error and
+    ''' can still be closed.
+    ''' </summary>
+    <Fact>
+    Public Sub DirittiBp_ReportSenzaColonnaBp_SiChiude()
+        Dim catchers = DirittiBp("utente")
+        Try
+            Azienda.Esegui("UPDATE ""@BRABENEX_RPTFRMTYPE"" SET U_CardCodeColId = '9' WHERE U_FormType = '20251'")
+            Avvio.Passo("LoadBpAuthorizationDatas")
+            Azienda.Sessione("form 20251", "close 20251")
+            Assert.False(App.Forms.Cast(Of SAPbouiCOM.Form).Any(Function(f) f.TypeEx = "20251"))
+        Finally
+            For Each c In catchers : Avvio.Stacca(c) : Next
+        End Try
+    End Sub
+
     ''' <summary>A mail server on this machine (SMTP on 127.0.0.1, a free port) for one connection: the lines it was sent.</summary>
     Private Class ServerPosta
         Private ReadOnly _ascolto As New Sockets.TcpListener(IPAddress.Loopback, 0)
