@@ -291,6 +291,21 @@ Public Class ArchivioReportTests
         End Try
     End Sub
 
+    ''' <summary>J56: in the trial balance's second custom export a business partner with no country has an empty country.</summary>
+    <Fact>
+    Public Sub EsportazionePersonalizzata_BilancioDiVerifica_BpSenzaNazione()
+        Prepara()
+        Azienda.Esegui("INSERT INTO OCRY (Code, Name) VALUES ('IT', 'Italia')")
+        Azienda.Esegui("UPDATE OCRD SET Country = NULL WHERE CardCode = 'F002'")
+        Dim catcher As New Ring.CatchEvents()
+        Try
+            Sessione("form 166", "press 166 78", "form 167", "menu 7169", "answer 2", "answer 2")
+            Assert.Contains("Y;F002;Fornitore Due;;0.00;244.00;-244.00;-244.00 EUR", Csv("Bilancio di verifica_*.csv"))
+        Finally
+            Avvio.Stacca(catcher)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' J57: the exchange rate differences CSV has a line for each revalued item: the origin document, the balances, the rate
     ''' applied, the adjusted balance (foreign balance x rate) and the difference; an entry of no document, or not found, says so.
