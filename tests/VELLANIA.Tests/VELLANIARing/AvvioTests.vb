@@ -32,6 +32,16 @@ Public Class AvvioTests
         Assert.DoesNotContain("Aggiornamento database", Azienda.Uscita.ToString().Substring(prima))
     End Sub
 
+    ''' <summary>The leasing contract object keeps its first search column (Code) and gets those of later versions added.</summary>
+    <Fact>
+    Public Sub AggiornamentoDb_ContrattoLeasing_ColonneDiRicercaAggiunte()
+        Avvio.NuovaAzienda("manager")
+
+        Avvio.AggiornaDb(copia:=False)
+
+        Assert.Equal(3, CInt(B1Helper.ExecuteQuery("SELECT COUNT(*) FROM UDO2 WHERE Code = 'BRABENEX_ContrLeasin' AND ColAlias IN ('Code', 'U_DataRiscatto', 'U_AliqAmmortam')").Fields.Item(0).Value))
+    End Sub
+
     ''' <summary>
     ''' With an upgrade pending (SQL Server), the start goes on only after a backup of the company in the last 60 minutes;
     ''' without one it tells the user to make one and stops (mdlMain.CanUpgradeDb).
