@@ -189,7 +189,7 @@ Partial Public Class frmElencoDocumenti
                         ' Each row can hold a different document kind, so the link target is
                         ' switched to this row's ObjType before the link is followed. The "18"
                         ' set in SetControls is only the starting value.
-                        ColDocEntry.LinkedObjectType = grdDoc.DataTable.GetValue(UID_ColObjType, pVal.Row).ToString
+                        ColDocEntry.LinkedObjectType = grdDoc.DataTable.GetValue(UID_ColObjType, grdDoc.GetDataTableRowIndex(pVal.Row)).ToString
                 End Select
             Else
                 Select Case pVal.EventType
