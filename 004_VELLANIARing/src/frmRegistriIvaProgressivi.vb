@@ -338,6 +338,7 @@ Partial Public Class frmRegistriIvaProgressivi
         For Each Id As String In ListaEliminati
             Servizi.ServiziRegistroIvaProgressivo.Elimina(Id)
         Next
+        ListaEliminati.Clear()
     End Sub
 
     Private Function IsModificabile(ByVal riga As Integer) As Boolean
