@@ -94,6 +94,30 @@ Public Class DocumentiTests
     End Sub
 
     ''' <summary>
+    ''' J45: the receipt of December 2025 invoiced in January 2026 for its own 100 leaves nothing to offset: no entry and
+    ''' no error.
+    ''' </summary>
+    <Fact>
+    Public Sub CompensazioneContiAcquisti_SenzaDifferenzaNessunaPrimaNota()
+        Dim catcher = Documenti.Avvia(
+            "UPDATE OADM SET UsePaSys = 'Y'",
+            "INSERT INTO OFPR (AbsEntry, Code, Name, Category, F_RefDate, T_RefDate) VALUES (1, '2025', '2025', '2025', 20250101, 20251231), (2, '2026', '2026', '2026', 20260101, 20261231)",
+            "INSERT INTO OACP (AbsEntry, PeriodCat, FinancYear, Year, PeriodName) VALUES (10, '2025', 20250101, 2025, '2025'), (11, '2026', 20260101, 2026, '2026')",
+            "INSERT INTO NNM1 (Series, ObjectCode, SeriesName) VALUES (30, '30', 'PNPREC'), (31, '30', 'PNCORR')",
+            "INSERT INTO [@BRABENEX_RINGPARAMS] (Code, Name, U_ValoreStringa, U_ValoreIntero) VALUES ('SECPNCCA', 'SECPNCCA', 'S', NULL), ('SECPNCPP', 'SECPNCPP', NULL, 30), ('SECPNCPC', 'SECPNCPC', NULL, 31)",
+            "INSERT INTO OPDN (DocEntry, DocNum, ObjType, DocDate, TaxDate, CardCode, FinncPriod) VALUES (1, 1, '20', 20251220, 20251220, 'F001', 1)",
+            "INSERT INTO PDN1 (DocEntry, LineNum, ItemCode, AcctCode, Quantity, LineTotal) VALUES (1, 0, 'A1', '6010', 10, 100)")
+        Try
+            Azienda.Sessione("form 141", "set 141 4 F001", "set 141 10 20260110", "set 141 38/1/1 A1", "set 141 38/2/1 6011", "set 141 38/11/1 10",
+                             "set 141 38/12/1 100", "set 141 38/BaseType/1 20", "set 141 38/BaseEntry/1 1", "set 141 38/BaseLine/1 0", "press 141 1", "close 141")
+            Assert.Equal("1 0", Documenti.Valore("SELECT (SELECT COUNT(*) FROM OPCH) || ' ' || (SELECT COUNT(*) FROM OJDT)"))
+            Assert.DoesNotContain("Errore durante la creazione delle prime nota di compensazione", Azienda.Uscita.ToString())
+        Finally
+            Documenti.Chiudi(catcher)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' J46: a line's leasing contract is checked against the document its draft is saved for: the draft of an A/P invoice
     ''' with contract CL1 is saved.
     ''' </summary>
