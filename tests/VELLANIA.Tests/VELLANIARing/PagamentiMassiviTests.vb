@@ -235,6 +235,30 @@ Public Class PagamentiMassiviTests
     End Sub
 
     ''' <summary>
+    ''' J15: a company address of 80 characters fills the SEPA file's first address line with its first 70 and goes on
+    ''' in the second.
+    ''' </summary>
+    <Fact>
+    Public Sub FileSepa_IndirizzoLungoSuDueRighe()
+        Prepara()
+        Dim cartella = IO.Path.Combine(IO.Path.GetTempPath(), "sepa-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(cartella)
+        Azienda.Esegui($"UPDATE OADM SET XmlPath = '{cartella}', CompnyAddr = 'Centro Direzionale Milano Due, Palazzo Canova, Scala B, Piano 3 - 20054 Segrate MI'")
+        Azienda.Esegui("INSERT INTO ""@BRABENEX_RINGPARAMS"" (Code, Name, U_ValoreStringa) VALUES ('PMURGFSE', 'PMURGFSE', 'N')")
+        Ring.Servizi.Context.LoadRingParams()
+        Dim frm As New Ring.frmPagamentiMassiviUscita()
+        Azienda.Sessione($"press {USCITA} cmdCarDoc", $"press {USCITA} cmdSelTutt", $"rclick {USCITA} grdPagamen/Sel/0", "answer 1", "menu mnuBRABENEX_DistintaPM_Genera", "answer 1",
+                         $"set {USCITA} txtDistint 1", $"press {USCITA} cmdCarDoc", $"press {USCITA} cmdSelTutt", $"press {USCITA} 43",
+                         "set @last txtDataEs 20261218", "set @last cboMetPag TRF", "set @last cboBanca 1", "set @last 24 SUPP", "answer 1", "press @last cmdOk", "answer 2")
+        Dim file = XDocument.Load(IO.Directory.GetFiles(IO.Path.Combine(cartella, "FilesSEPA")).Single())
+        Dim ns As XNamespace = "urn:CBI:xsd:CBIPaymentRequest.00.04.01"
+        Assert.Equal({"Centro Direzionale Milano Due, Palazzo Canova, Scala B, Piano 3 - 2005", "4 Segrate MI"},
+                     file.Descendants(ns + "Dbtr").Descendants(ns + "AdrLine").Select(Function(e) e.Value))
+        frm.Close()
+        IO.Directory.Delete(cartella, True)
+    End Sub
+
+    ''' <summary>
     ''' J16: an incoming payment of 495 on a customer's instalment of 500 takes the remaining 5 as discount and pays the
     ''' instalment in full; a payment above the residual is refused.
     ''' </summary>
