@@ -89,6 +89,22 @@ Public Class ParametriAutorizzazioniTests
         Assert.Equal({"C001", "C002"}, u.BpConsentiti.OrderBy(Function(c) c))
     End Sub
 
+    ''' <summary>
+    ''' After a save the user still shown is given property 1, another user (Zeta) is shown, then this one again: the
+    ''' property is kept and saved.
+    ''' </summary>
+    <Fact>
+    Public Sub AutorizzazioniBp_ModificaDopoIlSalvataggio_Salvata()
+        Nuova()
+        Azienda.Esegui("INSERT INTO OUSR (USERID, USER_CODE, U_NAME, SUPERUSER, GROUPS, Locked) VALUES (3, 'zeta', 'Zeta', 'N', 0, 'N')")
+        Dim f As New Ring.frmParamAutorizBpUtente()
+        f.Show()
+        Azienda.Sessione("select @last grdUtenti 0", "set @last chkAbilRes Y", "press @last cmdOk", "set @last grdProprie/Sel/0 Y",
+                         "select @last grdUtenti 1", "select @last grdUtenti 0", "press @last cmdOk", "close @last")
+
+        Assert.True(UtenteDM.GetByKey(2).BpProprieta(0))
+    End Sub
+
     ''' <summary>The user's account groupings: restrictions on, the second and third grouping allowed.</summary>
     <Fact>
     Public Sub AutorizzazioniRaggruppamenti_Salvate()
@@ -101,6 +117,23 @@ Public Class ParametriAutorizzazioniTests
         Dim u = UtenteDM.GetByKeyRaggruppamentoConti(2)
         Assert.True(u.RestrizioniRaggruppamentoContiAttive)
         Assert.Equal({"R02", "R03"}, u.CodiciRaggruppamentoContiConsentiti)
+    End Sub
+
+    ''' <summary>
+    ''' After a save the user still shown is given the second grouping, another user (Zeta) is shown, then this one again:
+    ''' the grouping is kept and saved.
+    ''' </summary>
+    <Fact>
+    Public Sub AutorizzazioniRaggruppamenti_ModificaDopoIlSalvataggio_Salvata()
+        Nuova()
+        Azienda.Esegui("INSERT INTO ""@BRABENEX_RAGPIANOCON"" (Code, Name) VALUES ('R01', 'Personale'), ('R02', 'Spese generali')")
+        Azienda.Esegui("INSERT INTO OUSR (USERID, USER_CODE, U_NAME, SUPERUSER, GROUPS, Locked) VALUES (3, 'zeta', 'Zeta', 'N', 0, 'N')")
+        Dim f As New Ring.frmParamAutorizRaggrContiUtente()
+        f.Show()
+        Azienda.Sessione("select @last grdUtenti 0", "set @last chkAbilRes Y", "press @last cmdOk", "set @last grdRaggrup/Sel/1 Y",
+                         "select @last grdUtenti 1", "select @last grdUtenti 0", "press @last cmdOk", "close @last")
+
+        Assert.Equal({"R02"}, UtenteDM.GetByKeyRaggruppamentoConti(2).CodiciRaggruppamentoContiConsentiti)
     End Sub
 
     ''' <summary>
