@@ -130,6 +130,21 @@ Public Class ArchivioReportTests
         End Try
     End Sub
 
+    ''' <summary>J48: the link arrow of a journal entry's row (after the two invoices) opens the journal entry, not an invoice.</summary>
+    <Fact>
+    Public Sub ReportIvaDocumentiCollegati_LinkApreIlTipoDellaRiga()
+        Prepara()
+        Azienda.Esegui("INSERT INTO OJDT (TransId, Number, TransType, RefDate, TaxDate) VALUES (9, 9, '30', 20250315, 20250315)")
+        Azienda.Esegui("INSERT INTO JDT1 (TransId, Line_ID, Account, ShortName, Debit, Credit, VatGroup, VatLine, BaseSum) VALUES (9, 0, '28000', '28000', 11, 0, 'A22', 'Y', 50)")
+        Dim catcher As New Ring.CatchEvents()
+        Try
+            Sessione("form 47", "rclick 47", "menu mnuBRABENEX_DocLinkReportIva", "press @last grdDoc/ObjId/2")
+            Assert.Equal("392", Common.AddOn.sboApp.Forms.ActiveForm.TypeEx)
+        Finally
+            Avvio.Stacca(catcher)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' J49: the additional filters keep the documents posted to the chosen account groups, and those whose payment is (not)
     ''' blocked or whose entry is (not) CONAI; the other rows leave the report.
