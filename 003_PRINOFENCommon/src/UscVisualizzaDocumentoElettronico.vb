@@ -165,7 +165,7 @@ Public Class UscVisualizzaDocumentoElettronico
     Private Sub OpenFile(Guid As Guid)
         Dim dto As DtoAllegato = Allegati.FirstOrDefault(Function(aa) aa.Id = Guid)
         If dto IsNot Nothing Then
-            dto.NomeFileTemporaneo = FileSystemUtils.CreaFileInCartellaTemporanea(dto.Content, dto.Estensione)
+            dto.NomeFileTemporaneo = FileSystemUtils.CreaFileInCartellaTemporanea(dto.Content, dto.Estensione.TrimStart("."c))
             Process.Start(dto.NomeFileTemporaneo)
         End If
     End Sub
