@@ -93,6 +93,7 @@ Namespace Data.Pervasive.Odbc
                     Throw
                 Finally
                     _Conn.Dispose()
+                    _Trans = Nothing
                 End Try
             End If
         End Sub
