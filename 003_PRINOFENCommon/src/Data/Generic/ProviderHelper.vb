@@ -31,6 +31,7 @@ Public Class ProviderHelper
         ' A new connection is created whenever there is none or the current one is not Open,
         ' including after DisconnectAll has disposed it.
         If _Conn Is Nothing OrElse _Conn.State <> ConnectionState.Open Then
+            If _Conn IsNot Nothing Then _Conn.Dispose()
             _Conn = Factory.CreateConnection()
             _Conn.ConnectionString = ContextBase.ConnectionString
             _Conn.Open()
