@@ -35,6 +35,7 @@ Namespace Data.Pervasive.Native
             ' Reuses the shared connection while it is open. A closed or never-created connection
             ' is replaced by a new one.
             If _Conn Is Nothing OrElse _Conn.State <> System.Data.ConnectionState.Open Then
+                If _Conn IsNot Nothing Then _Conn.Dispose()
                 _Conn = New PsqlConnection(ContextBase.ConnectionString)
                 _Conn.Open()
                 ' Must follow Open, because ServerVersion can only be read on an open connection.
