@@ -64,6 +64,7 @@ Public Class ProviderHelper
         ' An open connection is reused. In any other state, a new connection is built from the
         ' current ContextBase.ConnectionString.
         If ((_Conn Is Nothing) OrElse (_Conn.State <> ConnectionState.Open)) Then
+            If (_Conn IsNot Nothing) Then _Conn.Dispose()
             _Conn = New OleDbConnection(ContextBase.ConnectionString)
             _Conn.Open()
         End If
