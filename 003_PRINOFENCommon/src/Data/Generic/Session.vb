@@ -55,14 +55,17 @@ Public Class Session
         ' Decremented before Commit or Rollback, which act only once the count reaches 0.
         _TransCount -= 1
         If _TransCount < 0 Then _TransCount = 0
-        Select Case transactionEndMode
-            Case CloseMode.Commit
-                ProviderHelper.CommitTrans()
-            Case CloseMode.Rollback
-                ProviderHelper.RollbackTrans()
-        End Select
-        ' The session is released only after the transaction has ended.
-        Close()
+        Try
+            Select Case transactionEndMode
+                Case CloseMode.Commit
+                    ProviderHelper.CommitTrans()
+                Case CloseMode.Rollback
+                    ProviderHelper.RollbackTrans()
+            End Select
+        Finally
+            ' The session is released only after the transaction has ended.
+            Close()
+        End Try
     End Sub
 
 #End Region
