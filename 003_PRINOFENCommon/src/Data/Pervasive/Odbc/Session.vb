@@ -28,7 +28,12 @@ Namespace Data.Pervasive.Odbc
         Public Shared Sub OpenWithTransaction()
             ' Open comes first because BeginTrans needs an open connection.
             Open()
-            OpenTransaction()
+            Try
+                OpenTransaction()
+            Catch
+                Close()
+                Throw
+            End Try
         End Sub
 
         ' Creates a BeginTransaction
