@@ -47,7 +47,12 @@ Namespace Data.Pervasive.Native
 
         Public Shared Sub OpenWithTransaction()
             Open()
-            OpenTransaction()
+            Try
+                OpenTransaction()
+            Catch
+                Close()
+                Throw
+            End Try
         End Sub
 
         Private Shared Sub OpenTransaction()
@@ -75,13 +80,16 @@ Namespace Data.Pervasive.Native
                 _TransCount = 0
             End If
 
-            Select Case transactionEndMode
-                Case CloseMode.Commit
-                    ProviderHelper.CommitTrans()
-                Case CloseMode.Rollback
-                    ProviderHelper.RollbackTrans()
-            End Select
-            Close()
+            Try
+                Select Case transactionEndMode
+                    Case CloseMode.Commit
+                        ProviderHelper.CommitTrans()
+                    Case CloseMode.Rollback
+                        ProviderHelper.RollbackTrans()
+                End Select
+            Finally
+                Close()
+            End Try
         End Sub
 
 #End Region
