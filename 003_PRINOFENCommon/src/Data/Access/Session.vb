@@ -64,7 +64,12 @@ Public Class Session
     Public Shared Sub OpenWithTransaction()
         ' The connection must be open before BeginTrans, which uses it.
         Open()
-        OpenTransaction()
+        Try
+            OpenTransaction()
+        Catch
+            Close()
+            Throw
+        End Try
     End Sub
 
     ''' <summary>
@@ -104,16 +109,18 @@ Public Class Session
         _TransCount -= 1
         If (_TransCount < 0) Then _TransCount = 0
 
-        Select Case transactionEndMode
-            Case CloseMode.Commit
-                ProviderHelper.CommitTrans()
-            Case CloseMode.Rollback
-                ProviderHelper.RollbackTrans()
-        End Select
-
-        ' The transaction is ended before the connection closes, because Disconnect disposes the
-        ' connection.
-        Close()
+        Try
+            Select Case transactionEndMode
+                Case CloseMode.Commit
+                    ProviderHelper.CommitTrans()
+                Case CloseMode.Rollback
+                    ProviderHelper.RollbackTrans()
+            End Select
+        Finally
+            ' The transaction is ended before the connection closes, because Disconnect disposes the
+            ' connection.
+            Close()
+        End Try
     End Sub
 
 #End Region
