@@ -60,6 +60,27 @@ Public Class ServiziSchermateTests
         Assert.Contains("riga 2, colonna 1", errore)
     End Sub
 
+    <Fact>
+    Public Sub Csv_DataGiornoMeseERigaCorta_DataTenutaERigaSegnalata()
+        Dim cartella = CartellaWindows()
+        Dim csv = ScriviCsv(cartella, "1;Rossi Srl;5;03/02/2024" & vbCrLf & "2;Verdi" & vbCrLf)
+        File.AppendAllText("/" & cartella.TrimStart("\"c).Replace("\", "/") & "/Schema.ini", "Col4=Data Date" & vbCrLf)
+        Dim errori As New List(Of String)
+        Dim handler As ServiziCsv.ErroreCsvManualEventHandler = Sub(e) errori.Add(e)
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        AddHandler ServiziCsv.ErroreCsvManual, handler
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Dim dt = ServiziCsv.GetDataFromCsv(csv, False, ";")
+            Assert.Equal(New Date(2024, 2, 3), dt.Rows(0)("Data"))
+            Assert.Equal("Verdi", dt.Rows(1)("Ragione sociale"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+            RemoveHandler ServiziCsv.ErroreCsvManual, handler
+        End Try
+        Assert.Contains("riga 2, colonna 3", Assert.Single(errori))
+    End Sub
+
     Public Enum TipoOggetto
         Articolo
     End Enum
