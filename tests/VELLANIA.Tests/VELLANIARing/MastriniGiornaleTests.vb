@@ -299,6 +299,26 @@ Public Class MastriniGiornaleTests
     End Sub
 
     ''' <summary>
+    ''' J58: on the provisional ledger the link arrow of a row's document number opens it as that row's kind: the draft
+    ''' invoice opens as the draft, in the A/R invoice's form.
+    ''' </summary>
+    <Fact>
+    Public Sub MastriniProvvisori_LinkDocumentoDellaRiga()
+        Dim catcher As New Ring.CatchEvents()
+        Avvio.Passo("SetEventFilters")
+        Try
+            Azienda.Sessione("form 10000809", "set 10000809 7 C001", "set 10000809 15 Y", "set 10000809 17 20260101",
+                             "rclick 10000809", "menu mnuBRABENEX_RptMastriniProvvisori")
+            Dim prima = Azienda.Uscita.ToString().Length
+            Azienda.Sessione("press BRABENEX_MastrProvvi grdMastr/IdDoc/4")
+            Assert.Contains("(133) opened: Fattura cliente", Uscita(prima))
+            Assert.DoesNotContain("(141) opened", Uscita(prima))
+        Finally
+            Avvio.Stacca(catcher)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' J59: the ledger selection with business partners C001 to C002 from 01/02/2026 to 15/02/2026 and the opening
     ''' balance: from the start of the business C001 opens at 1500 (1000 + 500), from the start of the financial year at 500
     ''' (January only); then 1200 or 200 after the payment. Partners with no movement: nothing to show, and no window.
