@@ -258,7 +258,7 @@ Public Class DXLayoutHelperDB
             Dim view As BaseView
 
             For i As Integer = 0 To griglia.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView).Count - 1
-                view = griglia.ViewCollection(i)
+                view = griglia.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView).ElementAt(i)
 
                 'Se la view non ha tag, non può essere serializzata. Non serve nemmeno proseguire perchè se non ha una tag non serve al fine di serializzatzione.
                 If view.Tag IsNot Nothing Then
@@ -309,7 +309,7 @@ Public Class DXLayoutHelperDB
         If idFrm.Length > 0 Then Lay.IDForm = idFrm
 
         For i As Integer = 0 To gc.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView).Count - 1
-            Lay.Figli.Add(getLayoutFiglio(gc.ViewCollection(i)))
+            Lay.Figli.Add(getLayoutFiglio(gc.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView).ElementAt(i)))
         Next
 
         ' Every layout saved here is private to the user who creates it.
