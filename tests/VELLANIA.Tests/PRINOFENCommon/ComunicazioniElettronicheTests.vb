@@ -40,6 +40,29 @@ Public Class ComunicazioniElettronicheTests
     End Sub
 
     <Fact>
+    Public Sub F24_TributoAggiuntoDopoIlPagamento_PagamentoECodaConIlNuovoSaldo()
+        Dim percorso = Path.GetTempFileName()
+        Dim flusso As New ServiziF24Telematico.FlussoF24()
+        flusso.SetRecordTesta("MITT1", "AE", New Date(2026, 2, 10), "F24", "RIF01", "MITT1")
+        Dim delega = flusso.IstanziaNuovaDelega()
+        delega.SetDatiContribuente("01234567890", "Rossi Srl", "", "", "", "", "", Nothing, 1)
+        delega.SetDomicilioFiscaleAltriDati("Milano", "MI", "Via Roma 1", New Date(2026, 2, 16), True, "", "")
+        delega.AddErario(Tracciati.TributoSezioneErario.IVA_Mensile_Gennaio, "2026", 1250.4D, 0D, "", "")
+        delega.SetPagamento("01600", "000012345678", "x", Tracciati.FlagFirmatario.AltriCasi, "rssmra80a01f205x", Tracciati.TitolarePagamento.Contribuente)
+        delega.SetGestioneInvioAttestazionePagamento("rssmra80a01f205x", "03069", "01600", "cli1", Tracciati.DestinatarioStampa.TitolareContoCorrenteDiAddebito, "Rossi")
+        delega.AddErario(Tracciati.TributoSezioneErario.IVA_Mensile_Febbraio, "2026", 100D, 0D, "", "")
+        flusso.AddDelega(delega)
+        flusso.ScriviFile(percorso)
+
+        Dim righe = File.ReadAllLines(percorso)
+        File.Delete(percorso)
+        ' Section balance, payment record and trailer all hold 1250.40 + 100.00.
+        Assert.Contains("000000000135040", righe(5))
+        Assert.Contains("000000000135040", righe(6))
+        Assert.Equal("0000001" & "000000000135040", righe(8).Substring(45, 22))
+    End Sub
+
+    <Fact>
     Public Sub F24_SettimoTributo_RifiutatoEContribuenteConNomeERagioneSociale_Rifiutato()
         Dim flusso As New ServiziF24Telematico.FlussoF24()
         flusso.SetRecordTesta("MITT1", "AE", Date.Today, "X", "R", "MITT1")
