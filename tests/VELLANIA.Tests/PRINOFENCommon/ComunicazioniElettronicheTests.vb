@@ -4,7 +4,7 @@ Imports PRINOFEN.Common.Servizi.ComunicazioniElettroniche
 Imports Xunit
 Imports Tracciati = PRINOFEN.Common.Servizi.ComunicazioniElettroniche.ServiziF24Telematico.Tracciati
 
-''' <summary>003's own writers of the F24 payment file (J21) and of the SEPA payment request (J15).</summary>
+''' <summary>003's own writers of the F24 payment file (J21), of the RiBa collection file and of the SEPA payment request (J15).</summary>
 Public Class ComunicazioniElettronicheTests
 
     <Fact>
@@ -75,6 +75,27 @@ Public Class ComunicazioniElettronicheTests
         Next
         Assert.Throws(Of ComponentModel.DataAnnotations.ValidationException)(
             Sub() delega.AddErario(Tracciati.TributoSezioneErario.IVA_Mensile_Marzo, "2026", 7D, 0D, "", ""))
+    End Sub
+
+    <Fact>
+    Public Sub RiBa_EffettoRifiutatoEdEffettoSenzaSportello_NumeratiSenzaBuchi()
+        Dim cartella = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(cartella)
+        Dim riba As New ServiziCBIDisposizioniIncassoRiBa()
+        riba.InizializzaDistinta(1, "A1B2C", 3069, 1600, "000012345678", "Azienda Spa", "Via Roma 1", "20100", "Milano", "01234567890")
+        Assert.Throws(Of ApplicationException)(
+            Sub() riba.AggiungiEffetto(New Date(2026, 3, 31), 0D, 5428, 11101, "C001", False, "EUR", "Cliente Srl", "09876543210", "Via Po 2", 10100, "Torino TO", "", "Fattura 12"))
+        ' The bank branch description is optional.
+        riba.AggiungiEffetto(New Date(2026, 3, 31), 150D, 5428, 11101, "C001", False, "EUR", "Cliente Srl", "09876543210", "Via Po 2", 10100, "Torino TO", Nothing, "Fattura 12")
+        riba.Salva(cartella, False)
+
+        Dim righe = File.ReadAllLines(Directory.GetFiles(cartella).Single())
+        Directory.Delete(cartella, True)
+        ' Header, the payment's seven records, trailer.
+        Assert.Equal(9, righe.Length)
+        Assert.Equal(" 140000001", righe(1).Substring(0, 10))
+        ' One disposition in the trailer.
+        Assert.Equal("0000001", righe(8).Substring(45, 7))
     End Sub
 
     <Fact>
