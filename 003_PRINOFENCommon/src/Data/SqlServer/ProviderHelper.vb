@@ -41,6 +41,7 @@ Namespace Data.SqlServer
                 ' An open connection is reused, so repeated calls are cheap.
                 ' ContextBase.Initialize must run first, because the connection string is read
                 ' here.
+                If _Conn IsNot Nothing Then _Conn.Dispose()
                 _Conn = New SqlConnection(ContextBase.ConnectionString)
                 _Conn.Open()
             End If
@@ -284,7 +285,12 @@ Namespace Data.SqlServer
         Public Shared Sub OpenWithTransaction()
             ' The connection must be open before BeginTransaction, hence this order.
             Open()
-            OpenTransaction()
+            Try
+                OpenTransaction()
+            Catch
+                Close()
+                Throw
+            End Try
         End Sub
 #End Region
 
