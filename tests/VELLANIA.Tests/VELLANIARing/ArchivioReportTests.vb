@@ -130,6 +130,21 @@ Public Class ArchivioReportTests
         End Try
     End Sub
 
+    ''' <summary>J48: the link arrow of a journal entry's row (after the two invoices) opens the journal entry, not an invoice.</summary>
+    <Fact>
+    Public Sub ReportIvaDocumentiCollegati_LinkApreIlTipoDellaRiga()
+        Prepara()
+        Azienda.Esegui("INSERT INTO OJDT (TransId, Number, TransType, RefDate, TaxDate) VALUES (9, 9, '30', 20250315, 20250315)")
+        Azienda.Esegui("INSERT INTO JDT1 (TransId, Line_ID, Account, ShortName, Debit, Credit, VatGroup, VatLine, BaseSum) VALUES (9, 0, '28000', '28000', 11, 0, 'A22', 'Y', 50)")
+        Dim catcher As New Ring.CatchEvents()
+        Try
+            Sessione("form 47", "rclick 47", "menu mnuBRABENEX_DocLinkReportIva", "press @last grdDoc/ObjId/2")
+            Assert.Equal("392", Common.AddOn.sboApp.Forms.ActiveForm.TypeEx)
+        Finally
+            Avvio.Stacca(catcher)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' J49: the additional filters keep the documents posted to the chosen account groups, and those whose payment is (not)
     ''' blocked or whose entry is (not) CONAI; the other rows leave the report.
@@ -286,6 +301,21 @@ Public Class ArchivioReportTests
                           "Y;F001;Fornitore Uno;Italia;50.00;122.00;-72.00;-72.00 EUR", "Y;F002;Fornitore Due;Italia;0.00;244.00;-244.00;-244.00 EUR",
                           "Y;A28000;IVA a credito;;66.00;0.00;66.00;66.00 EUR", "Y;C40100;Acquisti merci;;100.00;0.00;100.00;100.00 EUR",
                           "Y;C40200;Consulenze;;200.00;0.00;200.00;200.00 EUR"}, Csv("Bilancio di verifica_*.csv"))
+        Finally
+            Avvio.Stacca(catcher)
+        End Try
+    End Sub
+
+    ''' <summary>J56: in the trial balance's second custom export a business partner with no country has an empty country.</summary>
+    <Fact>
+    Public Sub EsportazionePersonalizzata_BilancioDiVerifica_BpSenzaNazione()
+        Prepara()
+        Azienda.Esegui("INSERT INTO OCRY (Code, Name) VALUES ('IT', 'Italia')")
+        Azienda.Esegui("UPDATE OCRD SET Country = NULL WHERE CardCode = 'F002'")
+        Dim catcher As New Ring.CatchEvents()
+        Try
+            Sessione("form 166", "press 166 78", "form 167", "menu 7169", "answer 2", "answer 2")
+            Assert.Contains("Y;F002;Fornitore Due;;0.00;244.00;-244.00;-244.00 EUR", Csv("Bilancio di verifica_*.csv"))
         Finally
             Avvio.Stacca(catcher)
         End Try

@@ -64,6 +64,7 @@ Public Class ProviderHelper
         ' An open connection is reused. In any other state, a new connection is built from the
         ' current ContextBase.ConnectionString.
         If ((_Conn Is Nothing) OrElse (_Conn.State <> ConnectionState.Open)) Then
+            If (_Conn IsNot Nothing) Then _Conn.Dispose()
             _Conn = New OleDbConnection(ContextBase.ConnectionString)
             _Conn.Open()
         End If
@@ -280,8 +281,10 @@ Public Class ProviderHelper
 
 #Region "Gestione dei parametri"
 	Public Shared Sub AddNewPar(ByRef pars As List(Of OleDbParameter), ByVal parName As String, ByVal parType As SqlDbType, ByVal value As Object)
-		Dim p As New OleDbParameter(parName, CObj(parType))
-		p.Value = value
+		Dim p As New OleDbParameter()
+		p.ParameterName = parName
+		p.DbType = New Global.System.Data.SqlClient.SqlParameter(parName, parType).DbType
+		p.Value = If(value, DBNull.Value)
 		' Parameters are appended in call order, which is the order OLE DB binds them.
 		pars.Add(p)
 	End Sub

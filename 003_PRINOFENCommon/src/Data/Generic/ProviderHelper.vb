@@ -31,6 +31,7 @@ Public Class ProviderHelper
         ' A new connection is created whenever there is none or the current one is not Open,
         ' including after DisconnectAll has disposed it.
         If _Conn Is Nothing OrElse _Conn.State <> ConnectionState.Open Then
+            If _Conn IsNot Nothing Then _Conn.Dispose()
             _Conn = Factory.CreateConnection()
             _Conn.ConnectionString = ContextBase.ConnectionString
             _Conn.Open()
@@ -64,6 +65,7 @@ Public Class ProviderHelper
                 Throw
             Finally
                 _Conn.Dispose()
+                _Trans = Nothing
             End Try
         End If
     End Sub
@@ -311,7 +313,11 @@ Public Class ProviderHelper
 
     Public Shared Function GetNextKey(fieldName As String, tableName As String) As String
         ' Rows whose value is not numeric are skipped, so CInt below can parse the maximum.
-        Dim result As Object = ExecuteScalarCommand("SELECT MAX(" & fieldName & ") FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1")
+        Dim data As DataTable = ExecuteDataTable("SELECT " & fieldName & " FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1", Nothing, CMD_TIMEOUT)
+        Dim result As Object = Nothing
+        For Each row As DataRow In data.Rows
+            If Not IsDBNull(row(0)) AndAlso (result Is Nothing OrElse CInt(row(0)) > CInt(result)) Then result = row(0)
+        Next
         If result Is Nothing OrElse IsDBNull(result) Then
             Return "1"
         Else

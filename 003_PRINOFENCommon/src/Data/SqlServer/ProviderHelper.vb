@@ -41,6 +41,7 @@ Namespace Data.SqlServer
                 ' An open connection is reused, so repeated calls are cheap.
                 ' ContextBase.Initialize must run first, because the connection string is read
                 ' here.
+                If _Conn IsNot Nothing Then _Conn.Dispose()
                 _Conn = New SqlConnection(ContextBase.ConnectionString)
                 _Conn.Open()
             End If
@@ -284,7 +285,12 @@ Namespace Data.SqlServer
         Public Shared Sub OpenWithTransaction()
             ' The connection must be open before BeginTransaction, hence this order.
             Open()
-            OpenTransaction()
+            Try
+                OpenTransaction()
+            Catch
+                Close()
+                Throw
+            End Try
         End Sub
 #End Region
 
@@ -307,15 +313,18 @@ Namespace Data.SqlServer
             ' Decremented first because ProviderHelper acts only when the count reaches 0.
             _TransCount -= 1
             If _TransCount < 0 Then _TransCount = 0
-            Select Case transactionEndMode
-                Case CloseMode.Commit
-                    ProviderHelper.CommitTrans()
-                Case CloseMode.Rollback
-                    ProviderHelper.RollbackTrans()
-            End Select
-            ' This also closes the session, so pair OpenWithTransaction with Close(mode), not with
-            ' plain Close.
-            Close()
+            Try
+                Select Case transactionEndMode
+                    Case CloseMode.Commit
+                        ProviderHelper.CommitTrans()
+                    Case CloseMode.Rollback
+                        ProviderHelper.RollbackTrans()
+                End Select
+            Finally
+                ' This also closes the session, so pair OpenWithTransaction with Close(mode), not with
+                ' plain Close.
+                Close()
+            End Try
         End Sub
 #End Region
 

@@ -35,6 +35,7 @@ Namespace Data.Pervasive.Native
             ' Reuses the shared connection while it is open. A closed or never-created connection
             ' is replaced by a new one.
             If _Conn Is Nothing OrElse _Conn.State <> System.Data.ConnectionState.Open Then
+                If _Conn IsNot Nothing Then _Conn.Dispose()
                 _Conn = New PsqlConnection(ContextBase.ConnectionString)
                 _Conn.Open()
                 ' Must follow Open, because ServerVersion can only be read on an open connection.
@@ -100,6 +101,7 @@ Namespace Data.Pervasive.Native
                     Throw
                 Finally
                     _Conn.Dispose()
+                    _Trans = Nothing
                 End Try
             End If
         End Sub
@@ -283,7 +285,7 @@ Namespace Data.Pervasive.Native
 
             ' Only values that ISNUMERIC accepts take part, so non-numeric keys in the same column
             ' are ignored.
-            esito = ExecuteScalarCommand("SELECT MAX(" & fieldName & ") FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1")
+            esito = ExecuteScalarCommand("SELECT MAX(CONVERT(" & fieldName & ", SQL_INTEGER)) FROM " & tableName & " WHERE ISNUMERIC(" & fieldName & ")=1")
 
             If esito Is Nothing Then
                 ret = "1"

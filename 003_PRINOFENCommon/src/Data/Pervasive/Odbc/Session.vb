@@ -28,7 +28,12 @@ Namespace Data.Pervasive.Odbc
         Public Shared Sub OpenWithTransaction()
             ' Open comes first because BeginTrans needs an open connection.
             Open()
-            OpenTransaction()
+            Try
+                OpenTransaction()
+            Catch
+                Close()
+                Throw
+            End Try
         End Sub
 
         ' Creates a BeginTransaction
@@ -56,14 +61,16 @@ Namespace Data.Pervasive.Odbc
             If _TransCount < 0 Then
                 _TransCount = 0
             End If
-            Select Case transactionEndMode
-                Case CloseMode.Commit
-                    ProviderHelper.CommitTrans()
-                Case CloseMode.Rollback
-                    ProviderHelper.RollbackTrans()
-            End Select
-
-            Close()
+            Try
+                Select Case transactionEndMode
+                    Case CloseMode.Commit
+                        ProviderHelper.CommitTrans()
+                    Case CloseMode.Rollback
+                        ProviderHelper.RollbackTrans()
+                End Select
+            Finally
+                Close()
+            End Try
         End Sub
 
         Friend Shared ReadOnly Property SessionCount As Integer
