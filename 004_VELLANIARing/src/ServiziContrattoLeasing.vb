@@ -745,7 +745,7 @@ Friend Class ServiziContrattoLeasing
     ''' Produces one row per contract per year, from the start year up to the earlier of the dataAl
     ''' year and the end year. Each year is evaluated at 31 December.
     ''' </summary>
-    Public Class ProspettoArticolo2474
+    Public Class ProspettoArticolo2427
         Public Shared Function GetReport(numeroContratto As String, dataAl As Date, includiContrattiConclusi As Boolean) As CrystalDecisions.CrystalReports.Engine.ReportDocument
             Dim ai As SAPbobsCOM.AdminInfo
             ai = Company.GetCompanyService.GetAdminInfo()
@@ -963,7 +963,7 @@ Friend Class ServiziContrattoLeasing
             ' G1 is the residual at the end of the previous year; G2 applies only in the start
             ' year.
             If contratto.DataInizio.Year <> anno Then
-                dto.ValoreG1 = ProspettoArticolo2474.GetValoreA(contratto, pianoAmmortamento, anno - 1)
+                dto.ValoreG1 = ProspettoArticolo2427.GetValoreA(contratto, pianoAmmortamento, anno - 1)
             Else
                 dto.ValoreG2 = contratto.ValoreBene - contratto.ImportoCanoneAnticipato
             End If

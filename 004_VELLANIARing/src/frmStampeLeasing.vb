@@ -213,7 +213,7 @@ Partial Friend Class frmStampeLeasing
     Private Sub StampaArticolo2427()
         ' The date text is converted with StringToDate; ControllaDati has already made sure it is
         ' not empty. The include-concluded flag goes to the report unchanged.
-        ServiziAnteprimaStampa.MostraReport(ServiziContrattoLeasing.ProspettoArticolo2474.GetReport(txtNumeroContratto.String, StringToDate(txtAllaData.String), chkIncludiConclusi.Checked), "Prospetto leasing art. 2427", RingParams.StampeFiscali.AnteprimaDiStampaInPDF)
+        ServiziAnteprimaStampa.MostraReport(ServiziContrattoLeasing.ProspettoArticolo2427.GetReport(txtNumeroContratto.String, StringToDate(txtAllaData.String), chkIncludiConclusi.Checked), "Prospetto leasing art. 2427", RingParams.StampeFiscali.AnteprimaDiStampaInPDF)
     End Sub
 
     Private Sub StampaOIC()

@@ -5,7 +5,7 @@ Imports CrystalDecisions.CrystalReports.Engine
 
 ''' <summary>
 ''' Typed wrapper over the report rptProspettoLeasingArt2427.rpt. Its data source is a list of DtoRptLeasing2427 (a row per contract and year); its
-''' parameters are the company's name, address and VAT number (ServiziContrattoLeasing.ProspettoArticolo2474.GetReport).
+''' parameters are the company's name, address and VAT number (ServiziContrattoLeasing.ProspettoArticolo2427.GetReport).
 ''' </summary>
 Public Class rptProspettoLeasingArt2427
     Inherits ReportClass

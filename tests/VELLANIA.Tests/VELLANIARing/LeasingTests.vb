@@ -113,7 +113,7 @@ Public Class LeasingTests
     ''' </summary>
     <Fact>
     Public Sub Stampe_Art2427EOIC()
-        Dim rpt = Ring.ServiziContrattoLeasing.ProspettoArticolo2474.GetReport("CL-001", New Date(2026, 12, 31), False)
+        Dim rpt = Ring.ServiziContrattoLeasing.ProspettoArticolo2427.GetReport("CL-001", New Date(2026, 12, 31), False)
         Assert.Equal({"2025 14335.77 2000.00 18000.00", "2026 15001.82 4000.00 14000.00"}, rpt.Rows.DataView.Cast(Of DataRowView).Select(
                      Function(r) $"{r("DtoRptLeasing2427.Anno")} {CDec(r("DtoRptLeasing2427.ValoreA")):0.00} {CDec(r("DtoRptLeasing2427.ValoreD")):0.00} {CDec(r("DtoRptLeasing2427.ValoreComplessivo")):0.00}").ToArray())
         Dim oic = Ring.ServiziContrattoLeasing.ProspettoOIC.GetReport("CL-001", New Date(2025, 12, 31), False)
