@@ -6,13 +6,13 @@ Imports VELLANIA.Ring.Servizi
 
 Public Class ServiziLiquidazioneIva
 
-    Public Class F42Telematico
+    Public Class F24Telematico
 
         ''' <summary>
-        ''' Costruisce il nome del file f42 in funzione del progressivo passato.
+        ''' Costruisce il nome del file F24 in funzione del progressivo passato.
         ''' Il formato del nome file è anno_PeriodoLiquidazioneIva_progressivo.F24
         ''' </summary>
-        ''' <returns>Il nome del file F42</returns>
+        ''' <returns>Il nome del file F24</returns>
         Public Shared Function BuildFileName(ByVal liquidazione As LiquidazioneIVA, ByVal progressivo As Integer) As String
             ' The same settlement and progressivo always give the same name. progressivo is
             ' what tells repeated files for one period apart.

@@ -522,7 +522,7 @@ Partial Friend Class frmLiquidazioneIvaCreaFileF24
             gfn.OverwritePrompt = True
             gfn.Title = "Indicare la cartella di salvataggio"
 
-            gfn.FileName = Servizi.ServiziLiquidazioneIva.F42Telematico.BuildFileName(_Liquidazione, progressivo)
+            gfn.FileName = Servizi.ServiziLiquidazioneIva.F24Telematico.BuildFileName(_Liquidazione, progressivo)
             gfn.ShowDialog()
             nomeFile = gfn.FileName
         End Using
@@ -544,7 +544,7 @@ Partial Friend Class frmLiquidazioneIvaCreaFileF24
             ' Copies the form into ValoriDefault before the file is built, so the file and the
             ' saved defaults use the same values.
             Me.FormToEntity()
-            Servizi.ServiziLiquidazioneIva.F42Telematico.GeneraFile( _
+            Servizi.ServiziLiquidazioneIva.F24Telematico.GeneraFile( _
                             _Liquidazione, _
                             dataCreazione, _
                             fileName, _

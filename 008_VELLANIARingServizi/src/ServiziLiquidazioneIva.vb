@@ -899,7 +899,7 @@ Public Class ServiziLiquidazioneIva
     ''' Builds and writes an F24 electronic payment file holding one delega for the settlement's
     ''' VAT payable.
     ''' </summary>
-    Public Class F42Telematico
+    Public Class F24Telematico
         ''' <summary>
         ''' Every required value is checked before any file is built, and the first missing one
         ''' stops with its message.
