@@ -119,9 +119,8 @@ Partial Public Class CatchReportFinanziariGriglia
 
               Case 2
                 AddOn.StatusBarMsg("Operazione in corso...", SAPbouiCOM.BoMessageTime.bmt_Long, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
-                ' Exports column 8 (the same value as UID_ColPrimaColonna) and the second column,
-                ' without trial-balance filtering.
-                EsportaCsv(Mtx, 8, UID_ColSecondaColonna, Form.Title, False)
+                ' Exports the first and the second column, without trial-balance filtering.
+                EsportaCsv(Mtx, UID_ColPrimaColonna, UID_ColSecondaColonna, Form.Title, False)
                 AddOn.StatusBarMsg("Operazione completata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                 BubbleEvent = False
               Case 3
