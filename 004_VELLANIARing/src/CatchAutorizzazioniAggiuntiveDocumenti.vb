@@ -72,13 +72,13 @@ Partial Public NotInheritable Class CatchAutorizzazioniAggiuntiveDocumenti
                     ' The check runs before the add, so setting BubbleEvent to False stops the
                     ' document from being written.
                     Case BoEventTypes.et_FORM_DATA_ADD
-                        If BusinessObjectInfo.Type = ObjectType.oPurchaseInvoices.ToString Then
+                        If BusinessObjectInfo.Type = ObjectType.oPurchaseInvoices Then
                             If Not AbilitatoCreazioneFatturaEntrata() Then
                                 BubbleEvent = False
                                 sboApp.MessageBox("Utente non abilitato alla creazione di una fattura in entrata.")
                             End If
                         End If
-                        If BusinessObjectInfo.Type = ObjectType.oInvoices.ToString Then
+                        If BusinessObjectInfo.Type = ObjectType.oInvoices Then
                             If Not AbilitatoCreazioneFatturaVendita() Then
                                 BubbleEvent = False
                                 sboApp.MessageBox("Utente non abilitato alla creazione di una fattura di vendita.")

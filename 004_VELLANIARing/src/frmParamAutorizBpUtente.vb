@@ -624,7 +624,7 @@ Partial Public Class frmParamAutorizBpUtente
                     Next
                 End With
 
-                PRINOFEN.Common.AppFX.Utils.ComUtils.Release(CType(bp, Object))
+                PRINOFEN.Common.AppFX.Utils.ComUtils.Release(bp)
 
                 Me.EnableControls(o.AbilitaRestrizioniBp)
                 ' Once a user is shown, the main checkbox is enabled whatever its value; the other
@@ -777,7 +777,7 @@ Partial Public Class frmParamAutorizBpUtente
                         Return False
                     End If
                 Next
-                PRINOFEN.Common.AppFX.Utils.ComUtils.Release(CType(bp, Object))
+                PRINOFEN.Common.AppFX.Utils.ComUtils.Release(bp)
 
             End If
         Next
