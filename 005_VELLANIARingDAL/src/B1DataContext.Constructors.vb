@@ -1,5 +1,5 @@
 Imports System.Data.Common
-Imports VellaNia.Common.DAL
+Imports VELLANIA.Common.DAL
 Imports VELLANIA.Ring.Entities
 
 
