@@ -14,7 +14,7 @@ using Context = VELLANIA.Ring.Servizi.Context;
 namespace VELLANIA.Api.Tests.VELLANIARingPublicApi
 {
     /// <summary>
-    /// The public API as a caller uses it (J65 Ambiente.Inizializza, J66 and J67 Stampa) on a company of the data API
+    /// The public API as a caller uses it (Ambiente.Inizializza, LiquidazioneIvaApi.Stampa and RegistroIvaApi.Stampa) on a company of the data API
     /// stand-in that the add-on's DB upgrade has prepared at the given version: its install record (holding a licence
     /// key) and its settings table, made through DbUtil as the upgrade steps make them. The licence server's stand-in
     /// refuses every key, so the prints stop at the licence check.
@@ -50,7 +50,7 @@ namespace VELLANIA.Api.Tests.VELLANIARingPublicApi
         static void Inizializza(Company company) =>
             Ambiente.Inizializza(new InizializzaAmbienteModelloInput { SboCompany = company, InstallationId = "INST-1", SystemId = "SYS-1" });
 
-        /// <summary>J65: on an up-to-date company the environment takes the company and reads the add-on's settings.</summary>
+        /// <summary>On an up-to-date company the environment takes the company and reads the add-on's settings.</summary>
         [Fact]
         public void Inizializza_AziendaAggiornata()
         {
@@ -62,7 +62,7 @@ namespace VELLANIA.Api.Tests.VELLANIARingPublicApi
             Assert.Equal(Ring.BO.EnumModalitaIVA.Trimestrale, Context.RingParams.LiquidazioneIVA.Modalita);
         }
 
-        /// <summary>J65: a company whose add-on tables are older than this build asks for the add-on's DB upgrade first.</summary>
+        /// <summary>A company whose add-on tables are older than this build asks for the add-on's DB upgrade first.</summary>
         [Fact]
         public void Inizializza_AziendaDaAggiornare_Rifiutata()
         {
@@ -72,7 +72,7 @@ namespace VELLANIA.Api.Tests.VELLANIARingPublicApi
             Assert.StartsWith("La struttura del database di Ring non è aggiornata", ex.Message);
         }
 
-        /// <summary>J66: the settlement print is refused by the licence check, and no settlement is computed or stored.</summary>
+        /// <summary>The settlement print is refused by the licence check, and no settlement is computed or stored.</summary>
         [Fact]
         public void LiquidazioneIvaStampa_LicenzaRifiutata()
         {
@@ -86,7 +86,7 @@ namespace VELLANIA.Api.Tests.VELLANIARingPublicApi
             Assert.StartsWith("Controllo licenza di Ring fallito", ex.Message);
         }
 
-        /// <summary>J67: the register print is refused by the licence check.</summary>
+        /// <summary>The register print is refused by the licence check.</summary>
         [Fact]
         public void RegistroIvaStampa_LicenzaRifiutata()
         {

@@ -4,7 +4,7 @@ Imports PRINOFEN.Common.Servizi.ComunicazioniElettroniche
 Imports Xunit
 Imports Tracciati = PRINOFEN.Common.Servizi.ComunicazioniElettroniche.ServiziF24Telematico.Tracciati
 
-''' <summary>003's own writers of the F24 payment file (J21), of the RiBa collection file and of the SEPA payment request (J15).</summary>
+''' <summary>003's own writers of the F24 payment file, of the RiBa collection file and of the SEPA payment request.</summary>
 Public Class ComunicazioniElettronicheTests
 
     <Fact>

@@ -5,7 +5,7 @@ Imports PRINOFEN.Common.Servizi
 Imports PRINOFEN.Common.Servizi.ComunicazioniElettroniche
 Imports Xunit
 
-''' <summary>The services behind 003's screens (J73): CSV viewer, notes, translations, electronic invoices.</summary>
+''' <summary>The services behind 003's screens: CSV viewer, notes, translations, electronic invoices.</summary>
 <Collection("Schermate")>
 Public Class ServiziSchermateTests
 

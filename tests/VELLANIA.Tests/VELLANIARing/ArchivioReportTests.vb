@@ -5,7 +5,7 @@ Imports VELLANIA.Common.DAL
 Imports Xunit
 
 ''' <summary>
-''' The attachments archive and the extras on the client's reports (J40, J47-J51, J56, J57, J60), run as the client runs
+''' The attachments archive and the extras on the client's reports, run as the client runs
 ''' them: the client's forms are opened by the session script and the catchers CatchEvents attaches at their load act on
 ''' them; the reports' rows come from the company database.
 ''' </summary>
@@ -14,7 +14,7 @@ Public Class ArchivioReportTests
     Implements IDisposable
 
     ''' <summary>
-    ''' J40: on an A/P invoice the user adds an attachment (refused while the description is missing), then a second one from
+    ''' On an A/P invoice the user adds an attachment (refused while the description is missing), then a second one from
     ''' the attachments list: each file is copied into the archive folder as ObjType_DocEntry_DocProg and recorded; the list
     ''' shows both.
     ''' </summary>
@@ -45,7 +45,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J40: after a document is added the user is asked whether to archive it only when the setting asks for it; a journal
+    ''' After a document is added the user is asked whether to archive it only when the setting asks for it; a journal
     ''' entry is never asked (CatchArcPrimaNota).
     ''' </summary>
     <Theory>
@@ -67,7 +67,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J47: "Salva allegati con nome" on the purchase analysis merges, in the report's order, the PDF attachments of the
+    ''' "Salva allegati con nome" on the purchase analysis merges, in the report's order, the PDF attachments of the
     ''' chosen attribute into the file the user names (an attachment that is no PDF, or whose file is gone, is left out);
     ''' "Documenti senza allegato" lists the documents lacking the chosen attribute.
     ''' </summary>
@@ -91,7 +91,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J47: each report reads the documents from its own columns: the general ledger (501, its journal lines) and the VAT
+    ''' Each report's archive tools read the documents from its own columns: the general ledger (501, its journal lines) and the VAT
     ''' report (47, its VAT lines, heading rows left out) find 102 once (501 has three lines of it), not 101, without a DDT.
     ''' </summary>
     <Theory>
@@ -112,7 +112,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J48: the VAT report of linked documents takes the VAT lines of the report (not its heading rows), parses their amounts
+    ''' The VAT report of linked documents takes the VAT lines of the report (not its heading rows), parses their amounts
     ''' in the local currency and adds each document's linked document.
     ''' </summary>
     <Fact>
@@ -130,7 +130,7 @@ Public Class ArchivioReportTests
         End Try
     End Sub
 
-    ''' <summary>J48: the link arrow of a journal entry's row (after the two invoices) opens the journal entry, not an invoice.</summary>
+    ''' <summary>In the VAT report of linked documents the link arrow of a journal entry's row (after the two invoices) opens the journal entry, not an invoice.</summary>
     <Fact>
     Public Sub ReportIvaDocumentiCollegati_LinkApreIlTipoDellaRiga()
         Prepara()
@@ -146,7 +146,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J49: the additional filters keep the documents posted to the chosen account groups, and those whose payment is (not)
+    ''' The additional filters keep the documents posted to the chosen account groups, and those whose payment is (not)
     ''' blocked or whose entry is (not) CONAI; the other rows leave the report.
     ''' </summary>
     <Theory>
@@ -166,7 +166,7 @@ Public Class ArchivioReportTests
         End Try
     End Sub
 
-    ''' <summary>J49: "Sblocca pagamento" on a row of an invoice whose payment is blocked unblocks it; a second time says so.</summary>
+    ''' <summary>"Sblocca pagamento" on a row of an invoice whose payment is blocked unblocks it; a second time says so.</summary>
     <Fact>
     Public Sub SbloccaPagamento_FatturaBloccata_Sbloccata()
         Prepara()
@@ -182,7 +182,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J50: a user restricted to the SERV accounts sees in the purchase analysis only the invoices posted to them; a
+    ''' A user restricted to the SERV accounts sees in the purchase analysis only the invoices posted to them; a
     ''' superuser, restricted the same way, sees all.
     ''' </summary>
     <Theory>
@@ -204,7 +204,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J51: from the sales analysis, one mail for each customer with summary addresses (to a mail server on this machine,
+    ''' From the sales analysis, one mail for each customer with summary addresses (to a mail server on this machine,
     ''' named by the settings): the HTML summary of its documents, their invoice attachments merged into one PDF, the
     ''' settings' blind copy; a BP activity lists the documents. A customer with no address gets nothing. A press of OK asks
     ''' once for confirmation; "No" sends nothing.
@@ -243,7 +243,7 @@ Public Class ArchivioReportTests
                      "Fattura numero 202 del 17.03.2025" & vbCrLf & "Nota di credito numero 301 del 25.03.2025" & vbCrLf, Valore("SELECT Notes FROM OCLG"))
     End Sub
 
-    ''' <summary>J51: without an e-mail address of the user who sends, nothing is sent and no activity is recorded.</summary>
+    ''' <summary>Without an e-mail address of the user who sends, no sales summary is sent and no activity is recorded.</summary>
     <Fact>
     Public Sub RiepilogoFatturato_UtenteSenzaEmail_NienteInviato()
         Dim archivio = Prepara()
@@ -263,7 +263,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J56: the custom export of the balance sheet writes a CSV of its account rows (not the headings): the account marked
+    ''' The custom export of the balance sheet writes a CSV of its account rows (not the headings): the account marked
     ''' by its group (A assets, P liabilities), its name, the current and previous year's balance as numbers.
     ''' </summary>
     <Fact>
@@ -280,7 +280,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J56: the trial balance gets the custom exports only when opened as the annual report (its criteria form 166):
+    ''' The trial balance gets the custom exports only when opened as the annual report (its criteria form 166):
     ''' the first leaves out the business partners, the second lists them after their control account with their country.
     ''' </summary>
     <Fact>
@@ -306,7 +306,7 @@ Public Class ArchivioReportTests
         End Try
     End Sub
 
-    ''' <summary>J56: in the trial balance's second custom export a business partner with no country has an empty country.</summary>
+    ''' <summary>In the trial balance's second custom export a business partner with no country has an empty country.</summary>
     <Fact>
     Public Sub EsportazionePersonalizzata_BilancioDiVerifica_BpSenzaNazione()
         Prepara()
@@ -322,7 +322,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J57: the exchange rate differences CSV has a line for each revalued item: the origin document, the balances, the rate
+    ''' The exchange rate differences CSV has a line for each revalued item: the origin document, the balances, the rate
     ''' applied, the adjusted balance (foreign balance x rate) and the difference; an entry of no document, or not found, says so.
     ''' </summary>
     <Fact>
@@ -341,7 +341,7 @@ Public Class ArchivioReportTests
     End Sub
 
     ''' <summary>
-    ''' J60: the documents the user leaves out of the VAT transactions communication are stored as excludable (not before:
+    ''' The documents the user leaves out of the VAT transactions communication are stored as excludable (not before:
     ''' deselecting refuses while changes are unsaved); on the next report "deselect" leaves them out again, and the formal
     ''' checks look only at the business partners of the documents included.
     ''' </summary>

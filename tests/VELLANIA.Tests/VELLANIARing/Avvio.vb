@@ -23,7 +23,7 @@ Friend Module Avvio
     End Function
 
     ''' <summary>
-    ''' The DB upgrade of the start (J03), then the settings it reloads. A new company takes a copy of the one the first
+    ''' The DB upgrade of the start, then the settings it reloads. A new company takes a copy of the one the first
     ''' upgrade of the run made for the same user (the upgrade takes seconds), unless copia is False.
     ''' </summary>
     Sub AggiornaDb(Optional riparazione As Boolean = False, Optional copia As Boolean = True)

@@ -2,7 +2,7 @@ Imports VELLANIA.Common
 Imports VELLANIA.Common.DAL
 Imports Xunit
 
-''' <summary>The start on a new company database (J01): its DB upgrade (J03, J04) and the superuser gate of the menus (J08).</summary>
+''' <summary>The start on a new company database: its DB upgrade and repair and the superuser gate of the menus.</summary>
 <Collection("Azienda")>
 Public Class AvvioTests
 

@@ -2,14 +2,14 @@ Imports VELLANIA.Common.DAL
 Imports Xunit
 
 ''' <summary>
-''' Drafts of invoices and credit notes (J26, J27, J38, J39): made from the add-on's menus on the client's document forms,
+''' Drafts of invoices and credit notes: made from the add-on's menus on the client's document forms,
 ''' saved and turned into documents there or all at once.
 ''' </summary>
 <Collection("Azienda")>
 Public Class BozzeTests
 
     ''' <summary>
-    ''' J26, J38: "Nuova bozza fattura fornitore" opens the A/P invoice form as a new draft ("Crea bozza" in place of Add);
+    ''' "Nuova bozza fattura fornitore" opens the A/P invoice form as a new draft ("Crea bozza" in place of Add);
     ''' the draft saved is an A/P invoice draft of the supplier with its line (100). Opened again, the draft refuses the
     ''' client's navigation menus, saves itself with "Salva bozza", and becomes the invoice only once the warning is
     ''' confirmed: the invoice has the draft's line and the reference typed since, the draft is gone.
@@ -43,7 +43,7 @@ Public Class BozzeTests
     End Sub
 
     ''' <summary>
-    ''' J39: on a new A/P invoice the supplier's drafts are counted beside its code (two); the link lists them and the
+    ''' On a new A/P invoice the supplier's drafts are counted beside its code (two); the link lists them and the
     ''' second one opens in the invoice form as a draft. A supplier without drafts shows no hint.
     ''' </summary>
     <Fact>
@@ -68,7 +68,7 @@ Public Class BozzeTests
     End Sub
 
     ''' <summary>
-    ''' J27: of the two drafts of March (122 and 61) the first is checked and turned into an A/P invoice (122), the second
+    ''' Of the two drafts of March (122 and 61) the first is checked and turned into an A/P invoice (122), the second
     ''' stays; the check lists each draft's lines by account and VAT code (100 + 22 = 122); the list of documents made shows
     ''' the invoice. Transforming with no draft chosen is refused, and so is the second, which has no document date.
     ''' </summary>

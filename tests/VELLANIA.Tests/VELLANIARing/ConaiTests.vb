@@ -2,7 +2,7 @@ Imports System.Data
 Imports Xunit
 
 ''' <summary>
-''' CONAI (J35, J41) on a company the add-on's DB upgrade has prepared: A/P invoice 1 of 10/03/2026 from F001 (packaging
+''' CONAI on a company the add-on's DB upgrade has prepared: A/P invoice 1 of 10/03/2026 from F001 (packaging
 ''' 1000 on 6200, transport 100 on 6300, VAT 242), posted by entry 1; A/P credit note 1 of 20/03/2026 (packaging returned,
 ''' 200 on 6200, VAT 44), posted by entry 2. The client's saving of its documents is not rebuilt: they are written as it
 ''' writes them, and the session says the form added them.
@@ -34,7 +34,7 @@ Public Class ConaiTests
     End Function
 
     ''' <summary>
-    ''' J41: ticked on the invoice's form, the CONAI box flags the lines of its entry on the accounts of its lines (6200, 6300),
+    ''' Ticked on the invoice's form, the CONAI box flags the lines of its entry on the accounts of its lines (6200, 6300),
     ''' not VAT or the supplier; on the credit note's form, the line on 6200. Unticked, the invoice's entry stays as it is.
     ''' </summary>
     <Fact>
@@ -59,7 +59,7 @@ Public Class ConaiTests
     End Function
 
     ''' <summary>
-    ''' J35: the CONAI purchases of March 2026, once flagged: entry 1, 1100 in debit (the flagged lines' sum) with the
+    ''' The CONAI purchases of March 2026, once flagged: entry 1, 1100 in debit (the flagged lines' sum) with the
     ''' invoice's number and total, and entry 2, 200 in credit with the credit note's. February has none: the screen says so.
     ''' </summary>
     <Fact>

@@ -1,8 +1,8 @@
 Imports Xunit
 
 ''' <summary>
-''' The add-on's tools on the client's invoice forms (J42, J44, J45, J46) and the checks the ERP's transaction notification
-''' runs through the add-on's procedure when a document is added from its form (J46, J54, J55, J61).
+''' The add-on's tools on the client's invoice forms and the checks the ERP's transaction notification
+''' runs through the add-on's procedure when a document is added from its form.
 ''' </summary>
 <Collection("Azienda")>
 Public Class DocumentiTests
@@ -15,7 +15,7 @@ Public Class DocumentiTests
         "INSERT INTO PCH1 (DocEntry, LineNum, Dscription, AcctCode, LineTotal, U_BRABENEX_RateoRisc) VALUES (7, 0, 'Canone', '6010', 100, 'N'), (7, 1, 'Canone', '6010', 100, 'N')"}
 
     ''' <summary>
-    ''' J42: on invoice 7 the row menu opens the line's user fields; the second line, without accrual period, takes leasing
+    ''' On invoice 7 the row menu opens the line's user fields; the second line, without accrual period, takes leasing
     ''' contract CL-001 alone; an end before the start is refused and nothing is written; then the accrual period 2026 is
     ''' applied to every line, and the form, read again, shows it.
     ''' </summary>
@@ -41,7 +41,7 @@ Public Class DocumentiTests
     End Sub
 
     ''' <summary>
-    ''' J44: invoice 7 is linked to invoices 8 and 9 (those that may be linked), a second link to 8 is refused; the list of
+    ''' Invoice 7 is linked to invoices 8 and 9 (those that may be linked), a second link to 8 is refused; the list of
     ''' linked documents shows both, and 8 is unlinked from it.
     ''' </summary>
     <Fact>
@@ -62,7 +62,7 @@ Public Class DocumentiTests
     End Sub
 
     ''' <summary>
-    ''' J45: a goods receipt of December 2025 (10 pieces, 100 on account 6010) invoiced in January 2026 for 120 (account
+    ''' A goods receipt of December 2025 (10 pieces, 100 on account 6010) invoiced in January 2026 for 120 (account
     ''' 6011): the previous period's entry debits 6010 with the difference 20 and credits 6011, the current period's entry
     ''' reverses it, each in its series, linked to each other. An invoice whose quantity differs from the receipt's makes
     ''' none, nor does a draft saved from the form (its key 1, invoice 1's).
@@ -94,7 +94,7 @@ Public Class DocumentiTests
     End Sub
 
     ''' <summary>
-    ''' J45: the receipt of December 2025 invoiced in January 2026 for its own 100 leaves nothing to offset: no entry and
+    ''' The receipt of December 2025 invoiced in January 2026 for its own 100 leaves nothing to offset: no entry and
     ''' no error.
     ''' </summary>
     <Fact>
@@ -118,7 +118,7 @@ Public Class DocumentiTests
     End Sub
 
     ''' <summary>
-    ''' J46: a line's leasing contract is checked against the document its draft is saved for: the draft of an A/P invoice
+    ''' A line's leasing contract is checked against the document its draft is saved for: the draft of an A/P invoice
     ''' with contract CL1 is saved.
     ''' </summary>
     <Fact>
@@ -135,7 +135,7 @@ Public Class DocumentiTests
     End Sub
 
     ''' <summary>
-    ''' J46 (CatchServiziDocumenti): with "read the payment block from the partner" on, an A/P invoice added for F001, whose
+    ''' CatchServiziDocumenti: with "read the payment block from the partner" on, an A/P invoice added for F001, whose
     ''' payments are blocked for reason 3, takes that block; a draft saved from the form (its key 1) leaves invoice 1 unblocked.
     ''' </summary>
     <Fact>
@@ -162,7 +162,7 @@ Public Class DocumentiTests
     End Function
 
     ''' <summary>
-    ''' J54, J46: A22 is blocked for series FF2 from the series form; an A/P invoice of that series with A22 is refused by
+    ''' A22 is blocked for series FF2 from the series form; an A/P invoice of that series with A22 is refused by
     ''' the transaction notification and nothing is written, with V22 it is added.
     ''' </summary>
     <Fact>
@@ -183,7 +183,7 @@ Public Class DocumentiTests
     End Sub
 
     ''' <summary>
-    ''' J55: with journal entries locked for series group 2, an A/P invoice of series FF is refused; the series form offers
+    ''' With journal entries locked for series group 2, an A/P invoice of series FF is refused; the series form offers
     ''' no unlock on a series of group 1, refuses it on an A/R series, and unlocks FF for the user, after which the invoice is
     ''' added.
     ''' </summary>
@@ -209,7 +209,7 @@ Public Class DocumentiTests
     End Sub
 
     ''' <summary>
-    ''' J61: F001's declaration of intent for 2026 (up to 1500) is saved from the partner's form, once its amount is given,
+    ''' F001's declaration of intent for 2026 (up to 1500) is saved from the partner's form, once its amount is given,
     ''' and its consumption is recalculated from invoice 11 (1000 under the declaration's VAT code ADI, 300 under A22).
     ''' An invoice of 800 under ADI would exceed it and is refused until the user suspends the block; then it is added and
     ''' the declaration has consumed 1800.

@@ -5,7 +5,7 @@ Imports VELLANIA.Ring.Servizi
 Imports Xunit
 
 ''' <summary>
-''' The VAT screens (J17-J24) opened from the add-on's menu on a company its DB upgrade has prepared, with January 2026's
+''' The VAT screens opened from the add-on's menu on a company its DB upgrade has prepared, with January 2026's
 ''' documents: a sales invoice of 1000 + 220 VAT (series 1), a sales credit note of 100 + 22 (series 2), a purchase
 ''' invoice of 500 + 110 (series 3), a purchase credit note of 50 + 11 (series 4) and a purchase of 2000 without VAT
 ''' under the plafond (art. 8c, series 3). Worked out by hand: output VAT 220 - 22 = 198 on 900 taxable, input VAT
@@ -90,7 +90,7 @@ Public Class IvaTests
     End Sub
 
     ''' <summary>
-    ''' J17: a purchase register with a reverse-charge category is refused; without it, it is saved with its series.
+    ''' A purchase register with a reverse-charge category is refused; without it, it is saved with its series.
     ''' </summary>
     <Fact>
     Public Sub RegistroIvaDefinizione_Salva()
@@ -107,7 +107,7 @@ Public Class IvaTests
     End Sub
 
     ''' <summary>
-    ''' J18: a last page before the first is refused; a right one is saved, and a progressive removed from the grid is
+    ''' On the VAT register progressives a last page before the first is refused; a right one is saved, and a progressive removed from the grid is
     ''' deleted on OK.
     ''' </summary>
     <Fact>
@@ -127,7 +127,7 @@ Public Class IvaTests
     End Sub
 
     ''' <summary>
-    ''' J19: the final print of the sales register lists January's invoice (1000, 220) and credit note (100, 22) and
+    ''' The final print of the sales register lists January's invoice (1000, 220) and credit note (100, 22) and
     ''' writes its progressive; the same period can't be printed again.
     ''' </summary>
     <Fact>
@@ -150,7 +150,7 @@ Public Class IvaTests
     End Sub
 
     ''' <summary>
-    ''' J20: the settlement is refused while a register of the period is not printed in final; then it is computed
+    ''' The settlement is refused while a register of the period is not printed in final; then it is computed
     ''' (198 owed, 99 deductible, 99 payable; plafond 2000 used of 10000), stored and printed, its last page recorded.
     ''' </summary>
     <Fact>
@@ -174,7 +174,7 @@ Public Class IvaTests
     End Sub
 
     ''' <summary>
-    ''' J21: the F24 file of January's settlement pays 99.00 under tax code 6001 (VAT of January) from the house bank;
+    ''' The F24 file of January's settlement pays 99.00 under tax code 6001 (VAT of January) from the house bank;
     ''' without the sender's SIA code no file is made.
     ''' </summary>
     <Fact>
@@ -198,7 +198,7 @@ Public Class IvaTests
     End Sub
 
     ''' <summary>
-    ''' J22: the VAT transfer journal voucher closes output VAT 198 (debit) and input VAT 99 (credit) against the
+    ''' The VAT transfer journal voucher closes output VAT 198 (debit) and input VAT 99 (credit) against the
     ''' balance account (credit 99), dated the period's last day; without a balance account in the settings it is refused.
     ''' </summary>
     <Fact>
@@ -224,7 +224,7 @@ Public Class IvaTests
     End Sub
 
     ''' <summary>
-    ''' J23: the first quarter's communication in monthly mode: a module a month; January's taxable sales 900 and
+    ''' The first quarter's communication in monthly mode: a module a month; January's taxable sales 900 and
     ''' purchases 2450, VAT 198 owed, 99 deducted, 99 to pay.
     ''' </summary>
     <Fact>
@@ -249,7 +249,7 @@ Public Class IvaTests
     End Sub
 
     ''' <summary>
-    ''' J23's modes: the file can be made in monthly mode; in quarterly mode the grid shows the quarter with the interest
+    ''' The communication's modes: the file can be made in monthly mode; in quarterly mode the grid shows the quarter with the interest
     ''' column, and no file button. A quarter whose settlement is missing is refused.
     ''' </summary>
     <Theory>
@@ -271,7 +271,7 @@ Public Class IvaTests
     End Sub
 
     ''' <summary>
-    ''' J24: the plafond summary of 2026 lists each settlement's plafond: January starts from 10000 and uses 2000,
+    ''' The plafond summary of 2026 lists each settlement's plafond: January starts from 10000 and uses 2000,
     ''' February starts from the 8000 left.
     ''' </summary>
     <Fact>

@@ -3,7 +3,7 @@ Imports VELLANIA.Ring.BO
 Imports Xunit
 
 ''' <summary>
-''' Leasing (J31-J34) on a company the add-on's DB upgrade has prepared, with contract CL-001 of lessor F001: signed on
+''' Leasing on a company the add-on's DB upgrade has prepared, with contract CL-001 of lessor F001: signed on
 ''' 15/06/2025, from 01/07/2025 to 30/06/2028 (1096 days), a maxi-instalment of 3000 and 36 monthly instalments of 500
 ''' (6 in the first year), asset 20000, buyout 1000 on 30/06/2028, VAT 22% all deductible, depreciation 10% the first year
 ''' and 20% the others: (3000 + 36 * 500) / 1096 = 19.16 deductible a day; flat interest (36 * 500 + 1000 - (20000 - 3000))
@@ -40,7 +40,7 @@ Public Class LeasingTests
     End Function
 
     ''' <summary>
-    ''' J31: a new contract is refused without its periodic instalment, then added with its number in capitals and its daily
+    ''' A new contract is refused without its periodic instalment, then added with its number in capitals and its daily
     ''' deductible instalment, 400 * 36 / 1096 = 13.14; CL-001, which has documents, can't be deleted; renamed, its number
     ''' changes on its record and on its invoices' lines, and the form shows it.
     ''' </summary>
@@ -66,7 +66,7 @@ Public Class LeasingTests
     End Sub
 
     ''' <summary>
-    ''' J32 from the screen: the plan of 2025 counts 184 days, 184 * 19.16 = 3525.44 deductible, against the maxi-instalment
+    ''' The leasing schedule from the screen: the plan of 2025 counts 184 days, 184 * 19.16 = 3525.44 deductible, against the maxi-instalment
     ''' and the year's 3000 of instalments: 2474.56 deferred, carried into 2026 (365 days, 6993.40); its documents (the link on
     ''' the year's instalments) are the two invoices. At 31/12/2025 the deferral is the same, and its vouchers move 2474.56
     ''' from 6100 to the deferral account 1810 on 31/12/2025 and back on 01/01/2026.
@@ -91,7 +91,7 @@ Public Class LeasingTests
     End Sub
 
     ''' <summary>
-    ''' J33: after 31/12/2025 are due 6 - 2 received = 4 instalments of 2025, 12 of 2026 and 2027, the 6 left of the 36 in
+    ''' After 31/12/2025 are due 6 - 2 received = 4 instalments of 2025, 12 of 2026 and 2027, the 6 left of the 36 in
     ''' 2028 and the buyout: 2000, 6000, 6000, 3000 + 1000, 18000 in all, 21960 with VAT.
     ''' </summary>
     <Fact>
@@ -107,7 +107,7 @@ Public Class LeasingTests
     End Sub
 
     ''' <summary>
-    ''' J34: the art. 2427 schedule at 31/12/2026 has a row a year: in 2026 the residual debt is 20000 - 3000 - 3000 + the
+    ''' The art. 2427 schedule at 31/12/2026 has a row a year: in 2026 the residual debt is 20000 - 3000 - 3000 + the
     ''' flat interest of 2025 and 2026 (2000 / 1096 * 549 = 1001.82), 15001.82; depreciation 4000 (20%), 6000 so far, value
     ''' 14000. The OIC schedule's deferral (D) of 2025 is the plan's, 2474.56. No date: nothing printed, the screen says so.
     ''' </summary>

@@ -2,7 +2,7 @@ Imports VELLANIA.Common.DAL
 Imports Xunit
 
 ''' <summary>
-''' The licence checks of the start (mdlMain.ControllaLicenza, ControllaLicenzaUtente, MessaggioDemo: J06, J07) on a
+''' The licence checks of the start (mdlMain.ControllaLicenza, ControllaLicenzaUtente, MessaggioDemo) on a
 ''' company the DB upgrade has installed the add-on on.
 ''' </summary>
 <Collection("Azienda")>

@@ -1,7 +1,7 @@
 Imports VELLANIA.Common.DAL
 Imports Xunit
 
-''' <summary>The user seats screen (J07) and the DB reset wizard (J05) on a company the add-on's DB upgrade has prepared.</summary>
+''' <summary>The user seats screen and the DB reset wizard on a company the add-on's DB upgrade has prepared.</summary>
 <Collection("Azienda")>
 Public Class LicenzaResetTests
 

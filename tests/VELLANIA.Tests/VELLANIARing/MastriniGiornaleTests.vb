@@ -5,7 +5,7 @@ Imports VELLANIA.Ring.DAL
 Imports Xunit
 
 ''' <summary>
-''' Ledgers and the stamped journal (J25, J29, J30, J58, J59) on a company the add-on's DB upgrade has prepared, with these
+''' Ledgers and the stamped journal on a company the add-on's DB upgrade has prepared, with these
 ''' journal entries (accounts 1000 bank, 1100 customers, 2100 suppliers, 2900 capital, 4000 sales, 5000 purchases):
 '''   1  31/12/2025 series 12  C001 debit 1000 / 2900            (opening)
 '''   2  31/12/2025 series 12  2900 / F001 credit 400            (opening)
@@ -88,10 +88,10 @@ Public Class MastriniGiornaleTests
         Return GiornaleBollatoProgressivoDM.GetAll().Select(Function(p) $"{p.Periodo} {p.Anno} pag. {p.PaginaIniziale}-{p.PaginaFinale} righe {p.RigaIniziale}-{p.RigaFinale} {p.SaldoDare:0}/{p.SaldoAvere:0}").ToArray()
     End Function
 
-    ' ---- J25: ledger print ----
+    ' ---- ledger print ----
 
     ''' <summary>
-    ''' J25: business partners C001 to C002 from 01/01/2026, every series (the call the screen's Stampa makes): the report
+    ''' Business partners C001 to C002 from 01/01/2026, every series (the call the screen's Stampa makes): the report
     ''' gets each partner's movements, ordered by code, and C001's opening balance of 1000 (31/12/2025); C002 has none.
     ''' By hand, C001 runs 1000, 1500, 1200 and C002 0, 200. No end date prints as 31/12/3000.
     ''' </summary>
@@ -150,10 +150,10 @@ Public Class MastriniGiornaleTests
         frm.Close()
     End Sub
 
-    ' ---- J29, J30: the stamped journal ----
+    ' ---- the stamped journal ----
 
     ''' <summary>
-    ''' J30: January, then February, printed in definitive (the screen, preview as PDF, browser client). January starts at
+    ''' January, then February, printed in definitive (the screen, preview as PDF, browser client). January starts at
     ''' page 1, line 1 and ends at line 4 with 700 / 700; February goes on from there: page 2, lines 5-8, totals carried to
     ''' 1250 / 1250 (the entries of 10/02 and 12/02). The report gets February's four lines and the carried figures.
     ''' </summary>
@@ -229,7 +229,7 @@ Public Class MastriniGiornaleTests
     End Sub
 
     ''' <summary>
-    ''' J29: the progressives screen lists each definitive print; February, the last, is edited and saved (page 3, line
+    ''' The progressives screen lists each definitive print; February, the last, is edited and saved (page 3, line
     ''' 9), a last page before the first is refused, and January, followed by February, keeps its figures. Then February is
     ''' deleted from its row's context menu.
     ''' </summary>
@@ -254,10 +254,10 @@ Public Class MastriniGiornaleTests
         End Try
     End Sub
 
-    ' ---- J58, J59: ledgers from the client's forms ----
+    ' ---- ledgers from the client's forms ----
 
     ''' <summary>
-    ''' J58: C001's account balance from 01/01/2026, "Mastrini con registrazioni provvisorie" from its context menu: the
+    ''' C001's account balance from 01/01/2026, "Mastrini con registrazioni provvisorie" from its context menu: the
     ''' opening 1000, then 1500 and 1200 after the posted entries, 1350 after the voucher waiting in its batch and 1430
     ''' after the draft invoice, each marked provisional.
     ''' </summary>
@@ -279,7 +279,7 @@ Public Class MastriniGiornaleTests
     End Sub
 
     ''' <summary>
-    ''' J58 from 21/02/2026: C001 opens at 1350, its posted entries (1200) and the voucher waiting in its batch (150) both
+    ''' The same ledgers from 21/02/2026: C001 opens at 1350, its posted entries (1200) and the voucher waiting in its batch (150) both
     ''' coming before that day; then 1430 after the draft invoice.
     ''' </summary>
     <Fact>
@@ -299,7 +299,7 @@ Public Class MastriniGiornaleTests
     End Sub
 
     ''' <summary>
-    ''' J58: on the provisional ledger the link arrow of a row's document number opens it as that row's kind: the draft
+    ''' On the provisional ledger the link arrow of a row's document number opens it as that row's kind: the draft
     ''' invoice opens as the draft, in the A/R invoice's form.
     ''' </summary>
     <Fact>
@@ -319,7 +319,7 @@ Public Class MastriniGiornaleTests
     End Sub
 
     ''' <summary>
-    ''' J59: the ledger selection with business partners C001 to C002 from 01/02/2026 to 15/02/2026 and the opening
+    ''' The ledger selection with business partners C001 to C002 from 01/02/2026 to 15/02/2026 and the opening
     ''' balance: from the start of the business C001 opens at 1500 (1000 + 500), from the start of the financial year at 500
     ''' (January only); then 1200 or 200 after the payment. Partners with no movement: nothing to show, and no window.
     ''' </summary>

@@ -4,7 +4,7 @@ Imports VELLANIA.Common.DAL
 Imports Xunit
 
 ''' <summary>
-''' Mass payments (J13-J16) and the catchers of the client's payment forms (J52, J53), on a company the DB upgrade has
+''' Mass payments and the catchers of the client's payment forms, on a company the DB upgrade has
 ''' installed the add-on on, with a house bank (10201), two suppliers and a customer with their bank accounts, and open
 ''' instalments: A/P invoice 1 of F001 in two of 610 (due 15/12/2026 and 15/01/2027), 2 of F002 of 500 (20/12), 3 of F001
 ''' of 300 whose payment is blocked, 4 of F001 of 300 (30/12); A/R invoice 1 of C001 in two of 500.
@@ -55,7 +55,7 @@ Public Class PagamentiMassiviTests
     End Function
 
     ''' <summary>
-    ''' J13: the screen opens on suppliers, its combos listing the outgoing payment methods and the suppliers' groups; the
+    ''' The mass outgoing payments screen opens on suppliers, its combos listing the outgoing payment methods and the suppliers' groups; the
     ''' open, unblocked A/P instalments are listed by due date; registering three of them makes one vendor payment
     ''' a supplier in one transaction (F001: 610 + 610 = 1220 on instalments 1 and 2 of invoice 1; F002: 500), and those
     ''' instalments are then paid.
@@ -134,7 +134,7 @@ Public Class PagamentiMassiviTests
     End Sub
 
     ''' <summary>
-    ''' J14: a batch made from two instalments (00000001), a third added by its number, one removed (not all: that is
+    ''' A batch made from two instalments (00000001), a third added by its number, one removed (not all: that is
     ''' refused), unlocked, found again in the list of open batches; paying the whole batch closes it; another batch is
     ''' deleted with its instalments.
     ''' </summary>
@@ -196,7 +196,7 @@ Public Class PagamentiMassiviTests
     End Sub
 
     ''' <summary>
-    ''' J15: the SEPA payment request of a batch of all four instalments, grouped as the settings store it (PMURGFSE): N one
+    ''' The SEPA payment request of a batch of all four instalments, grouped as the settings store it (PMURGFSE): N one
     ''' transfer an instalment (610, 500, 300, 610), D one a document (invoice 1: 1220), F one a supplier (F001: 1520);
     ''' the grouping shows on the screen, the file holds the total 2020, and the batch is then locked on the house bank's
     ''' account with the execution date. A grouping the user chooses instead (scelta) makes the file and is saved as the
@@ -235,7 +235,7 @@ Public Class PagamentiMassiviTests
     End Sub
 
     ''' <summary>
-    ''' J15: a company address of 80 characters fills the SEPA file's first address line with its first 70 and goes on
+    ''' A company address of 80 characters fills the SEPA file's first address line with its first 70 and goes on
     ''' in the second.
     ''' </summary>
     <Fact>
@@ -259,7 +259,7 @@ Public Class PagamentiMassiviTests
     End Sub
 
     ''' <summary>
-    ''' J16: an incoming payment of 495 on a customer's instalment of 500 takes the remaining 5 as discount and pays the
+    ''' An incoming payment of 495 on a customer's instalment of 500 takes the remaining 5 as discount and pays the
     ''' instalment in full; a payment above the residual is refused.
     ''' </summary>
     <Fact>
@@ -278,7 +278,7 @@ Public Class PagamentiMassiviTests
         frm.Close()
     End Sub
 
-    ''' <summary>J52: on the client's outgoing payment (426) ticking a payment-blocked A/P invoice is refused; another is ticked.</summary>
+    ''' <summary>On the client's outgoing payment (426) ticking a payment-blocked A/P invoice is refused; another is ticked.</summary>
     <Fact>
     Public Sub PagamentoUscita_FatturaBloccataRifiutata()
         Prepara()
@@ -298,7 +298,7 @@ Public Class PagamentiMassiviTests
     End Sub
 
     ''' <summary>
-    ''' J53: after a payment is added on 426 (outgoing) or 170 (incoming), the settings enabled for that direction, the user
+    ''' After a payment is added on 426 (outgoing) or 170 (incoming), the settings enabled for that direction, the user
     ''' is asked for the bank charges and the journal entry opens prefilled from the payment (dates, number, reference, the
     ''' settings' transaction code, the partner's name, the transfer account); not enabled, nothing is asked.
     ''' </summary>

@@ -3,8 +3,8 @@ Imports VELLANIA.Ring.DAL
 Imports Xunit
 
 ''' <summary>
-''' The settings screen with every tab (J09), the BP and account-grouping authorisations per user (J10, J11), the attachment
-''' attributes table (J12), and the BP rights they give on data load, choose-from-lists and report grids (J62-J64), on a
+''' The settings screen with every tab, the BP and account-grouping authorisations per user, the attachment
+''' attributes table, and the BP rights they give on data load, choose-from-lists and report grids, on a
 ''' company the add-on's DB upgrade has prepared. Business partners: C001 and F001 have property 1, C002 and C003 none.
 ''' </summary>
 <Collection("Azienda")>

@@ -2,7 +2,7 @@ Imports VELLANIA.Ring.BO
 Imports Xunit
 
 ''' <summary>
-''' Accruals and deferrals (J28, J43) on a company the add-on's DB upgrade has prepared: A/P invoice 1 of 01/10/2025, a line
+''' Accruals and deferrals on a company the add-on's DB upgrade has prepared: A/P invoice 1 of 01/10/2025, a line
 ''' of 1500 (VAT deductible) on 5000 whose competence runs from 01/10/2025 to 31/03/2026, 182 days (92 in 2025, 90 in 2026);
 ''' A/R invoice 1 of 15/01/2026, a line of 920 on 4000 from 01/11/2025 to 31/01/2026, 92 days (61 in 2025, 31 in 2026).
 ''' Journal entry series 20 (2025, the default) and 21 (2026).
@@ -38,7 +38,7 @@ Public Class RateiRiscontiTests
     End Function
 
     ''' <summary>
-    ''' J28 from the screen: the deferral at 31/12/2025 of the A/P invoice (unprocessed documents of 2025) keeps the 90 days of
+    ''' From the accruals and deferrals screen: the deferral at 31/12/2025 of the A/P invoice (unprocessed documents of 2025) keeps the 90 days of
     ''' 2026: 1500 / 182 * 92 = 758.24 in 2025, 741.76 left. Nothing ticked, nothing is posted; ticked, the closing voucher of
     ''' 31/12/2025 (the default series preselected) credits 5000 and debits the deferral account 1810 with 741.76, the opening one of 01/01/2026 reverses it
     ''' (its cost line an accrual line from 01/01/2026 to 31/03/2026); the invoice then counts as processed.
@@ -108,7 +108,7 @@ Public Class RateiRiscontiTests
     End Sub
 
     ''' <summary>
-    ''' J43: the accrual entries of the A/P invoice (posted: entries 1 and 2 name it as their master) are listed from the
+    ''' The accrual entries of the A/P invoice (posted: entries 1 and 2 name it as their master) are listed from the
     ''' invoice's form; the A/R invoice has none.
     ''' </summary>
     <Fact>

@@ -1,7 +1,7 @@
 Imports Xunit
 
 ''' <summary>
-''' J46: the client's document and journal-entry forms are checked row by row before they are saved
+''' The client's document and journal-entry forms are checked row by row before they are saved
 ''' (CatchValidazioneDocumento, CatchValidazionePrimaNota, attached by CatchEvents when the form loads).
 ''' </summary>
 <Collection("Azienda")>

@@ -4,7 +4,7 @@ Imports VELLANIA.ServiceLayerClient.Exceptions
 Imports Xunit
 
 ''' <summary>
-''' The group VAT settlement reads its subsidiaries through the Service Layer (J68, J69): a parent company and two
+''' The group VAT settlement reads its subsidiaries through the Service Layer: a parent company and two
 ''' subsidiaries, each prepared as the add-on's DB upgrade leaves it, with a user "sl" whose password the parent's group
 ''' settings hold (encrypted, as the settings screen stores it), and the amounts each subsidiary's January settlement
 ''' transferred to the parent. The Service Layer's stand-in serves the subsidiaries' databases; its URL is in the parent's
@@ -69,7 +69,7 @@ Public Class LiquidazioneIvaDiGruppoTests
     End Sub
 
     ''' <summary>
-    ''' J68: January's group settlement lists the parent (whose own settlement is missing) and each subsidiary under the
+    ''' January's group settlement lists the parent (whose own settlement is missing) and each subsidiary under the
     ''' name its Service Layer gives, with the amounts its settlement transferred (the transferred credit as the
     ''' subsidiary's debit, the transferred debit as its credit), in name order.
     ''' </summary>
@@ -88,7 +88,7 @@ Public Class LiquidazioneIvaDiGruppoTests
         Assert.Equal(1, liq.PaginaIniziale)
     End Sub
 
-    ''' <summary>J69: both subsidiaries log in and are set up as subsidiaries.</summary>
+    ''' <summary>Both subsidiaries log in and are set up as subsidiaries.</summary>
     <Fact>
     Public Sub VerificaConfigurazione_ControllateConfigurate()
         ServiziParametriLiquidazioneIvaDiGruppo.VerificaConfigurazioneSocietaControllate(Context.ParametriLiquidazioneIvaDiGruppo)

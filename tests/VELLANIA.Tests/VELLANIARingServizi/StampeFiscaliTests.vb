@@ -4,7 +4,7 @@ Imports VELLANIA.Ring.Servizi
 Imports Xunit
 
 ''' <summary>
-''' The VAT settlement (J66) and VAT register (J67) prints behind the API's licence check: the same 008 calls the API's
+''' The VAT settlement and VAT register prints behind the API's licence check: the same 008 calls the API's
 ''' Stampa makes, on a company the add-on's DB upgrade has prepared, with January 2024's documents: a sales invoice of
 ''' 1000 + 22% VAT (series 1), a purchase invoice of 500 + 22% (series 2) and a manual entry of 200 + 22% (series 3).
 ''' </summary>
@@ -33,7 +33,7 @@ Public Class StampeFiscaliTests
     End Sub
 
     ''' <summary>
-    ''' J66: output VAT 220 is owed, input VAT 110 + 44 = 154 is deductible, so 66 is payable. The settlement is stored
+    ''' Output VAT 220 is owed, input VAT 110 + 44 = 154 is deductible, so 66 is payable. The settlement is stored
     ''' with those figures and the page the PDF ends on, and the PDF prints them.
     ''' </summary>
     <Fact>
@@ -103,7 +103,7 @@ Public Class StampeFiscaliTests
     End Sub
 
     ''' <summary>
-    ''' J67: the sales register (series 1) prints January's sales invoice alone, with its taxable amount and VAT; the
+    ''' The sales register (series 1) prints January's sales invoice alone, with its taxable amount and VAT; the
     ''' final print records pages 1 to the PDF's last as printed for January.
     ''' </summary>
     <Fact>
@@ -129,7 +129,7 @@ Public Class StampeFiscaliTests
     End Sub
 
     ''' <summary>
-    ''' J67: a reverse-charge purchase register (type "Y") prints only the reverse-charge rows of its series, with their
+    ''' A reverse-charge purchase register (type "Y") prints only the reverse-charge rows of its series, with their
     ''' amounts negated; the ordinary purchase of the same series stays out.
     ''' </summary>
     <Fact>
