@@ -415,14 +415,6 @@ Partial Public Class FormLocalizationHelper
                 For Each band As GridBand In bgv.Bands
                     LocalizzaBand(band, dizionario, culture)
                 Next
-            ElseIf TypeOf (gv) Is AdvBandedGridView Then
-                Dim abgv = CType(gv, AdvBandedGridView)
-                For Each band As GridBand In abgv.Bands
-                    band.Caption = dizionario.GetTraduzione(band.Caption, culture)
-                    band.CustomizationCaption = dizionario.GetTraduzione(band.CustomizationCaption, culture)
-                    band.ToolTip = dizionario.GetTraduzione(band.ToolTip, culture)
-
-                Next
             End If
 
             cv.ViewCaption = dizionario.GetTraduzione(cv.ViewCaption, culture)
