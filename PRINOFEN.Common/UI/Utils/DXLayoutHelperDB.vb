@@ -255,10 +255,7 @@ Public Class DXLayoutHelperDB
             Dim opv As OptionsLayoutGrid = GetGridOptionLayout()
             Dim bts As Byte()
             'Salvo Layout, Filtri e larghezze, ordine colonne e eventuali condizionalità. No Gruppi...
-            Dim view As BaseView
-
-            For i As Integer = 0 To griglia.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView).Count - 1
-                view = griglia.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView).ElementAt(i)
+            For Each view As BaseView In griglia.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView).ToList()
 
                 'Se la view non ha tag, non può essere serializzata. Non serve nemmeno proseguire perchè se non ha una tag non serve al fine di serializzatzione.
                 If view.Tag IsNot Nothing Then
@@ -308,8 +305,8 @@ Public Class DXLayoutHelperDB
 
         If idFrm.Length > 0 Then Lay.IDForm = idFrm
 
-        For i As Integer = 0 To gc.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView).Count - 1
-            Lay.Figli.Add(getLayoutFiglio(gc.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView).ElementAt(i)))
+        For Each vista As BaseView In gc.ViewCollection.Where(Function(v) Not v.IsEditing And Not v.IsDetailView)
+            Lay.Figli.Add(getLayoutFiglio(vista))
         Next
 
         ' Every layout saved here is private to the user who creates it.

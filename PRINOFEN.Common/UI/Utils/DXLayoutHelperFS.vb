@@ -136,13 +136,10 @@ Public Class DXLayoutHelperFS
     End Sub
 
     Private Shared Sub CaricaLayoutGriglia(frm As Form, griglia As GridControl, opt As OptionsLayoutGrid, layoutOriginale As Boolean)
-        Dim j As Integer
         Dim vie As ViewRepositoryCollection = griglia.ViewCollection
 
-        ' The loop bound is the number of views that are neither being edited nor detail views.
-        ' Views are taken by position from those same eligible views.
-        For j = 0 To vie.Where(Function(v) v.IsEditing = False And v.IsDetailView = False).Count - 1
-            Dim view As BaseView = vie.Where(Function(v) v.IsEditing = False And v.IsDetailView = False).ElementAt(j)
+        ' Only the views that are neither being edited nor detail views, as they were when the loop starts.
+        For Each view As BaseView In vie.Where(Function(v) v.IsEditing = False And v.IsDetailView = False).ToList()
 
             Try
                 Dim gridLayoutFileName As String = GetNomeFileLayout(frm, griglia, view, layoutOriginale)
