@@ -180,8 +180,7 @@ Public Class GridLayoutSerializer
                         Dim gs As DevExpress.XtraGrid.GridGroupSummaryItem = viewDaUsare.GroupSummary(gsi)
                         Dim gc As DevExpress.XtraGrid.Columns.GridColumn
                         If gs.ShowInGroupColumnFooter Is Nothing Or String.IsNullOrWhiteSpace(gs.ShowInGroupColumnFooterName) Then
-                            gc = grid.Columns.ColumnByFieldName(gs.FieldName)
-                            If gc Is Nothing Then Continue For
+                            If grid.Columns.ColumnByFieldName(gs.FieldName) Is Nothing Then Continue For
                             gc = Nothing
                         Else
                             gc = grid.Columns.ColumnByName(gs.ShowInGroupColumnFooterName)
