@@ -257,42 +257,25 @@ Public Class MastriniGiornaleTests
     ' ---- ledgers from the client's forms ----
 
     ''' <summary>
-    ''' C001's account balance from 01/01/2026, "Mastrini con registrazioni provvisorie" from its context menu: the
+    ''' C001's account balance, "Mastrini con registrazioni provvisorie" from its context menu. From 01/01/2026: the
     ''' opening 1000, then 1500 and 1200 after the posted entries, 1350 after the voucher waiting in its batch and 1430
-    ''' after the draft invoice, each marked provisional.
+    ''' after the draft invoice, each marked provisional. From 21/02/2026: C001 opens at 1350, its posted entries (1200)
+    ''' and the voucher waiting in its batch (150) both coming before that day; then 1430 after the draft invoice.
     ''' </summary>
-    <Fact>
-    Public Sub SaldoContabile_MastriniProvvisori()
+    <Theory>
+    <InlineData("20260101", "|N|1000 PN|N|1500 PN|N|1200 PNP|Y|1350 BD|Y|1430")>
+    <InlineData("20260221", "|N|1350 BD|Y|1430")>
+    Public Sub SaldoContabile_MastriniProvvisori(dataIniziale As String, attese As String)
         Dim catcher As New Ring.CatchEvents()
         ' The start's event filters let the form's right click through when its context menu closes, after the new window.
         Avvio.Passo("SetEventFilters")
         Try
-            Azienda.Sessione("form 10000809", "set 10000809 7 C001", "set 10000809 15 Y", "set 10000809 17 20260101",
+            Azienda.Sessione("form 10000809", "set 10000809 7 C001", "set 10000809 15 Y", $"set 10000809 17 {dataIniziale}",
                              "rclick 10000809", "menu mnuBRABENEX_RptMastriniProvvisori")
 
             Dim dt = Griglia("BRABENEX_MastrProvvi", "grdMastr")
             Dim righe = Enumerable.Range(0, dt.Rows.Count).Select(Function(i) $"{dt.GetValue("TipoRegist", i)}|{dt.GetValue("Provv", i)}|{CDec(dt.GetValue("SaldoDI", i)):0}")
-            Assert.Equal({"|N|1000", "PN|N|1500", "PN|N|1200", "PNP|Y|1350", "BD|Y|1430"}, righe)
-        Finally
-            Avvio.Stacca(catcher)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' The same ledgers from 21/02/2026: C001 opens at 1350, its posted entries (1200) and the voucher waiting in its batch (150) both
-    ''' coming before that day; then 1430 after the draft invoice.
-    ''' </summary>
-    <Fact>
-    Public Sub SaldoContabile_MastriniProvvisori_SaldoAperturaConVoucher()
-        Dim catcher As New Ring.CatchEvents()
-        Avvio.Passo("SetEventFilters")
-        Try
-            Azienda.Sessione("form 10000809", "set 10000809 7 C001", "set 10000809 15 Y", "set 10000809 17 20260221",
-                             "rclick 10000809", "menu mnuBRABENEX_RptMastriniProvvisori")
-
-            Dim dt = Griglia("BRABENEX_MastrProvvi", "grdMastr")
-            Dim righe = Enumerable.Range(0, dt.Rows.Count).Select(Function(i) $"{dt.GetValue("TipoRegist", i)}|{dt.GetValue("Provv", i)}|{CDec(dt.GetValue("SaldoDI", i)):0}")
-            Assert.Equal({"|N|1350", "BD|Y|1430"}, righe)
+            Assert.Equal(attese.Split(" "c), righe)
         Finally
             Avvio.Stacca(catcher)
         End Try
