@@ -15,6 +15,19 @@ Public Class DocumentiTests
         "INSERT INTO PCH1 (DocEntry, LineNum, Dscription, AcctCode, LineTotal, U_BRABENEX_RateoRisc) VALUES (7, 0, 'Canone', '6010', 100, 'N'), (7, 1, 'Canone', '6010', 100, 'N')"}
 
     ''' <summary>
+    ''' Posting periods in use, 2025 and 2026, the offsetting entries' series 30 (previous period) and 31 (current
+    ''' period), and a goods receipt of F001 of 20/12/2025: 10 pieces of A1, 100 on account 6010.
+    ''' </summary>
+    Private Shared ReadOnly Ricevimento As String() = {
+        "UPDATE OADM SET UsePaSys = 'Y'",
+        "INSERT INTO OFPR (AbsEntry, Code, Name, Category, F_RefDate, T_RefDate) VALUES (1, '2025', '2025', '2025', 20250101, 20251231), (2, '2026', '2026', '2026', 20260101, 20261231)",
+        "INSERT INTO OACP (AbsEntry, PeriodCat, FinancYear, Year, PeriodName) VALUES (10, '2025', 20250101, 2025, '2025'), (11, '2026', 20260101, 2026, '2026')",
+        "INSERT INTO NNM1 (Series, ObjectCode, SeriesName) VALUES (30, '30', 'PNPREC'), (31, '30', 'PNCORR')",
+        "INSERT INTO [@BRABENEX_RINGPARAMS] (Code, Name, U_ValoreStringa, U_ValoreIntero) VALUES ('SECPNCCA', 'SECPNCCA', 'S', NULL), ('SECPNCPP', 'SECPNCPP', NULL, 30), ('SECPNCPC', 'SECPNCPC', NULL, 31)",
+        "INSERT INTO OPDN (DocEntry, DocNum, ObjType, DocDate, TaxDate, CardCode, FinncPriod) VALUES (1, 1, '20', 20251220, 20251220, 'F001', 1)",
+        "INSERT INTO PDN1 (DocEntry, LineNum, ItemCode, AcctCode, Quantity, LineTotal) VALUES (1, 0, 'A1', '6010', 10, 100)"}
+
+    ''' <summary>
     ''' On invoice 7 the row menu opens the line's user fields; the second line, without accrual period, takes leasing
     ''' contract CL-001 alone; an end before the start is refused and nothing is written; then the accrual period 2026 is
     ''' applied to every line, and the form, read again, shows it.
@@ -69,14 +82,7 @@ Public Class DocumentiTests
     ''' </summary>
     <Fact>
     Public Sub CompensazioneContiAcquisti_DuePrimeNote()
-        Dim catcher = Documenti.Avvia(
-            "UPDATE OADM SET UsePaSys = 'Y'",
-            "INSERT INTO OFPR (AbsEntry, Code, Name, Category, F_RefDate, T_RefDate) VALUES (1, '2025', '2025', '2025', 20250101, 20251231), (2, '2026', '2026', '2026', 20260101, 20261231)",
-            "INSERT INTO OACP (AbsEntry, PeriodCat, FinancYear, Year, PeriodName) VALUES (10, '2025', 20250101, 2025, '2025'), (11, '2026', 20260101, 2026, '2026')",
-            "INSERT INTO NNM1 (Series, ObjectCode, SeriesName) VALUES (30, '30', 'PNPREC'), (31, '30', 'PNCORR')",
-            "INSERT INTO [@BRABENEX_RINGPARAMS] (Code, Name, U_ValoreStringa, U_ValoreIntero) VALUES ('SECPNCCA', 'SECPNCCA', 'S', NULL), ('SECPNCPP', 'SECPNCPP', NULL, 30), ('SECPNCPC', 'SECPNCPC', NULL, 31)",
-            "INSERT INTO OPDN (DocEntry, DocNum, ObjType, DocDate, TaxDate, CardCode, FinncPriod) VALUES (1, 1, '20', 20251220, 20251220, 'F001', 1)",
-            "INSERT INTO PDN1 (DocEntry, LineNum, ItemCode, AcctCode, Quantity, LineTotal) VALUES (1, 0, 'A1', '6010', 10, 100)")
+        Dim catcher = Documenti.Avvia(Ricevimento)
         Try
             Dim fattura = Function(quantita As Integer) {"form 141", "set 141 4 F001", "set 141 10 20260110", "set 141 38/1/1 A1", "set 141 38/2/1 6011", $"set 141 38/11/1 {quantita}",
                                                           "set 141 38/12/1 120", "set 141 38/BaseType/1 20", "set 141 38/BaseEntry/1 1", "set 141 38/BaseLine/1 0", "press 141 1", "close 141"}
@@ -99,14 +105,7 @@ Public Class DocumentiTests
     ''' </summary>
     <Fact>
     Public Sub CompensazioneContiAcquisti_SenzaDifferenzaNessunaPrimaNota()
-        Dim catcher = Documenti.Avvia(
-            "UPDATE OADM SET UsePaSys = 'Y'",
-            "INSERT INTO OFPR (AbsEntry, Code, Name, Category, F_RefDate, T_RefDate) VALUES (1, '2025', '2025', '2025', 20250101, 20251231), (2, '2026', '2026', '2026', 20260101, 20261231)",
-            "INSERT INTO OACP (AbsEntry, PeriodCat, FinancYear, Year, PeriodName) VALUES (10, '2025', 20250101, 2025, '2025'), (11, '2026', 20260101, 2026, '2026')",
-            "INSERT INTO NNM1 (Series, ObjectCode, SeriesName) VALUES (30, '30', 'PNPREC'), (31, '30', 'PNCORR')",
-            "INSERT INTO [@BRABENEX_RINGPARAMS] (Code, Name, U_ValoreStringa, U_ValoreIntero) VALUES ('SECPNCCA', 'SECPNCCA', 'S', NULL), ('SECPNCPP', 'SECPNCPP', NULL, 30), ('SECPNCPC', 'SECPNCPC', NULL, 31)",
-            "INSERT INTO OPDN (DocEntry, DocNum, ObjType, DocDate, TaxDate, CardCode, FinncPriod) VALUES (1, 1, '20', 20251220, 20251220, 'F001', 1)",
-            "INSERT INTO PDN1 (DocEntry, LineNum, ItemCode, AcctCode, Quantity, LineTotal) VALUES (1, 0, 'A1', '6010', 10, 100)")
+        Dim catcher = Documenti.Avvia(Ricevimento)
         Try
             Azienda.Sessione("form 141", "set 141 4 F001", "set 141 10 20260110", "set 141 38/1/1 A1", "set 141 38/2/1 6011", "set 141 38/11/1 10",
                              "set 141 38/12/1 100", "set 141 38/BaseType/1 20", "set 141 38/BaseEntry/1 1", "set 141 38/BaseLine/1 0", "press 141 1", "close 141")
