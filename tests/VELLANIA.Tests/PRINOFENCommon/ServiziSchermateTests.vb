@@ -16,10 +16,10 @@ Public Class ServiziSchermateTests
         Return "\\" & cartella.TrimStart("/"c).Replace("/", "\")
     End Function
 
-    Friend Shared Function ScriviCsv(cartella As String, righe As String) As String
+    Friend Shared Function ScriviCsv(cartella As String, righe As String, Optional altreRigheSchema As String = "") As String
         Dim locale = "/" & cartella.TrimStart("\"c).Replace("\", "/")
         File.WriteAllText(locale & "/Schema.ini", "[fatture.csv]" & vbCrLf & "ColNameHeader=False" & vbCrLf &
-                          "Col1=Numero Integer" & vbCrLf & "Col2=""Ragione sociale"" Text" & vbCrLf & "Col3=Importo Decimal" & vbCrLf, Encoding.GetEncoding("iso-8859-15"))
+                          "Col1=Numero Integer" & vbCrLf & "Col2=""Ragione sociale"" Text" & vbCrLf & "Col3=Importo Decimal" & vbCrLf & altreRigheSchema, Encoding.GetEncoding("iso-8859-15"))
         File.WriteAllText(locale & "/fatture.csv", righe, Encoding.GetEncoding("iso-8859-15"))
         Return cartella & "\fatture.csv"
     End Function
@@ -62,9 +62,7 @@ Public Class ServiziSchermateTests
 
     <Fact>
     Public Sub Csv_DataGiornoMeseERigaCorta_DataTenutaERigaSegnalata()
-        Dim cartella = CartellaWindows()
-        Dim csv = ScriviCsv(cartella, "1;Rossi Srl;5;03/02/2024" & vbCrLf & "2;Verdi" & vbCrLf)
-        File.AppendAllText("/" & cartella.TrimStart("\"c).Replace("\", "/") & "/Schema.ini", "Col4=Data Date" & vbCrLf)
+        Dim csv = ScriviCsv(CartellaWindows(), "1;Rossi Srl;5;03/02/2024" & vbCrLf & "2;Verdi" & vbCrLf, "Col4=Data Date" & vbCrLf)
         Dim errori As New List(Of String)
         Dim handler As ServiziCsv.ErroreCsvManualEventHandler = Sub(e) errori.Add(e)
         Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
