@@ -889,8 +889,8 @@ Namespace Servizi.ComunicazioniElettroniche
                 .CodiceStatoMembroDestinatarioMerce = New CampoTipoX(2) With {.Valore = codiceStatoMembroDestinatarioMerce},
                 .CodiceIvaDestinatarioMerce = New CampoTipoX(12) With {.Valore = codiceIvaDestinatarioMerce},
                 .TipoOperazione = New CampoTipoX(1) With {.Valore = CStr(CInt(tipoOperazione))},
-                .CodiceStatoMembroNuovoDestinatarioMerce = New CampoTipoX(2) With {.Valore = If(codiceStatoMembroNuovoDestinatarioMerce, String.Empty)},
-                .CodiceIvaNuovoDestinatarioMerce = New CampoTipoX(12) With {.Valore = If(codiceIvaNuovoDestinatarioMerce, String.Empty)}
+                .CodiceStatoMembroNuovoDestinatarioMerce = New CampoTipoX(2) With {.Valore = codiceStatoMembroNuovoDestinatarioMerce},
+                .CodiceIvaNuovoDestinatarioMerce = New CampoTipoX(12) With {.Valore = codiceIvaNuovoDestinatarioMerce}
                 }
 
             ' Section 5 has a row count but no amount total, so only the counter moves.
@@ -1161,12 +1161,12 @@ Namespace Servizi.ComunicazioniElettroniche
                 .CodiceIvaFornitore = New CampoTipoX(12) With {.Valore = codiceIvaFornitore},
                 .AmmontareOperazioniEuro = New CampoTipo9(13) With {.Valore = ammontareOperazioniEuro},
                 .AmmontareOperazioniInValuta = New CampoTipo9(13) With {.Valore = ammontareOperazioniInValuta},
-                .NumeroFattura = New CampoTipoX(15) With {.Valore = If(numeroFattura, String.Empty)},
+                .NumeroFattura = New CampoTipoX(15) With {.Valore = numeroFattura},
                 .DataFattura = New CampoTipoData() With {.Valore = dataFattura},
                 .CodiceServizio = New CampoTipo9(6) With {.Valore = codiceServizioClassificazioneCPA},
                 .ModalitaErogazione = New CampoTipoX(1) With {.Valore = EnModalitaErogazioneToString(modalitaErogazione)},
                 .ModalitaIncasso = New CampoTipoX(1) With {.Valore = EnModalitaIncassoToString(modalitaIncasso)},
-                .CodicePaesePagamento = New CampoTipoX(2) With {.Valore = If(codicePaesePagamento, String.Empty)}
+                .CodicePaesePagamento = New CampoTipoX(2) With {.Valore = codicePaesePagamento}
                 }
 
             _ContatoreRecordSezione3 += 1
@@ -1239,12 +1239,12 @@ Namespace Servizi.ComunicazioniElettroniche
                 .CodiceIvaFornitore = New CampoTipoX(12) With {.Valore = codiceIvaFornitore},
                 .AmmontareOperazioniEuro = New CampoTipo9(13) With {.Valore = ammontareOperazioniEuro},
                 .AmmontareOperazioniInValuta = New CampoTipo9(13) With {.Valore = ammontareOperazioniInValuta},
-                .NumeroFattura = New CampoTipoX(15) With {.Valore = If(numeroFattura, String.Empty)},
+                .NumeroFattura = New CampoTipoX(15) With {.Valore = numeroFattura},
                 .DataFattura = New CampoTipoData() With {.Valore = dataFattura},
                 .CodiceServizio = New CampoTipo9(6) With {.Valore = codiceServizioClassificazioneCPA},
                 .ModalitaErogazione = New CampoTipoX(1) With {.Valore = EnModalitaErogazioneToString(modalitaErogazione)},
                 .ModalitaIncasso = New CampoTipoX(1) With {.Valore = EnModalitaIncassoToString(modalitaIncasso)},
-                .CodicePaesePagamento = New CampoTipoX(2) With {.Valore = If(codicePaesePagamento, String.Empty)}
+                .CodicePaesePagamento = New CampoTipoX(2) With {.Valore = codicePaesePagamento}
             }
 
             _ContatoreRecordSezione4 += 1
@@ -1502,8 +1502,8 @@ Namespace Servizi.ComunicazioniElettroniche
                     ' PadRight followed by Substring always yields exactly Dimensione characters.
                     ' A shorter value is padded on the right with spaces, and a longer one is cut
                     ' without any error. For example, "AB" in a 12-wide field becomes "AB" plus 10
-                    ' spaces.
-                    Return Valore.PadRight(Dimensione).Substring(0, Dimensione)
+                    ' spaces. Nothing is written as an empty value, all spaces.
+                    Return If(Valore, String.Empty).PadRight(Dimensione).Substring(0, Dimensione)
                 End Get
             End Property
         End Class
