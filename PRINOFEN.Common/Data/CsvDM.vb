@@ -32,18 +32,12 @@ Friend Class CsvDM
         ' "]" is removed so the file name cannot close the bracketed table name early.
         Dim comm As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand("SELECT * FROM [" & splitPath(splitPath.Length - 1).Replace("]", "") & "]", Conn)
 
-        Conn.Open()
-        Try
+        da.SelectCommand = comm
 
-            da.SelectCommand = comm
+        ds.Clear()
 
-            ds.Clear()
-
-            da.Fill(ds)
-
-        Finally
-            Conn.Close()
-        End Try
+        ' Fill opens the closed connection and closes it again, also when it fails.
+        da.Fill(ds)
 
         Dim table As DataTable = ds.Tables(0)
 
@@ -142,8 +136,7 @@ Friend Class CsvDM
     End Sub
     Private Shared Sub PopolaDataTable(ByRef table As DataTable, ByVal fileCsv As String, ByVal Header As Boolean, delimiter As Char)
         Dim riga As Integer
-        Dim rdrCsv As New System.IO.StreamReader(fileCsv, Decodifica)
-        Try
+        Using rdrCsv As New System.IO.StreamReader(fileCsv, Decodifica)
             Dim infoCulture As New System.Globalization.NumberFormatInfo
             ' Comma decimal and no grouping: "1234,5" parses to 1234.5, while "1.234,5" fails and is
             ' logged.
@@ -205,10 +198,7 @@ Friend Class CsvDM
                 Next
                 table.Rows.Add(rigaTable)
             End While
-        Finally
-            rdrCsv.Close()
-            rdrCsv.Dispose()
-        End Try
+        End Using
 
     End Sub
     Private Shared Function AddColumn(dataT As DataTable, name As String, type As String) As Boolean
