@@ -183,9 +183,7 @@ Namespace Servizi.ComunicazioniElettroniche
                 ' SetPagamento must have run for every delega.
                 For Each d As DelegaF24 In Me.Deleghe
                     d.SetSaldoErario()
-                    d.Record_50_01_Pagamento.SaldoFinaleDelegaF24_Dec = d.Record_40_02_SaldoSezioneErario.SaldoSezione_Dec
-                    d.Record_50_01_Pagamento.SaldoFinaleDelegaF24 = F24Helper.DecimalToString(d.Record_50_01_Pagamento.SaldoFinaleDelegaF24_Dec, 15)
-                    d.Record_50_01_Pagamento.TotaleImportiAcreditoCompensati = F24Helper.DecimalToString(d.Erari.Sum(Function(e) e.ImportoACreditoCompensato_Dec), 15)
+                    d.CopiaSaldiInPagamento(d.Record_50_01_Pagamento)
                     d.Record_50_01_Pagamento.Valida()
                 Next
 
@@ -547,12 +545,8 @@ Namespace Servizi.ComunicazioniElettroniche
                 rec.ContoAddebito = contoAddebito.ToUpper.PadRight(12)
                 rec.Cin = cin.ToUpper.PadRight(1)
 
-                'Saldo della sezione erario
-                rec.SaldoFinaleDelegaF24_Dec = Me.Record_40_02_SaldoSezioneErario.SaldoSezione_Dec
-                ' SaldoSezione_Dec is signed. When credits exceed debits the value is negative,
-                ' and DecimalToString then gives a minus sign plus 15 digits. MaxLength(15) then
-                ' makes Valida throw ValidationException below.
-                rec.SaldoFinaleDelegaF24 = F24Helper.DecimalToString(rec.SaldoFinaleDelegaF24_Dec, 15)
+                'Saldo della sezione erario e totale dei crediti compensati
+                Me.CopiaSaldiInPagamento(rec)
 
                 ' AltriCasi is written as "0". Any other value, including an undefined one, is
                 ' written as "1".
@@ -562,10 +556,6 @@ Namespace Servizi.ComunicazioniElettroniche
                 ' Contribuente is written as "2" and any other value as "3".
                 rec.TitolareCCPagamento = If(titolarePagamento = Tracciati.TitolarePagamento.Contribuente, "2", "3")
                 rec.DataPagamento = Me.Record_20_DomicilioFiscale_AltriDati.DataPagamento 'Assegno automaticamente la data di pagamento del record 20_DomicilioFiscale_AltriDati
-
-                ' The credits are summed from the erari rather than read from record 40_02. Within
-                ' this call both come from the same list.
-                rec.TotaleImportiAcreditoCompensati = F24Helper.DecimalToString(Me.Erari.Sum(Function(e) e.ImportoACreditoCompensato_Dec), 15)
                 rec.Filler3 = Space(2)
                 rec.TipoCodiceIndividuale = "3"
                 rec.CodicePaese = "  "
@@ -575,6 +565,24 @@ Namespace Servizi.ComunicazioniElettroniche
                 rec.Valida()
 
                 Me.Record_50_01_Pagamento = rec
+
+            End Sub
+
+            ''' <summary>
+            ''' Copies the section balance of record 40_02 and the total of the compensated credits
+            ''' into a payment record. The caller validates the record.
+            ''' </summary>
+            Friend Sub CopiaSaldiInPagamento(ByVal rec As Tracciati.Record_50_01_Pagamento)
+
+                rec.SaldoFinaleDelegaF24_Dec = Me.Record_40_02_SaldoSezioneErario.SaldoSezione_Dec
+                ' SaldoSezione_Dec is signed. When credits exceed debits the value is negative,
+                ' and DecimalToString then gives a minus sign plus 15 digits. MaxLength(15) then
+                ' makes the caller's Valida throw ValidationException.
+                rec.SaldoFinaleDelegaF24 = F24Helper.DecimalToString(rec.SaldoFinaleDelegaF24_Dec, 15)
+
+                ' The credits are summed from the erari rather than read from record 40_02. Both
+                ' come from the same list.
+                rec.TotaleImportiAcreditoCompensati = F24Helper.DecimalToString(Me.Erari.Sum(Function(e) e.ImportoACreditoCompensato_Dec), 15)
 
             End Sub
 
