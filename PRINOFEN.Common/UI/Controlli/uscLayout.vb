@@ -510,13 +510,13 @@ Public Class uscLayout
                 If Not String.IsNullOrWhiteSpace(NomeLayout) Then
                     l.Descrizione = NomeLayout
                     LayoutHelper.ImportaDaFile(l, IdForm, ll.IDControllo1, ll.IDControllo2, CodiceUtente)
-                    ' An insert reloads and selects the new Id. An overwrite reloads and applies the
-                    ' imported layout directly, since the selection does not change.
+                    ' The list is reloaded either way. An insert then selects the new Id. An
+                    ' overwrite applies the imported layout directly, since the selection does not
+                    ' change.
+                    Me.PopolaLayout()
                     If inserimento Then
-                        Me.PopolaLayout()
                         Lke.EditValue = l.Id
                     Else
-                        Me.PopolaLayout()
                         ApplicaLayout(l)
                     End If
                 End If
