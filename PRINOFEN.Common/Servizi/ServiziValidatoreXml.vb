@@ -85,7 +85,6 @@ Namespace Servizi
                                 ' still thrown.
                                 While (schemaReader.Read())
                                 End While
-                                schemaReader.Close()
                             End Using
                         End Using
                     End Using

@@ -82,7 +82,6 @@ Public Class XmlUtils
                                 'L' xml reader effettua la validazione
                                 Do While reader.Read()
                                 Loop
-                                reader.Close()
                             End Using
 
                         End Using
