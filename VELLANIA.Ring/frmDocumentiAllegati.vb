@@ -39,9 +39,6 @@ Partial Public Class frmDocumentiAllegati
     '---Documenti Archiviati eliminati dalla sessione
     Private _ListaEliminati As New List(Of BO.DocArcAllegato)
 
-    '---Esito dell'ultima pressione di OK
-    Private _OkRiuscito As Boolean = True
-
 #End Region
 
 #Region "Proprietà"
@@ -253,9 +250,7 @@ Partial Public Class frmDocumentiAllegati
                             ' mode. BubbleEvent is set to False when validation or the save
                             ' fails, so standard processing stops.
                             Case UID_cmdOK
-                                _OkRiuscito = True
-                                Manage_cmdOK_Click()
-                                If Not _OkRiuscito Then BubbleEvent = False
+                                If Not Manage_cmdOK_Click() Then BubbleEvent = False
                             Case UID_cmdNuovo
                                 Manage_cmdNuovo_Click()
                         End Select
@@ -278,28 +273,28 @@ Partial Public Class frmDocumentiAllegati
         newForm.Show()
     End Sub
 
-    Private Sub Manage_cmdOK_Click()
+    ''' <returns>False se la validazione o il salvataggio falliscono, True altrimenti</returns>
+    Private Function Manage_cmdOK_Click() As Boolean
         ' Only update mode saves; every other mode does nothing here.
         Select Case Form.Mode
             Case SAPbouiCOM.BoFormMode.fm_UPDATE_MODE
                 AddOn.StatusBarMsg("Operazione in corso...", SAPbouiCOM.BoMessageTime.bmt_Long, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
-                _OkRiuscito = ControllaDati()
-                If _OkRiuscito Then
-                    Try
-                        Salva()
-                        AddOn.StatusBarMsg("Operazione terminata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
-                    Catch ex As Exception
-                        _OkRiuscito = False
-                        AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
-                        Common.Servizi.ServiziLog.LogException(ex)
-                        AddOn.sboApp.MessageBox(ex.ToString, 1, "Ok")
-                        ' After a failed save the grid is reloaded, so it shows what is actually
-                        ' stored rather than the edits that failed.
-                        SetData(_ObjectType, _DocEntry)
-                    End Try
-                End If
+                If Not ControllaDati() Then Return False
+                Try
+                    Salva()
+                    AddOn.StatusBarMsg("Operazione terminata.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                Catch ex As Exception
+                    AddOn.StatusBarMsg("Errore durante l'operazione.", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
+                    Common.Servizi.ServiziLog.LogException(ex)
+                    AddOn.sboApp.MessageBox(ex.ToString, 1, "Ok")
+                    ' After a failed save the grid is reloaded, so it shows what is actually
+                    ' stored rather than the edits that failed.
+                    SetData(_ObjectType, _DocEntry)
+                    Return False
+                End Try
         End Select
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>
     ''' Effettua la validazione prima di effettuare le fasi successive.
