@@ -61,11 +61,6 @@ Friend Class ServiziInvioRiepilogoFatturato
                             ' The activity is added after the mail is sent. If Add fails, the mail is
                             ' already out and the remaining customers are not processed.
                             CreaAttivitaBp(clientCode, sapListaDocByCliente)
-
-                            If IO.File.Exists(allegato) Then
-                                IO.File.Delete(allegato)
-                            End If
-
                         End If
                     Else
                         ' A missing customer aborts the whole run, not only this customer.
@@ -74,15 +69,16 @@ Friend Class ServiziInvioRiepilogoFatturato
 
                 Finally
                     Utils.ComUtils.Release(BP)
+                    ' The customer's attachment, once made, is deleted whether its mail went out or not.
+                    If IO.File.Exists(allegato) Then
+                        IO.File.Delete(allegato)
+                    End If
                 End Try
             Next
 
         Catch ex As System.Exception
             Throw
         Finally
-            If IO.File.Exists(allegato) Then
-                IO.File.Delete(allegato)
-            End If
             ' Every loaded document is released here, whether the run succeeds or fails.
             If Not sapListaDoc Is Nothing Then
                 For Each doc As SAPbobsCOM.Documents In sapListaDoc
@@ -111,7 +107,7 @@ Friend Class ServiziInvioRiepilogoFatturato
                 End If
             Catch ex As System.Exception
                 'ignora documento.
-                If SapDoc IsNot Nothing Then Utils.ComUtils.Release(SapDoc)
+                Utils.ComUtils.Release(SapDoc)
             End Try
         Next
 
