@@ -76,11 +76,10 @@ Friend Class ServiziPagamentoMassivoEntrata
             Next
             ' A failure throws and stops the loop. Payments already added for earlier groups stay
             ' in place.
-            If pag.Add() <> 0 Then
-                ComUtils.Release(pag)
+            Dim ret As Integer = pag.Add()
+            ComUtils.Release(pag)
+            If ret <> 0 Then
                 Throw New ApplicationException(CStr(mdlMain.Company.GetLastErrorCode()) & " " & mdlMain.Company.GetLastErrorDescription())
-            Else
-                ComUtils.Release(pag)
             End If
         Next
     End Sub
