@@ -421,9 +421,7 @@ Public Class MastriniContabiliDM
             Catch ex As Exception
                 Throw New LastSqlException("Errore in " & System.Reflection.MethodBase.GetCurrentMethod.Name & ".", ex, sql)
             Finally
-                If rs IsNot Nothing Then
-                    ComUtils.Release(rs)
-                End If
+                ComUtils.Release(rs)
             End Try
 
         End Sub

@@ -195,7 +195,7 @@ Public Class ServiziRateiRisconti
                 Dim retriveErr = nuovoDoc.Add
                 If retriveErr <> 0 Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
             Finally
-                If nuovoDoc IsNot Nothing Then AppFX.Utils.ComUtils.Release(nuovoDoc)
+                AppFX.Utils.ComUtils.Release(nuovoDoc)
                 IO.File.Delete(tempFilename)
             End Try
 
