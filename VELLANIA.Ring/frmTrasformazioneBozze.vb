@@ -308,7 +308,7 @@ Partial Public Class frmTrasformazioneBozze
                             If pVal.ColUID = UID_ColSel AndAlso pVal.Row > -1 Then
                                 ' This is handled after the action, so the Sel cell already holds
                                 ' the new value and the row selection just follows it.
-                                SelColChecked(grdBozze.DataTable.GetValue(UID_ColSel, grdBozze.GetDataTableRowIndex(pVal.Row)).ToString = "Y", pVal.Row)
+                                SelColChecked(GetGridCellValue(grdBozze, UID_ColSel, pVal.Row).ToString = "Y", pVal.Row)
                             End If
                         Case UID_cmdSelezionaTutto
                             SelezionaTutto(True)
@@ -319,7 +319,7 @@ Partial Public Class frmTrasformazioneBozze
                 Case BoEventTypes.et_KEY_DOWN
                     ' CharPressed 32 is the space bar, which toggles the checkbox like a click.
                     If pVal.ItemUID = UID_grdBozze AndAlso pVal.ColUID = UID_ColSel AndAlso pVal.CharPressed = 32 AndAlso pVal.Row > -1 Then
-                        SelColChecked(grdBozze.DataTable.GetValue(UID_ColSel, grdBozze.GetDataTableRowIndex(pVal.Row)).ToString = "Y", pVal.Row)
+                        SelColChecked(GetGridCellValue(grdBozze, UID_ColSel, pVal.Row).ToString = "Y", pVal.Row)
                     End If
 
                 Case BoEventTypes.et_FORM_RESIZE
