@@ -27,10 +27,8 @@ Friend Class DbUpgradeToVs1044
       With oUserObjMD
         With oUserObjMD.FindColumns
           .Add()
-          .SetCurrentLine(.Count - 1)
           .ColumnAlias = "U_AliqAmmortam"
           .Add()
-          .SetCurrentLine(.Count - 1)
           .ColumnAlias = "U_AliqAmmort1A"
         End With
 
