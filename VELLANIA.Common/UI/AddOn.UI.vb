@@ -27,8 +27,8 @@ Partial Public Class AddOn
     ''' <remarks>Utilizza un oggetto Company condiviso per tutto l'AddOn</remarks>
     Public Shared Sub Connect(waitMsg As String, addonIdentifier As String, connectionString As String)
         Try
-            ' The UI connection is made only on the first successful call. Every call rebuilds the
-            ' Company object, because SetCompany disposes the previous one.
+            ' The UI connection is made only on the first successful call, and again after Disconnect.
+            ' Every call rebuilds the Company object, because SetCompany disposes the previous one.
             If Not _connected Then
                 SetApplication(addonIdentifier, connectionString)
             End If
@@ -56,6 +56,7 @@ Partial Public Class AddOn
         'Disconnessione application
         sboApp.StatusBar.SetText(stopMsg, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Success)
         sboApp = Nothing
+        _connected = False
     End Sub
 
 #Region "Form"

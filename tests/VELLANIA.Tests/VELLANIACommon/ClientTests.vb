@@ -76,6 +76,19 @@ Public Class ClientTests
         Assert.Equal("Errore nel metodo 'Connect': Errore in 'SetCompany': Company database not specified(-111)", ex.Message)
     End Sub
 
+    ''' <summary>Connect again after Disconnect: the client is connected anew and the status bar shows the message.</summary>
+    <Fact>
+    Public Sub Connect_DopoDisconnect_Riconnette()
+        Azienda.Client()
+
+        AddOn.Disconnect("Arrestato.")
+        AddOn.Connect("Riconnessione...", "", "0030002C0030")
+
+        Assert.NotNull(AddOn.sboApp)
+        Assert.True(AddOn.GetCompany().Connected)
+        Assert.Contains("StatusBar [smt_Warning] Riconnessione...", Azienda.Uscita.ToString())
+    End Sub
+
     ''' <summary>A session script types into the form and presses its button: the form's own handlers get the events.</summary>
     <Fact>
     Public Sub B1BaseUserForm_EventiDallaSessione()
