@@ -146,19 +146,21 @@ Partial Public Class AddOn
             Dim eFiltriTemp As SAPbouiCOM.EventFilters = sboApp.GetFilter()
             ' Reset empties the copy, so only what is added below reaches SetFilter.
             eFiltriTemp.Reset()
+            Dim svuotati As New List(Of BoEventTypes)
 
             For Each eFiltro As SAPbouiCOM.EventFilter In eFiltri
                 For Each strFormType As SAPbouiCOM.FormType In eFiltro
                     If strFormType.StringValue = formType Then
                         eFiltro.RemoveEx(formType)
+                        If eFiltro.Count = 0 Then svuotati.Add(eFiltro.EventType)
                     End If
                 Next
             Next
-            ' The filters are rebuilt into a reset copy, keeping only event types that still have
-            ' at least one form type. Event types emptied by the removal above are dropped rather
-            ' than kept with no form types.
+            ' The filters are rebuilt into a reset copy, keeping event types that still have at
+            ' least one form type, and those that had none from the start (all forms). Event types
+            ' emptied by the removal above are dropped rather than kept with no form types.
             For Each eFiltro As SAPbouiCOM.EventFilter In eFiltri
-                If eFiltro.Count > 0 Then
+                If eFiltro.Count > 0 OrElse Not svuotati.Contains(eFiltro.EventType) Then
                     Dim ef As SAPbouiCOM.EventFilter = eFiltriTemp.Add(eFiltro.EventType)
                     For Each strFormType As SAPbouiCOM.FormType In eFiltro
                         ef.AddEx(strFormType.StringValue)

@@ -89,6 +89,33 @@ Public Class ClientTests
         Assert.Contains("StatusBar [smt_Warning] Riconnessione...", Azienda.Uscita.ToString())
     End Sub
 
+    ''' <summary>Removing a form type's filters keeps a filter added for all forms: its events still arrive on any form.</summary>
+    <Fact>
+    Public Sub RemoveEventFilters_FiltroPerTutteLeFormResta()
+        Azienda.Client()
+        Dim premuti As New List(Of String)
+        Dim premuto As SAPbouiCOM._IApplicationEvents_ItemEventEventHandler =
+            Sub(FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef bubble As Boolean)
+                If Not pVal.BeforeAction AndAlso pVal.EventType = SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED Then premuti.Add(pVal.FormTypeEx & " " & pVal.ItemUID)
+            End Sub
+        Dim fcp As SAPbouiCOM.FormCreationParams = AddOn.sboApp.CreateObject(SAPbouiCOM.BoCreatableObjectType.cot_FormCreationParams)
+        fcp.FormType = "BRABENEX_TUTTE"
+        fcp.XmlData = "<Application><forms><action type=""add""><form><items><action type=""add""><item uid=""btn"" type=""4""/></action></items></form></action></forms></Application>"
+        AddOn.sboApp.Forms.AddEx(fcp)
+        AddOn.AddEventFilter(SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED)
+        AddOn.AddEventFilter(SAPbouiCOM.BoEventTypes.et_ALL_EVENTS, "BRABENEX_ALTRA")
+
+        AddOn.RemoveEventFilters("BRABENEX_ALTRA")
+        AddHandler AddOn.sboApp.ItemEvent, premuto
+        Try
+            Azienda.Sessione("press BRABENEX_TUTTE btn")
+        Finally
+            RemoveHandler AddOn.sboApp.ItemEvent, premuto
+        End Try
+
+        Assert.Equal({"BRABENEX_TUTTE btn"}, premuti)
+    End Sub
+
     ''' <summary>A session script types into the form and presses its button: the form's own handlers get the events.</summary>
     <Fact>
     Public Sub B1BaseUserForm_EventiDallaSessione()
