@@ -8,7 +8,7 @@ Imports VELLANIA.Ring.ServiziContrattoLeasing
 Partial Friend Class frmStampeLeasing
 
 
-    Private FORM_TYPE As String = mdlCostantiUtente.FORM_TYPE_GENERA_PRIMA_NOTA_PROVVISORIE
+    Private FORM_TYPE As String = String.Format("{0}_StampeLeasing", "BRABENEX")
 
     Private Const UID_txtNumeroContratto As String = "3"
     Private Const UID_txtAllaData As String = "5"
