@@ -132,8 +132,8 @@ Public Class DXLayoutHelperDB
 
                     For i As Integer = 0 To pivots.Count - 1
                         pivot = pivots.ElementAt(i)
-                        ' Every pivot found on a tagged form must have a Tag, or ToString fails
-                        ' here.
+                        ' A pivot with no Tag has no layout to match and is skipped, as grids are.
+                        If pivot.Tag Is Nothing Then Continue For
                         Dim tagname = pivot.Tag.ToString
                         Lay = Layouts.Where(Function(l) l.IDControllo1 = tagname).FirstOrDefault
                         ' When no layout matches, chart stays Nothing and ApplicaLayoutPivot does

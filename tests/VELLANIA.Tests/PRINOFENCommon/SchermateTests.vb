@@ -141,6 +141,27 @@ Public Class SchermateTests
         End Using
     End Sub
 
+    ''' <summary>A tree list with the Tag given and one column, "Conto", captioned as given.</summary>
+    Private Shared Function TreeListConConto(tag As String, caption As String) As DevExpress.XtraTreeList.TreeList
+        Dim tree As New DevExpress.XtraTreeList.TreeList With {.Tag = tag}
+        tree.Columns.Add(New DevExpress.XtraTreeList.Columns.TreeListColumn With {.FieldName = "Conto", .Caption = caption})
+        Return tree
+    End Function
+
+    <Fact>
+    Public Sub Layout_CaricaConPivotSenzaTag_LayoutDellaTreeListApplicato()
+        Dim srv As New ServiziLayoutInMemoria
+        Dim tree = TreeListConConto("trlConti", "Conto mastro")
+        srv.Salva(New UI.Utils.DXLayoutHelperDB(srv, "U1").GetLayout(UI.Utils.DXLayoutHelperDB.enTipoLayout.Ultimo, "frmConti", tree, "U1", ""))
+        tree.Columns(0).Caption = "Conto"
+        Using f As New Form With {.Tag = "frmConti"}
+            f.Controls.Add(New DevExpress.XtraPivotGrid.PivotGridControl)
+            f.Controls.Add(tree)
+            Call New UI.Utils.DXLayoutHelperDB(srv, "U1").Carica(f)
+        End Using
+        Assert.Equal("Conto mastro", tree.Columns(0).Caption)
+    End Sub
+
     <Fact>
     Public Sub VisualizzatoreDocElettronici_Visualizza_AllegatiDellaFatturaElencati()
         Dim xml = Path.GetTempFileName() & ".xml"
