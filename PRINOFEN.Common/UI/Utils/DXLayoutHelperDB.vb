@@ -160,7 +160,8 @@ Public Class DXLayoutHelperDB
 
                 For i As Integer = 0 To trees.Count - 1
                     tree = trees.ElementAt(i)
-                    ' Every tree list found on a tagged form must have a Tag.
+                    ' A tree list with no Tag has no layout to match and is skipped, as grids are.
+                    If tree.Tag Is Nothing Then Continue For
                     Dim tagname = tree.Tag.ToString
                     Lay = Layouts.Where(Function(l) l.IDControllo1 = tagname).FirstOrDefault
                     ApplicaLayoutTreeList(Lay, tree)

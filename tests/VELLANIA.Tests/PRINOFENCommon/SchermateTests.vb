@@ -163,6 +163,20 @@ Public Class SchermateTests
     End Sub
 
     <Fact>
+    Public Sub Layout_CaricaConTreeListSenzaTag_LayoutDellaTreeListApplicato()
+        Dim srv As New ServiziLayoutInMemoria
+        Dim tree = TreeListConConto("trlConti", "Conto mastro")
+        srv.Salva(New UI.Utils.DXLayoutHelperDB(srv, "U1").GetLayout(UI.Utils.DXLayoutHelperDB.enTipoLayout.Ultimo, "frmConti", tree, "U1", ""))
+        tree.Columns(0).Caption = "Conto"
+        Using f As New Form With {.Tag = "frmConti"}
+            f.Controls.Add(TreeListConConto(Nothing, "Conto"))
+            f.Controls.Add(tree)
+            Call New UI.Utils.DXLayoutHelperDB(srv, "U1").Carica(f)
+        End Using
+        Assert.Equal("Conto mastro", tree.Columns(0).Caption)
+    End Sub
+
+    <Fact>
     Public Sub VisualizzatoreDocElettronici_Visualizza_AllegatiDellaFatturaElencati()
         Dim xml = Path.GetTempFileName() & ".xml"
         File.WriteAllBytes(xml, ServiziSchermateTests.FatturaPA("TD01"))
