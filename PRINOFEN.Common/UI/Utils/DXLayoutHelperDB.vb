@@ -484,6 +484,8 @@ Public Class DXLayoutHelperDB
                 idForm = String.Empty
             End If
 
+            ' A form or grid with no Tag gives a layout that Carica never matches, so it is not saved.
+            If frm.Tag Is Nothing OrElse gc.Tag Is Nothing Then Continue For
             Lay = GetLayout(enTipoLayout.Ultimo, idForm, gc, CodiceUtente, String.Empty)
 
             If gc.Tag IsNot Nothing Then
@@ -522,6 +524,8 @@ Public Class DXLayoutHelperDB
             ' chart is found again by AccessibleDescription, which is stored in IDControllo2.
             Dim cha As DevExpress.XtraCharts.ChartControl = charts.Where(Function(c) c.DataSource Is piv).FirstOrDefault
 
+            ' As for grids, a form or pivot with no Tag is not saved.
+            If frm.Tag Is Nothing OrElse piv.Tag Is Nothing Then Continue For
             Lay = GetLayout(enTipoLayout.Ultimo, idForm, piv, cha, CodiceUtente, String.Empty)
 
             If piv.Tag IsNot Nothing Then
@@ -553,6 +557,8 @@ Public Class DXLayoutHelperDB
                 idForm = String.Empty
             End If
 
+            ' As for grids, a form or tree list with no Tag is not saved.
+            If frm.Tag Is Nothing OrElse tree.Tag Is Nothing Then Continue For
             Lay = GetLayout(enTipoLayout.Ultimo, idForm, tree, CodiceUtente, String.Empty)
 
             If tree.Tag IsNot Nothing Then

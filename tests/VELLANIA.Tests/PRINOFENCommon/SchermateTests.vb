@@ -177,6 +177,22 @@ Public Class SchermateTests
     End Sub
 
     <Fact>
+    Public Sub Layout_SalvaConGrigliaSenzaTag_SalvatoSoloIlLayoutDellaGrigliaConTag()
+        Dim srv As New ServiziLayoutInMemoria
+        Using f As New Form With {.Tag = "frmOrdini"}
+            For Each tag In {Nothing, "gcRighe"}
+                Dim grid As New DevExpress.XtraGrid.GridControl With {.Tag = tag}
+                Dim gv As New DevExpress.XtraGrid.Views.Grid.GridView(grid) With {.Tag = "gvRighe"}
+                grid.MainView = gv
+                grid.ViewCollection.Add(gv)
+                f.Controls.Add(grid)
+            Next
+            Call New UI.Utils.DXLayoutHelperDB(srv, "U1").Salva(f)
+        End Using
+        Assert.Equal("gcRighe", Assert.Single(srv.Layouts).IDControllo1)
+    End Sub
+
+    <Fact>
     Public Sub VisualizzatoreDocElettronici_Visualizza_AllegatiDellaFatturaElencati()
         Dim xml = Path.GetTempFileName() & ".xml"
         File.WriteAllBytes(xml, ServiziSchermateTests.FatturaPA("TD01"))
