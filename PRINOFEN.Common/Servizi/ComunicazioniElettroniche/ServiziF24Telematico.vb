@@ -194,10 +194,10 @@ Namespace Servizi.ComunicazioniElettroniche
 
                 Dim tracciato As String = Me.AsStringa
 
-                ' WriteAllText without an encoding writes UTF-8 without a byte order mark. An
-                ' accented letter therefore takes two bytes and makes its line longer than 120
-                ' bytes. An existing file is overwritten.
-                System.IO.File.WriteAllText(nomeFile, tracciato)
+                ' Encoding.ASCII writes one byte a character, '?' for any character outside ASCII
+                ' such as an accented letter, so every line stays 120 bytes. An existing file is
+                ' overwritten.
+                System.IO.File.WriteAllText(nomeFile, tracciato, System.Text.Encoding.ASCII)
 
             End Sub
 

@@ -63,6 +63,27 @@ Public Class ComunicazioniElettronicheTests
     End Sub
 
     <Fact>
+    Public Sub F24_NomeComuneEIndirizzoAccentati_RigheDi120Byte()
+        Dim percorso = Path.GetTempFileName()
+        Dim flusso As New ServiziF24Telematico.FlussoF24()
+        flusso.SetRecordTesta("MITT1", "AE", New Date(2026, 2, 10), "F24", "RIF01", "MITT1")
+        Dim delega = flusso.IstanziaNuovaDelega()
+        delega.SetDatiContribuente("01234567890", "Caffè Srl", "", "", "", "", "", Nothing, 1)
+        delega.SetDomicilioFiscaleAltriDati("Forlì", "FC", "Via Città 1", New Date(2026, 2, 16), True, "", "")
+        delega.AddErario(Tracciati.TributoSezioneErario.IVA_Mensile_Gennaio, "2026", 1250.4D, 0D, "", "")
+        delega.SetPagamento("01600", "000012345678", "x", Tracciati.FlagFirmatario.AltriCasi, "rssmra80a01f205x", Tracciati.TitolarePagamento.Contribuente)
+        delega.SetGestioneInvioAttestazionePagamento("rssmra80a01f205x", "03069", "01600", "cli1", Tracciati.DestinatarioStampa.TitolareContoCorrenteDiAddebito, "Caffè")
+        flusso.AddDelega(delega)
+        flusso.ScriviFile(percorso)
+
+        Dim righe = File.ReadAllLines(percorso)
+        Dim byteScritti = New FileInfo(percorso).Length
+        File.Delete(percorso)
+        ' Each record takes 120 bytes and its line end, accented letters one byte each.
+        Assert.Equal(righe.Length * (120 + Environment.NewLine.Length), byteScritti)
+    End Sub
+
+    <Fact>
     Public Sub F24_SettimoTributo_RifiutatoEContribuenteConNomeERagioneSociale_Rifiutato()
         Dim flusso As New ServiziF24Telematico.FlussoF24()
         flusso.SetRecordTesta("MITT1", "AE", Date.Today, "X", "R", "MITT1")
