@@ -270,7 +270,7 @@ Namespace Servizi.ComunicazioniElettroniche
 
             Dim testata As New RecordTestata()
             With testata
-                .TipoRecord.Valore = "PRINOFEN"
+                .TipoRecord.Valore = "IB"
                 .Mittente.Valore = CodiceSiaAziendaCreditrice
                 .Ricevente.Valore = _abiBancaAziendaCreditrice
                 .DataCreazione.Valore = dataCreazione
