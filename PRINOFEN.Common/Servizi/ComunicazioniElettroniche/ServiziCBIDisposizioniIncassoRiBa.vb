@@ -173,7 +173,7 @@ Namespace Servizi.ComunicazioniElettroniche
                 .Causale.Valore = 30000
                 ' The amount is written in cents with no decimal point. For example, 1234.50
                 ' becomes 123450.
-                .Importo.Valore = Convert.ToInt32(importo * 100D)
+                .Importo.Valore = Convert.ToInt64(importo * 100D)
                 ' Only amounts that passed every check above are added. This total goes into the
                 ' trailer's negative totals, matching the "-" sign written on each payment.
                 TotaleEffetti += importo
@@ -288,7 +288,7 @@ Namespace Servizi.ComunicazioniElettroniche
                 .DataCreazione.Valore = testata.DataCreazione.Valore
                 .NomeSupporto.Valore = testata.NomeSupporto.Valore
                 .NumeroDisposizioni.Valore = ContatoreEffetti
-                .TotImportiNegativi.Valore = Convert.ToInt32(TotaleEffetti * 100D)
+                .TotImportiNegativi.Valore = Convert.ToInt64(TotaleEffetti * 100D)
                 .TotImportiPositivi.Valore = 0
                 ' The count includes the header and the trailer, which are not held in Records.
                 ' For example, 3 payments give 3 × 7 = 21 records, plus 2, so 23.
@@ -375,7 +375,7 @@ Namespace Servizi.ComunicazioniElettroniche
         ''' </summary>
         Private Class CampoTipoN
             Private LunghezzaCampo As Integer
-            Public Valore As Integer? = Nothing
+            Public Valore As Long? = Nothing
 
             Public Sub New(lunghezza As Integer)
                 LunghezzaCampo = lunghezza
@@ -385,7 +385,7 @@ Namespace Servizi.ComunicazioniElettroniche
                 Get
                     Dim risultato As String
                     If Valore.HasValue Then
-                        risultato = AppFX.Utils.NumberUtils.GetFormattedInteger(Valore.Value, False, LunghezzaCampo)
+                        risultato = AppFX.Utils.NumberUtils.GetFormattedLong(Valore.Value, False, LunghezzaCampo)
                     Else
                         risultato = Space(LunghezzaCampo)
                     End If

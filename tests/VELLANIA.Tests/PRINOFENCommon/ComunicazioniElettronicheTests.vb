@@ -135,6 +135,21 @@ Public Class ComunicazioniElettronicheTests
     End Sub
 
     <Fact>
+    Public Sub RiBa_EffettoDi25Milioni_ImportoETotaleInCentesimi()
+        Dim cartella = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(cartella)
+        Dim riba As New ServiziCBIDisposizioniIncassoRiBa()
+        riba.InizializzaDistinta(1, "A1B2C", 3069, 1600, "000012345678", "Azienda Spa", "Via Roma 1", "20100", "Milano", "01234567890")
+        riba.AggiungiEffetto(New Date(2026, 3, 31), 25000000D, 5428, 11101, "C001", False, "EUR", "Cliente Srl", "09876543210", "Via Po 2", 10100, "Torino TO", "", "Fattura 12")
+        riba.Salva(cartella, False)
+
+        Dim righe = File.ReadAllLines(Directory.GetFiles(cartella).Single())
+        Directory.Delete(cartella, True)
+        Assert.Equal("0002500000000", righe(1).Substring(33, 13))
+        Assert.Equal("000002500000000", righe(8).Substring(52, 15))
+    End Sub
+
+    <Fact>
     Public Sub Sepa_DueBonifici_ScriveIntestazioneEmittenteETrasferimenti()
         Dim percorso = Path.GetTempFileName()
         Dim sepa As New ServiziCBIPaymentRequest()
