@@ -17,12 +17,17 @@ Public Class FtpUtils
             client.Connect()
 
             ' Only with attempts above zero is the upload verified and retried on failure;
-            ' otherwise it is not verified.
+            ' otherwise it is not verified. A failed upload, or one still failing verification
+            ' after the retries, throws.
+            Dim stato As FtpStatus
             If retryAttempts > 0 Then
                 client.RetryAttempts = retryAttempts
-                client.UploadFile(localPath, remotePath, FtpRemoteExists.Overwrite, False, FtpVerify.Retry)
+                stato = client.UploadFile(localPath, remotePath, FtpRemoteExists.Overwrite, False, FtpVerify.Retry)
             Else
-                client.UploadFile(localPath, remotePath, FtpRemoteExists.Overwrite, False)
+                stato = client.UploadFile(localPath, remotePath, FtpRemoteExists.Overwrite, False)
+            End If
+            If stato = FtpStatus.Failed Then
+                Throw New FtpException("Upload del file " & localPath & " non riuscito")
             End If
 
 
