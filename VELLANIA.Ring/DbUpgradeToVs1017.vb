@@ -161,7 +161,19 @@ Class DbUpgradeToVs1017
         Common.DbUtil.AddFieldValidValues("@BRABENEX_REGIVADEF", "Tipo", validValues)
 
         ' SoloAcqRegRetr was added in 1016, and the 1016 UDO update also registered it as a find
-        ' column.
+        ' column, so that column is taken off the UDO before the field is removed.
+        Dim uDef As SAPbobsCOM.UserObjectsMD = CType(Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserObjectsMD), SAPbobsCOM.UserObjectsMD)
+        Try
+            If uDef.GetByKey("BRABENEX_RegIvaDef") Then
+                For i As Integer = uDef.FindColumns.Count - 1 To 0 Step -1
+                    uDef.FindColumns.SetCurrentLine(i)
+                    If uDef.FindColumns.ColumnAlias = "U_SoloAcqRegRetr" Then uDef.FindColumns.Delete()
+                Next
+                If uDef.Update() <> 0 Then Throw New ApplicationException(Company.GetLastErrorCode & " " & Company.GetLastErrorDescription)
+            End If
+        Finally
+            PRINOFEN.Common.AppFX.Utils.ComUtils.Release(uDef)
+        End Try
         Common.DbUtil.RemoveUserField("@BRABENEX_REGIVADEF", "SoloAcqRegRetr")
     End Sub
 

@@ -42,6 +42,18 @@ Public Class AvvioTests
         Assert.Equal(3, CInt(B1Helper.ExecuteQuery("SELECT COUNT(*) FROM UDO2 WHERE Code = 'BRABENEX_ContrLeasin' AND ColAlias IN ('Code', 'U_DataRiscatto', 'U_AliqAmmortam')").Fields.Item(0).Value))
     End Sub
 
+    ''' <summary>The VAT register object loses the search column of the field 1017 removes (added by 1016) and keeps the others.</summary>
+    <Fact>
+    Public Sub AggiornamentoDb_RegistriIva_ColonnaDiRicercaRimossaColCampo()
+        Avvio.NuovaAzienda("manager")
+
+        Avvio.AggiornaDb(copia:=False)
+
+        Dim conta = Function(sql As String) CInt(B1Helper.ExecuteQuery(sql).Fields.Item(0).Value)
+        Assert.Equal(0, conta("SELECT COUNT(*) FROM UDO2 WHERE Code = 'BRABENEX_RegIvaDef' AND ColAlias = 'U_SoloAcqRegRetr'"))
+        Assert.Equal(3, conta("SELECT COUNT(*) FROM UDO2 WHERE Code = 'BRABENEX_RegIvaDef' AND ColAlias IN ('Code', 'U_Tipo', 'U_DataAttivaz')"))
+    End Sub
+
     ''' <summary>
     ''' With an upgrade pending (SQL Server), the start goes on only after a backup of the company in the last 60 minutes;
     ''' without one it tells the user to make one and stops (mdlMain.CanUpgradeDb).
