@@ -50,7 +50,7 @@ Friend Class DbUpgradeToVs1009
                                  "Series", _
                                  "Id Serie", _
                                  SAPbobsCOM.BoFieldTypes.db_Numeric, _
-                                 2)
+                                 10)
 
         Call DbUtil.AddUserField("@BRABENEX_BLOCIVASER", _
                                  "CodiceIva", _
