@@ -368,7 +368,7 @@ Partial Public Class CatchComunicazioneOperazioniIvaParametri
 
         SceltaFile = ""
 
-        Using FileDialog As New Common.GetFileName(Common.SBOPlugins.Enumerations.eFileDialog.fdOpen)
+        Using FileDialog As New Common.GetFileName(Common.SBOPlugins.Enumerations.eFileDialog.SaveFile)
             FileDialog.AddExtension = True
             FileDialog.DefaultExt = "txt"
             FileDialog.Filter = "Text files (*.txt)|*.txt"
