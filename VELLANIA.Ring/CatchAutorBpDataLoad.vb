@@ -193,7 +193,7 @@ Partial Public Class CatchAutorBpDataLoad
             Case CInt(SAPbobsCOM.BoObjectTypes.oBankPages).ToString
                 Dim BankAccObj As SAPbobsCOM.BankPages = Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oBankPages)
                 Try
-                    If BankAccObj.GetByKey(GetKeyFromXml(objectKey, ""), GetKeyFromXml(objectKey, "")) Then
+                    If BankAccObj.GetByKey(GetKeyFromXml(objectKey, "BankPageParams/AccountCode"), GetKeyFromXml(objectKey, "BankPageParams/Sequence")) Then
                         BpCardCodeList.Add(BankAccObj.CardCode)
                     End If
                 Finally
