@@ -478,22 +478,15 @@ Public Class DXLayoutHelperDB
                 End If
             Next
 
-            If frm.Tag IsNot Nothing Then
-                idForm = frm.Tag.ToString
-            Else
-                idForm = String.Empty
-            End If
-
             ' A form or grid with no Tag gives a layout that Carica never matches, so it is not saved.
             If frm.Tag Is Nothing OrElse gc.Tag Is Nothing Then Continue For
+            idForm = frm.Tag.ToString
             Lay = GetLayout(enTipoLayout.Ultimo, idForm, gc, CodiceUtente, String.Empty)
 
-            If gc.Tag IsNot Nothing Then
-                ' FirstOrDefault gives 0 when no stored layout matches, so Lay keeps a new Id. A
-                ' match reuses the stored Id, and Salva receives the existing record's Id.
-                tmpid = Layouts.Where(Function(l) l.IDControllo1 = gc.Tag.ToString And l.CodiceUtenteCreazione = CodiceUtente).Select(Function(l) l.Id).FirstOrDefault
-                If tmpid > 0 Then Lay.Id = tmpid
-            End If
+            ' FirstOrDefault gives 0 when no stored layout matches, so Lay keeps a new Id. A
+            ' match reuses the stored Id, and Salva receives the existing record's Id.
+            tmpid = Layouts.Where(Function(l) l.IDControllo1 = gc.Tag.ToString And l.CodiceUtenteCreazione = CodiceUtente).Select(Function(l) l.Id).FirstOrDefault
+            If tmpid > 0 Then Lay.Id = tmpid
             ServiziLayout.Salva(Lay)
 
         Next
@@ -514,26 +507,20 @@ Public Class DXLayoutHelperDB
         For Each piv In pivots
             piv.CloseEditor()
 
-            If frm.Tag IsNot Nothing Then
-                idForm = frm.Tag.ToString
-            Else
-                idForm = String.Empty
-            End If
+            ' As for grids, a form or pivot with no Tag is not saved.
+            If frm.Tag Is Nothing OrElse piv.Tag Is Nothing Then Continue For
+            idForm = frm.Tag.ToString
 
             ' When saving, a chart is tied to a pivot by its DataSource reference. On load the
             ' chart is found again by AccessibleDescription, which is stored in IDControllo2.
             Dim cha As DevExpress.XtraCharts.ChartControl = charts.Where(Function(c) c.DataSource Is piv).FirstOrDefault
 
-            ' As for grids, a form or pivot with no Tag is not saved.
-            If frm.Tag Is Nothing OrElse piv.Tag Is Nothing Then Continue For
             Lay = GetLayout(enTipoLayout.Ultimo, idForm, piv, cha, CodiceUtente, String.Empty)
 
-            If piv.Tag IsNot Nothing Then
-                ' Unlike grids, pivots and tree lists are matched only on the control Tag, not
-                ' also on the creating user.
-                tmpid = Layouts.Where(Function(l) l.IDControllo1 = piv.Tag.ToString).Select(Function(l) l.Id).FirstOrDefault
-                If tmpid > 0 Then Lay.Id = tmpid
-            End If
+            ' Unlike grids, pivots and tree lists are matched only on the control Tag, not
+            ' also on the creating user.
+            tmpid = Layouts.Where(Function(l) l.IDControllo1 = piv.Tag.ToString).Select(Function(l) l.Id).FirstOrDefault
+            If tmpid > 0 Then Lay.Id = tmpid
             ServiziLayout.Salva(Lay)
         Next
 
@@ -551,20 +538,13 @@ Public Class DXLayoutHelperDB
         For Each tree In trees
             tree.CloseEditor()
 
-            If frm.Tag IsNot Nothing Then
-                idForm = frm.Tag.ToString
-            Else
-                idForm = String.Empty
-            End If
-
             ' As for grids, a form or tree list with no Tag is not saved.
             If frm.Tag Is Nothing OrElse tree.Tag Is Nothing Then Continue For
+            idForm = frm.Tag.ToString
             Lay = GetLayout(enTipoLayout.Ultimo, idForm, tree, CodiceUtente, String.Empty)
 
-            If tree.Tag IsNot Nothing Then
-                tmpid = Layouts.Where(Function(l) l.IDControllo1 = tree.Tag.ToString).Select(Function(l) l.Id).FirstOrDefault
-                If tmpid > 0 Then Lay.Id = tmpid
-            End If
+            tmpid = Layouts.Where(Function(l) l.IDControllo1 = tree.Tag.ToString).Select(Function(l) l.Id).FirstOrDefault
+            If tmpid > 0 Then Lay.Id = tmpid
             ServiziLayout.Salva(Lay)
         Next
 
