@@ -114,24 +114,11 @@ Public Class ComunicazioniElettronicheTests
         Directory.Delete(cartella, True)
         ' Header, the payment's seven records, trailer.
         Assert.Equal(9, righe.Length)
+        Assert.Equal(" IBA1B2C03069", righe(0).Substring(0, 13))
+        Assert.Equal(" EFA1B2C03069", righe(8).Substring(0, 13))
         Assert.Equal(" 140000001", righe(1).Substring(0, 10))
         ' One disposition in the trailer.
         Assert.Equal("0000001", righe(8).Substring(45, 7))
-    End Sub
-
-    <Fact>
-    Public Sub RiBa_Salva_TestataConTipoRecordIB()
-        Dim cartella = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(cartella)
-        Dim riba As New ServiziCBIDisposizioniIncassoRiBa()
-        riba.InizializzaDistinta(1, "A1B2C", 3069, 1600, "000012345678", "Azienda Spa", "Via Roma 1", "20100", "Milano", "01234567890")
-        riba.AggiungiEffetto(New Date(2026, 3, 31), 150D, 5428, 11101, "C001", False, "EUR", "Cliente Srl", "09876543210", "Via Po 2", 10100, "Torino TO", "", "Fattura 12")
-        riba.Salva(cartella, False)
-
-        Dim righe = File.ReadAllLines(Directory.GetFiles(cartella).Single())
-        Directory.Delete(cartella, True)
-        Assert.Equal(" IBA1B2C03069", righe(0).Substring(0, 13))
-        Assert.Equal(" EFA1B2C03069", righe(8).Substring(0, 13))
     End Sub
 
     <Fact>
